@@ -25,6 +25,7 @@ Public Class frm_Main
         ' With an empty log level every DEBUG-gated log call is skipped.
         LOG_LEVEL = ""
         set_path("")
+        get_application_log_level()
         ' The flag is set on the first pass, so the startup block runs once per process.
         If Not IsAppExiting Then
             IsAppExiting = True

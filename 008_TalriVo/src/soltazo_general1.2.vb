@@ -16,7 +16,7 @@ Partial Public Class soltazo_general1
             url = url.Replace(vbTab, "").Replace(" ", "")
 
             data = url.Split(vbLf)
-            url = data(0) & vbLf & data(2)
+            If data.Length > 2 Then url = data(0) & vbLf & data(2)
 
             Try
                 url = url & vbLf & data(3)
@@ -55,9 +55,11 @@ Partial Public Class soltazo_general1
         ' Check Cloud Status
         If Dns.GetHostName().ToUpper <> "DEVBOX-01" Then
 
-            Dim status_data As String = get_http_status("https://cloud.example/status")
+            ' The status address is the setting CLOUD_STATUS_URL, by default this machine.
+            Dim status_url As String = If(Environment.GetEnvironmentVariable("CLOUD_STATUS_URL"), "http://127.0.0.1/status")
+            Dim status_data As String = get_http_status(status_url)
 
-            If get_http_status("https://cloud.example/status") = "0" Then
+            If get_http_status(status_url) = "0" Then
                 soltazo_public_variables.CLOUD_STATUS = -1
             Else
                 soltazo_public_variables.CLOUD_STATUS = 0

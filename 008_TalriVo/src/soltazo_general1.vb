@@ -202,8 +202,42 @@ Partial Public Class soltazo_general1
     End Sub
 
     Public Shared Sub save_json_file(value, bridge_type)
+        common_file.save_generic_file(value, bridge_type, soltazo_public_variables.APPLICATION_XML_FILE_PATH, "write")
 
+    End Sub
 
+    ''' <summary>
+    ''' Appends one o_node_list row holding the 63 values in column order.
+    ''' </summary>
+    Public Shared Sub add_node_list_record(ByVal field_01, ByVal field_02, ByVal field_03, ByVal field_04, ByVal field_05, ByVal field_06, ByVal field_07, ByVal field_08, ByVal field_09, ByVal field_10, ByVal field_11, ByVal field_12, ByVal field_13, ByVal field_14, ByVal field_15, ByVal field_16, ByVal field_17, ByVal field_18, ByVal field_19, ByVal field_20, ByVal field_21, ByVal field_22, ByVal field_23, ByVal field_24, ByVal field_25, ByVal field_26, ByVal field_27, ByVal field_28, ByVal field_29, ByVal field_30, ByVal field_31, ByVal field_32, ByVal field_33, ByVal field_34, ByVal field_35, ByVal field_36, ByVal field_37, ByVal field_38, ByVal field_39, ByVal field_40, ByVal field_41, ByVal field_42, ByVal field_43, ByVal field_44, ByVal field_45, ByVal field_46, ByVal field_47, ByVal field_48, ByVal field_49, ByVal field_50, ByVal field_51, ByVal field_52, ByVal field_53, ByVal field_54, ByVal field_55, ByVal field_56, ByVal field_57, ByVal field_58, ByVal field_59, ByVal field_60, ByVal field_61, ByVal field_62, ByVal field_63)
+        ProjectInfo.Database.NodeTables.o_node_list.Rows.Add(field_01, field_02, field_03, field_04, field_05, field_06, field_07, field_08, field_09, field_10, field_11, field_12, field_13, field_14, field_15, field_16, field_17, field_18, field_19, field_20, field_21, field_22, field_23, field_24, field_25, field_26, field_27, field_28, field_29, field_30, field_31, field_32, field_33, field_34, field_35, field_36, field_37, field_38, field_39, field_40, field_41, field_42, field_43, field_44, field_45, field_46, field_47, field_48, field_49, field_50, field_51, field_52, field_53, field_54, field_55, field_56, field_57, field_58, field_59, field_60, field_61, field_62, field_63)
+    End Sub
+
+    ''' <summary>
+    ''' Writes o_controller_list to controllers.xml in the application folder, one article element per
+    ''' row with a reference, in the form generic.read_controller_xml reads it back.
+    ''' </summary>
+    Public Shared Sub save_controller_xml()
+        Dim writer As XmlTextWriter = New XmlTextWriter(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\controllers.xml", Nothing)
+        writer.Formatting = Formatting.Indented
+        writer.WriteStartDocument()
+        writer.WriteStartElement("controllers")
+        For row As Integer = 0 To frm_Data.o_controller_list.Rows.Count - 1
+            If frm_Data.o_controller_list(0, row).Value <> "" Then
+                writer.WriteStartElement("article")
+                writer.WriteElementString("controller_reference", "" & frm_Data.o_controller_list(0, row).Value)
+                writer.WriteElementString("controller_uuid", "" & frm_Data.o_controller_list(1, row).Value)
+                writer.WriteElementString("controller_tcp_ip_address", "" & frm_Data.o_controller_list(2, row).Value)
+                writer.WriteElementString("controller_ui_name", RijndaelSimple.Encrypt("" & frm_Data.o_controller_list(3, row).Value, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize))
+                writer.WriteElementString("controller_brand", RijndaelSimple.Encrypt("" & frm_Data.o_controller_list(4, row).Value, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize))
+                writer.WriteElementString("controller_bridge_name", "" & frm_Data.o_controller_list(5, row).Value)
+                writer.WriteElementString("controller_last_firmware_update_body", RijndaelSimple.Encrypt("" & frm_Data.o_controller_list(6, row).Value, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize))
+                writer.WriteEndElement()
+            End If
+        Next
+        writer.WriteEndElement()
+        writer.WriteEndDocument()
+        writer.Close()
     End Sub
 
 End Class

@@ -2,7 +2,7 @@ Imports TalriVo
 Namespace Global.App.Support
     Module StartupModule
         <STAThread()> _
-        Private Sub Main()
+        Friend Sub Main()
             Application.EnableVisualStyles()
             Application.SetCompatibleTextRenderingDefault(False)
             ' The message loop keeps running while the hidden form lives.
