@@ -92,7 +92,7 @@ Public Class soltazo_finger
                 If SQLREADER1.HasRows Then
                     ' The grid is cleared only when a record exists. With no record, whatever row
                     ' was there stays.
-                    frm_main.o_finger.Rows.Clear()
+                    frm_Data.o_finger.Rows.Clear()
 
                     ' Only the first matching row is read. The insert guard keeps it to one row
                     ' per account.
@@ -118,13 +118,13 @@ Public Class soltazo_finger
                     ' places for columns not loaded here.
                     Dim my_row As String() = New String() {license, support_expiration_date, license_type, "", license_expiration_date, "", max_user_count, "", "", "", "", "", max_camera_count, max_camera_count2, max_diy_count, max_light_count, max_plug_count, max_sensor_count, max_www_count, "", ""}
 
-                    Dim i As Integer = frm_main.o_finger.Rows.Add(my_row)
+                    Dim i As Integer = frm_Data.o_finger.Rows.Add(my_row)
                 End If
                 SQLREADER1.Close()
 
                 ' An empty cell at index (1, 0) is shown as "NONE SET".
-                If frm_main.o_finger(1, 0).Value = "" Then
-                    frm_main.o_finger(1, 0).Value = "NONE SET"
+                If frm_Data.o_finger(1, 0).Value = "" Then
+                    frm_Data.o_finger(1, 0).Value = "NONE SET"
                 End If
 
                 strSQLCon1.Close()
@@ -147,9 +147,9 @@ Public Class soltazo_finger
     ''' </summary>
     Public Shared Sub validate_license()
         Try
-            LICENSE_TYPE = frm_main.o_finger(5, 0).Value
-            LICENSE_EXPIRATION_DATE = frm_main.o_finger(6, 0).Value
-            SUPPORT_EXPIRATION_DATE = frm_main.o_finger(0, 0).Value
+            LICENSE_TYPE = frm_Data.o_finger(5, 0).Value
+            LICENSE_EXPIRATION_DATE = frm_Data.o_finger(6, 0).Value
+            SUPPORT_EXPIRATION_DATE = frm_Data.o_finger(0, 0).Value
             Dim DateTmp As DateTime
 
             ' CDate parses with the current culture. An unparseable date jumps to the empty Catch,

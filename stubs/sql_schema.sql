@@ -1,0 +1,15 @@
+-- Tables of the SQL Server stand-in (stubs/SqlClient.vb), created on each open where absent.
+-- Columns and their order as the visible SQL uses them; every value is kept as text.
+-- Parts that need more tables add them here.
+
+-- 006 soltazo_finger: SOLTAZO_ADMIN licence record, one row per account. No row is shipped.
+CREATE TABLE IF NOT EXISTS SOLTAZO_FINGER (
+    ACCOUNT_ID TEXT, SUPPORT_EXPIRATION_DATE TEXT, FINGER TEXT, NETWORK_ACCESS TEXT,
+    LICENSE_TYPE TEXT, FORCE_SOFTWARE_UPDATE TEXT, LICENSE_EXPIRATION_DATE TEXT,
+    MAX_DAILY_ALERTS TEXT, MAX_DAILY_FREE_EMAIL_COUNT TEXT, MAX_USER_COUNT TEXT,
+    MAX_CAMERA_COUNT TEXT, MAX_DIY_COUNT TEXT, MAX_LIGHT_COUNT TEXT, MAX_PLUG_COUNT TEXT,
+    MAX_SENSOR_COUNT TEXT, MAX_WWW_COUNT TEXT);
+
+-- 006 common_xfer: XFER ids.
+CREATE TABLE IF NOT EXISTS XFERS (
+    xfer_id TEXT, account_id TEXT, last_action_time TEXT, list_id TEXT, description TEXT);
