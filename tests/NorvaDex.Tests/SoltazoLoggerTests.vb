@@ -1,0 +1,17 @@
+Imports System.IO
+Imports NorvaDex
+
+Public Class SoltazoLoggerTests
+    <Fact>
+    Public Sub LogAppendsTimeTypeMessageLine()
+        Dim dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
+        Directory.CreateDirectory(Path.Combine(dir, "SOLTAZO"))
+        soltazo_public_variables.LOG_FILE_PATH = dir
+        soltazo_logger.log("INFO", "first")
+        soltazo_logger.log("WARN", "second")
+        Dim lines As String() = File.ReadAllLines(Directory.GetFiles(Path.Combine(dir, "SOLTAZO"), "NorvaDex_*_log.log").Single())
+        Assert.Equal(2, lines.Length)
+        Assert.EndsWith("  INFO  first", lines(0))
+        Assert.EndsWith("  WARN  second", lines(1))
+    End Sub
+End Class
