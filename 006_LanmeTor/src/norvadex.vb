@@ -39,6 +39,7 @@ Public Class norvadex
                             If node.ChildNodes.Item(i).Name.ToString = "msg" Then : msg = node.ChildNodes.Item(i).InnerText : End If
                             If node.ChildNodes.Item(i).Name.ToString = "value" Then : value = node.ChildNodes.Item(i).InnerText : End If
                             If node.ChildNodes.Item(i).Name.ToString = "source" Then : source = node.ChildNodes.Item(i).InnerText : End If
+                            If node.ChildNodes.Item(i).Name.ToString = "type" Then : type = node.ChildNodes.Item(i).InnerText : End If
 
                         Next
                     End If

@@ -27,7 +27,7 @@ Public Class soltazo_Flic
             Dim max_minutes As Integer
 
             ' Slots fill in order, so the scan can stop at the first empty one.
-            For i = 0 To hub_last_scan.Length - 1
+            For i = 0 To hub_last_scan.GetUpperBound(0)
                 If hub_last_scan(i, 0) = serial_number Then
                     current_scan = hub_last_scan(i, 1)
                     current_index = i

@@ -54,19 +54,19 @@ Public Class soltazo_Shelly
                         device_data(2, 1) = getstring(34696)
                     End If
                     device_data(3, 0) = getstring(34703)
-                    If shelly_obj.data.device_status.input0.state = getstring(34658) Then
+                    If shelly_obj.data.device_status.input1.state = getstring(34658) Then
                         device_data(3, 1) = getstring(34691)
                     Else
                         device_data(3, 1) = getstring(34696)
                     End If
                     device_data(4, 0) = getstring(34716)
-                    If shelly_obj.data.device_status.input0.state = getstring(34658) Then
+                    If shelly_obj.data.device_status.input2.state = getstring(34658) Then
                         device_data(4, 1) = getstring(34691)
                     Else
                         device_data(4, 1) = getstring(34696)
                     End If
                     device_data(5, 0) = getstring(34729)
-                    If shelly_obj.data.device_status.input0.state = getstring(34658) Then
+                    If shelly_obj.data.device_status.input3.state = getstring(34658) Then
                         device_data(5, 1) = getstring(34691)
                     Else
                         device_data(5, 1) = getstring(34696)
