@@ -9,6 +9,7 @@ Imports LanmeTor
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class ClassesTests
+    Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "lanmetor_tests_" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
@@ -21,6 +22,13 @@ Public Class ClassesTests
         soltazo_public_variables.SUPPORT_DAYS_REMAINING = 0
         finger.Rows.Clear()
         LanmeTor.My.MyProject.Forms.frm_Data.o_unusable_volumes.Items.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(folder, True)
+        Catch ex As Exception
+        End Try
     End Sub
 
     Private Shared ReadOnly Property finger As Windows.Forms.DataGridView
