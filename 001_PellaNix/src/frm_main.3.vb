@@ -3,7 +3,7 @@ Imports System.IO
 Partial Public Class frm_main
     Inherits System.Windows.Forms.Form
 
-    Private Sub scan_camera(sender As Object, e As EventArgs)
+    Private Sub scan_camera(sender As Object, e As EventArgs) Handles t_scan_camera.Tick
         Dim update_status As String
         Dim file_name As String
         Dim warning_window As Integer
@@ -98,11 +98,12 @@ Partial Public Class frm_main
                                     If log_level.ToString.ToUpper = "DEBUG" Then
                                         log(, c127_time_to_get_new_file)
                                     End If
-                                    Dim update_path, update_path_previous As String
-                                    update_path = "update_" & frm_settings.o_node_list(12, i).Value & "_" & c199_current_camera_image_file_name_ & c128_txt
+                                    ' This local was named update_path, which hid the shared UPDATE_PATH in the block below.
+                                    Dim update_marker, update_path_previous As String
+                                    update_marker = "update_" & frm_settings.o_node_list(12, i).Value & "_" & c199_current_camera_image_file_name_ & c128_txt
                                     update_path_previous = "update_" & frm_settings.o_node_list(12, i).Value & "_" & c140_previous_camera_image_file_name_ & c128_txt
 
-                                    If Dir(UPDATE_PATH & "\" & update_path, FileAttribute.Normal) <> "" Or Dir(UPDATE_PATH & "\" & update_path_previous, FileAttribute.Normal) <> "" Then
+                                    If Dir(UPDATE_PATH & "\" & update_marker, FileAttribute.Normal) <> "" Or Dir(UPDATE_PATH & "\" & update_path_previous, FileAttribute.Normal) <> "" Then
                                         If log_level.ToString.ToUpper = "DEBUG" Then
                                             log(, c129_update_file_for_index & i)
                                         End If
@@ -110,7 +111,7 @@ Partial Public Class frm_main
                                         ' current-image marker lookup finds nothing. Otherwise
                                         ' the else branch below only re-syncs the temp file
                                         ' from the settings XML.
-                                        If Dir(UPDATE_PATH & "\" & update_path, FileAttribute.Normal) = "" Then
+                                        If Dir(UPDATE_PATH & "\" & update_marker, FileAttribute.Normal) = "" Then
                                             If log_level.ToString.ToUpper = "DEBUG" Then
                                                 log(, "    can't find update file for " & frm_settings.o_node_list(49, i).Value)
                                             End If

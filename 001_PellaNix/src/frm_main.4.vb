@@ -52,7 +52,15 @@ Partial Public Class frm_main
     Public preset_go_5, preset_set_5 As String
     Public preset_go_6, preset_set_6 As String
 
-    Public log_level As String
+    ' The form's level and the shared LOG_LEVEL that frm_main_Load sets are one value.
+    Public Property log_level As String
+        Get
+            Return soltazo_public_variables.LOG_LEVEL
+        End Get
+        Set(value As String)
+            soltazo_public_variables.LOG_LEVEL = value
+        End Set
+    End Property
 
     Public AUTH_METHOD As String
 
@@ -157,10 +165,10 @@ Partial Public Class frm_main
 
             If url.ToString.ToUpper.IndexOf("@") > -1 Then
                 username_password = CType(url, String)
-                username_password = username_password.Substring(username_password.ToString.ToUpper.IndexOf("@") + 6)
+                ' "http://user:password@host/path" gives "user:password" and "http://host/path".
+                username_password = username_password.Substring(username_password.ToString.ToUpper.IndexOf("://") + 3)
                 username_password = username_password.Substring(0, username_password.ToString.ToUpper.IndexOf("@"))
                 username_password = username_password.Replace("://", "")
-                username_password = username_password.Substring(0, username_password.ToString.ToUpper.IndexOf(":"))
                 url = "http://" & url.Substring(url.ToString.ToUpper.IndexOf("@") + 1)
             End If
 

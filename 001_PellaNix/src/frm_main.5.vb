@@ -10,7 +10,7 @@ Partial Public Class frm_main
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
 
-    Public Sub log(ByVal log_type As Object, ByVal msg As Object)
+    Public Sub log(Optional ByVal log_type As Object = "", Optional ByVal msg As Object = "")
         Try
 
             If (InStr(msg, GetLanguageText(4165)) > 0) Then
@@ -38,7 +38,9 @@ Partial Public Class frm_main
             logFile.Close()
 
         Catch ex As Exception
-            log("", GetLanguageText(41343))
+            ' Logging again from here recursed without end when the log file could not be named
+            ' (no camera id); the failure goes to standard error instead.
+            Console.Error.WriteLine(GetLanguageText(41343) & ex.Message)
         End Try
     End Sub
 

@@ -1,7 +1,7 @@
 Partial Public Class frm_main
     Inherits Form
 
-    Private Sub frm_main_Load(sender As Object, e As EventArgs)
+    Private Sub frm_main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         'This is the main program below
         Dim my_args(99) As String
         Dim split_arg(2) As String
