@@ -690,7 +690,7 @@ Partial Public Class frm_main
                 End If
 
                 If Dir(UPDATE_PATH & UPDATE_FILE_HEARTBEAT_ONLY, vbNormal) <> "" Then
-                    result = read_update_files(UPDATE_PATH & UPDATE_FILE_HEARTBEAT_ONLY_READ)
+                    result = read_update_files(UPDATE_PATH & UPDATE_FILE_HEARTBEAT_ONLY)
 
                     If result <> "" Then
                         ' text_11 selects text_14 and text_24 selects text_15. Any other text

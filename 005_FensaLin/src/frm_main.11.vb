@@ -22,16 +22,16 @@ Partial Public Class frm_main
                 If o_first_scan.Checked = False Then soltazo_logger.log("", "System disabled for system: " & o_tabcontrol.SelectedTab.Text & ".")
             End If
 
-            For o_row As Integer = 0 To frm_main.o_config_list.Rows.Count - 1
+            For o_row As Integer = 0 To frm_Data.o_config_list.Rows.Count - 1
 
                 ' Rows with a blank or Nothing first cell are skipped; VB treats Nothing as equal
                 ' to "" here.
-                If frm_main.o_config_list.Item(0, o_row).Value <> "" Then
-                    If frm_main.o_config_list.Item(0, o_row).Value = "System Enabled" Then
-                        frm_main.o_config_list.Item(1, o_row).Value = o_value
+                If frm_Data.o_config_list.Item(0, o_row).Value <> "" Then
+                    If frm_Data.o_config_list.Item(0, o_row).Value = "System Enabled" Then
+                        frm_Data.o_config_list.Item(1, o_row).Value = o_value
                         ' Column 2 is reset to "Not Reported" whenever column 1 is rewritten, so
                         ' the new value reads as not yet reported.
-                        frm_main.o_config_list.Item(2, o_row).Value = "Not Reported"
+                        frm_Data.o_config_list.Item(2, o_row).Value = "Not Reported"
                         ' Exit For means only the first row with this label is updated; any later
                         ' row with the same label keeps its old value.
                         Exit For
@@ -63,12 +63,12 @@ Partial Public Class frm_main
                 If o_first_scan.Checked = False Then soltazo_logger.log("", "System disabled for system: " & o_tabcontrol.SelectedTab.Text & ".")
             End If
 
-            For o_row As Integer = 0 To frm_main.o_config_list.Rows.Count - 1
+            For o_row As Integer = 0 To frm_Data.o_config_list.Rows.Count - 1
 
-                If frm_main.o_config_list.Item(0, o_row).Value <> "" Then
-                    If frm_main.o_config_list.Item(0, o_row).Value = "System Enabled" Then
-                        frm_main.o_config_list.Item(1, o_row).Value = o_value
-                        frm_main.o_config_list.Item(2, o_row).Value = "Not Reported"
+                If frm_Data.o_config_list.Item(0, o_row).Value <> "" Then
+                    If frm_Data.o_config_list.Item(0, o_row).Value = "System Enabled" Then
+                        frm_Data.o_config_list.Item(1, o_row).Value = o_value
+                        frm_Data.o_config_list.Item(2, o_row).Value = "Not Reported"
                         Exit For
                     End If
                 End If
@@ -85,12 +85,12 @@ Partial Public Class frm_main
                 o_value = "Disabled"
             End If
 
-            For o_row As Integer = 0 To frm_main.o_config_list.Rows.Count - 1
+            For o_row As Integer = 0 To frm_Data.o_config_list.Rows.Count - 1
 
-                If frm_main.o_config_list.Item(0, o_row).Value <> "" Then
-                    If frm_main.o_config_list.Item(0, o_row).Value = "System Alerts Enabled" Then
-                        frm_main.o_config_list.Item(1, o_row).Value = o_value
-                        frm_main.o_config_list.Item(2, o_row).Value = "Not Reported"
+                If frm_Data.o_config_list.Item(0, o_row).Value <> "" Then
+                    If frm_Data.o_config_list.Item(0, o_row).Value = "System Alerts Enabled" Then
+                        frm_Data.o_config_list.Item(1, o_row).Value = o_value
+                        frm_Data.o_config_list.Item(2, o_row).Value = "Not Reported"
                         Exit For
                     End If
                 End If
@@ -107,12 +107,12 @@ Partial Public Class frm_main
                 o_value = "Disabled"
             End If
 
-            For o_row As Integer = 0 To frm_main.o_config_list.Rows.Count - 1
+            For o_row As Integer = 0 To frm_Data.o_config_list.Rows.Count - 1
 
-                If frm_main.o_config_list.Item(0, o_row).Value <> "" Then
-                    If frm_main.o_config_list.Item(0, o_row).Value = "System Events Enabled" Then
-                        frm_main.o_config_list.Item(1, o_row).Value = o_value
-                        frm_main.o_config_list.Item(2, o_row).Value = "Not Reported"
+                If frm_Data.o_config_list.Item(0, o_row).Value <> "" Then
+                    If frm_Data.o_config_list.Item(0, o_row).Value = "System Events Enabled" Then
+                        frm_Data.o_config_list.Item(1, o_row).Value = o_value
+                        frm_Data.o_config_list.Item(2, o_row).Value = "Not Reported"
                         Exit For
                     End If
                 End If
@@ -134,12 +134,12 @@ Partial Public Class frm_main
                 ExecuteUpdateCommand("Processor is starting up...")
             End If
 
-            For o_row As Integer = 0 To frm_main.o_config_list.Rows.Count - 1
+            For o_row As Integer = 0 To frm_Data.o_config_list.Rows.Count - 1
 
-                If frm_main.o_config_list.Item(0, o_row).Value <> "" Then
-                    If frm_main.o_config_list.Item(0, o_row).Value = "System Cameras Enabled" Then
-                        frm_main.o_config_list.Item(1, o_row).Value = o_value
-                        frm_main.o_config_list.Item(2, o_row).Value = "Not Reported"
+                If frm_Data.o_config_list.Item(0, o_row).Value <> "" Then
+                    If frm_Data.o_config_list.Item(0, o_row).Value = "System Cameras Enabled" Then
+                        frm_Data.o_config_list.Item(1, o_row).Value = o_value
+                        frm_Data.o_config_list.Item(2, o_row).Value = "Not Reported"
                         Exit For
                     End If
                 End If
@@ -158,20 +158,20 @@ Partial Public Class frm_main
 
         ' Any exception ends the whole pass silently, leaving later categories unapplied.
         Try
-            For o_category_row As Integer = 0 To frm_main.o_category_list.Rows.Count - 1
-                If frm_main.o_category_list.Item(0, o_category_row).Value <> "" Then
-                    For o_node_row As Integer = 0 To frm_main.o_node_list.Rows.Count - 1
+            For o_category_row As Integer = 0 To frm_Data.o_category_list.Rows.Count - 1
+                If frm_Data.o_category_list.Item(0, o_category_row).Value <> "" Then
+                    For o_node_row As Integer = 0 To frm_Data.o_node_list.Rows.Count - 1
                         ' DoEvents runs once per node per category, so other UI events can fire
                         ' partway through the pass. The cost grows with categories times nodes.
                         Application.DoEvents()
-                        If frm_main.o_node_list.Item(23, o_node_row).Value <> "" Then
+                        If frm_Data.o_node_list.Item(23, o_node_row).Value <> "" Then
                             ' The match ignores case, so a category of "Doors" updates nodes
                             ' tagged "DOORS".
-                            If frm_main.o_node_list.Item(23, o_node_row).Value.ToString.ToUpper = frm_main.o_category_list.Item(0, o_category_row).Value.ToString.ToUpper Then
+                            If frm_Data.o_node_list.Item(23, o_node_row).Value.ToString.ToUpper = frm_Data.o_category_list.Item(0, o_category_row).Value.ToString.ToUpper Then
                                 ' There is no Exit For, so if two category rows share a name, the
                                 ' last one's value wins.
-                                frm_main.o_node_list.Item(50, o_node_row).Value = frm_main.o_category_list.Item(2, o_category_row).Value
-                                frm_main.o_node_list.Item(36, o_node_row).Value = "Not Reported"
+                                frm_Data.o_node_list.Item(50, o_node_row).Value = frm_Data.o_category_list.Item(2, o_category_row).Value
+                                frm_Data.o_node_list.Item(36, o_node_row).Value = "Not Reported"
                             End If
                         End If
                     Next

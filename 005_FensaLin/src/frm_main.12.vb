@@ -81,7 +81,7 @@ Partial Public Class frm_main
                         End If
 
                         If LOG_LEVEL.ToUpper = "DEBUG" Then soltazo_logger.log("DEBUG", "Processor service status: " & service_status)
-                        If service_status = "Running" Then
+                        If service_status.ToUpper = "RUNNING" Then
                             Try
 
                                 '***********************************************************************************************
@@ -170,7 +170,7 @@ Partial Public Class frm_main
 
                                 If LOG_LEVEL.ToUpper = "DEBUG" Then soltazo_logger.log("DEBUG", "Processor service status: " & service_status)
 
-                                If service_status = "Running" Then
+                                If service_status.ToUpper = "RUNNING" Then
 
                                     ' With o_startup checked every scan step is skipped, but
                                     ' the critical error reset below still runs.

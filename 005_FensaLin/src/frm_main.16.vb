@@ -191,7 +191,7 @@ Partial Public Class frm_main
                                         ' below regardless of result, so a failed submission is
                                         ' not retried by this loop. The other cases follow the
                                         ' same pattern.
-                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                         If result = -1 Then set_config6()
                                         If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(92889))
                                         NodeGrid.o_email_list(7, c1).Value = ""
@@ -243,7 +243,7 @@ Partial Public Class frm_main
                                         BODY = BODY & StringTable.GetString(92850) & Now
                                         BODY = BODY & StringTable.GetString(37043)
                                         BODY = BODY & StringTable.GetString(37418)
-                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                         If result = -1 Then set_config6()
                                         If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(93542) & current_admin_email)
                                         NodeGrid.o_email_list(7, c1).Value = ""
@@ -272,7 +272,7 @@ Partial Public Class frm_main
                                         BODY = BODY & StringTable.GetString(92850) & Now
                                         BODY = BODY & StringTable.GetString(37043)
                                         BODY = BODY & StringTable.GetString(37418)
-                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                         If result = -1 Then set_config6()
                                         If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(94034) & current_admin_email)
                                         NodeGrid.o_email_list(7, c1).Value = ""
@@ -310,7 +310,7 @@ Partial Public Class frm_main
                                         BODY = BODY & StringTable.GetString(37418)
                                         ' A single snapshot file for this source is attached.
                                         attachments = get_snapshot_filename(current_source)
-                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                         If result = -1 Then set_config6()
                                         If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(94444) & current_admin_email)
                                         NodeGrid.o_email_list(7, c1).Value = ""
@@ -509,11 +509,11 @@ Partial Public Class frm_main
                                                 email_status = StringTable.GetString(88874)
                                                 If attachments <> "" Then
                                                     If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(95517) & attachments.Split(";"c).Length)
-                                                    XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                                    XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                                     If result = -1 Then set_config6()
                                                 Else
                                                     If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(95584))
-                                                    XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                                    XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                                     If result = -1 Then set_config6()
                                                 End If
                                                 If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(95691) & current_admin_email)
@@ -586,7 +586,7 @@ Partial Public Class frm_main
                                         BODY = BODY & StringTable.GetString(92850) & Now
                                         BODY = BODY & StringTable.GetString(37043)
                                         BODY = BODY & StringTable.GetString(37418)
-                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
+                                        XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, current_admin_email, BODY, SUBJECT, attachments, result)
                                         If result = -1 Then set_config6()
                                         If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(96920) & current_admin_email)
                                         NodeGrid.o_email_list(7, c1).Value = ""

@@ -19,10 +19,10 @@ Partial Public Class frm_main
         Dim cam_found As String = False
         ' A row counts as an active camera when column 27 is "-1" and column 13 is "IPPCAM" or
         ' "IPCAM".
-        For row As Integer = 0 To My.Forms.frm_main.o_node_list.Rows.Count - 1
+        For row As Integer = 0 To My.Forms.frm_Data.o_node_list.Rows.Count - 1
             Application.DoEvents()
-            If My.Forms.frm_main.o_node_list.Item(27, row).Value = "-1" Then
-                Dim temp_entity_type = My.Forms.frm_main.o_node_list.Item(13, row).Value
+            If My.Forms.frm_Data.o_node_list.Item(27, row).Value = "-1" Then
+                Dim temp_entity_type = My.Forms.frm_Data.o_node_list.Item(13, row).Value
                 If temp_entity_type = "IPPCAM" OrElse temp_entity_type = "IPCAM" Then
                     cam_found = True
                 End If
@@ -115,10 +115,10 @@ Partial Public Class frm_main
             If CAMERAS_ENABLED = -1 Then
 
                 Dim cam_count As Integer = 0
-                For row As Integer = 0 To My.Forms.frm_main.o_node_list.Rows.Count - 1
+                For row As Integer = 0 To My.Forms.frm_Data.o_node_list.Rows.Count - 1
                     Application.DoEvents()
-                    If My.Forms.frm_main.o_node_list.Item(27, row).Value = "-1" Then
-                        Dim temp_entity_type = My.Forms.frm_main.o_node_list.Item(13, row).Value
+                    If My.Forms.frm_Data.o_node_list.Item(27, row).Value = "-1" Then
+                        Dim temp_entity_type = My.Forms.frm_Data.o_node_list.Item(13, row).Value
                         If temp_entity_type = "IPPCAM" OrElse temp_entity_type = "IPCAM" Then
                             cam_count += 1
                         End If
@@ -137,11 +137,11 @@ Partial Public Class frm_main
                 ' Only the counts are compared. For example, 3 active cameras and 2 IP_CCTV
                 ' processes trigger the per-row scan, while 3 and 3 skip it.
                 If cam_count <> running_cams Then
-                    For row As Integer = 0 To My.Forms.frm_main.o_node_list.Rows.Count - 1
+                    For row As Integer = 0 To My.Forms.frm_Data.o_node_list.Rows.Count - 1
                         Application.DoEvents()
                         Try
-                            If My.Forms.frm_main.o_node_list.Item(27, row).Value = "-1" Then
-                                Dim temp_entity_type = My.Forms.frm_main.o_node_list.Item(13, row).Value
+                            If My.Forms.frm_Data.o_node_list.Item(27, row).Value = "-1" Then
+                                Dim temp_entity_type = My.Forms.frm_Data.o_node_list.Item(13, row).Value
                                 If temp_entity_type = "IPPCAM" OrElse temp_entity_type = "IPCAM" Then
 
                                     ' Used as a flag: 0 means no ip_cctv process matched this row,
@@ -158,7 +158,7 @@ Partial Public Class frm_main
                                                 ' removed on both sides. A command line without "~"
                                                 ' throws here, and the Catch below skips the row.
                                                 Dim cl() As String = CStr(mo("CommandLine")).Split(Chr(126))
-                                                If cl(1).Replace("""", "") = My.Forms.frm_main.o_node_list.Item(12, row).Value.Replace("""", "") Then
+                                                If cl(1).Replace("""", "") = My.Forms.frm_Data.o_node_list.Item(12, row).Value.Replace("""", "") Then
                                                     pid = -1
                                                     Exit For
                                                 End If
@@ -171,8 +171,8 @@ Partial Public Class frm_main
                                         End If
                                     Next
                                     If pid = 0 Then
-                                        If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "DEBUG STATEMENT IN FILE [MAIN] METHOD [restart_cams] - Restarting CAM = " & My.Forms.frm_main.o_node_list.Item(12, row).Value)
-                                        Dim path As String = UPDATE_PATH & "cameras\" & My.Forms.frm_main.o_node_list.Item(12, row).Value.Replace("""", "") & "\ocv\ip_cctv.exe"
+                                        If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "DEBUG STATEMENT IN FILE [MAIN] METHOD [restart_cams] - Restarting CAM = " & My.Forms.frm_Data.o_node_list.Item(12, row).Value)
+                                        Dim path As String = UPDATE_PATH & "cameras\" & My.Forms.frm_Data.o_node_list.Item(12, row).Value.Replace("""", "") & "\ocv\ip_cctv.exe"
                                         If Dir$(path) <> "" Then
                                             ' Kill deletes the file at this path. It does not end
                                             ' a process.

@@ -112,7 +112,7 @@ Partial Public Class frm_main
                 ' Up to three attempts, one second apart. The box is cleared only after the third
                 ' attempt fails.
                 For instance_number = 1 To 3
-                    url_response = get_url_content("cloud-status.example:8080/ping", "True", "", "0")
+                    url_response = get_url_content(CLOUD_STATUS_HOST & "/ping", "True", "", "0")
 
                     If url_response.ToUpper.IndexOf("IT WORKED") > -1 Then
                         o_cloud_status.Checked = 1

@@ -55,7 +55,7 @@ Partial Public Class frm_main
                 ' The root carries AlertState.XML_VERSION as an attribute, so the version goes
                 ' with every saved file.
                 writer.WriteStartAttribute(language.language_constant_34) ' write attributes
-                writer.WriteString(CType(AlertState.XML_VERSION, String))
+                writer.WriteString(CType(soltazo_public_variables.XML_VERSION, String))
                 writer.WriteEndAttribute()
                 Dim row_count As String = CType(NodeGrid.o_device_specification.Rows.Count, String)
                 For rows As Integer = 0 To NodeGrid.o_device_specification.Rows.Count - 1

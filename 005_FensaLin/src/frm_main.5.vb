@@ -45,14 +45,14 @@ Partial Public Class frm_main
             Try
                 'Read in the current switch status, do they match?
 
-                For u = 0 To ((frm_main.o_controller_list.Rows.Count) - 1)
+                For u = 0 To ((frm_Data.o_controller_list.Rows.Count) - 1)
                     ' Keeps the window responsive while the grid is scanned. The same applies to
                     ' the loops and waits below.
                     Application.DoEvents()
                     ' Column 0 of the controller grid holds the controller id and column 2 its IP
                     ' address.
-                    If (frm_main.o_controller_list(0, u).Value = controller_id) Then
-                        controller_ip = frm_main.o_controller_list(2, u).Value
+                    If (frm_Data.o_controller_list(0, u).Value = controller_id) Then
+                        controller_ip = frm_Data.o_controller_list(2, u).Value
                         Exit For
                     End If
                 Next

@@ -15,36 +15,36 @@ Partial Public Class frm_main
             Dim controller_add_method As String
             Dim zcount As Integer
 
-            For count2750 = 0 To frm_main.o_controller_list.Rows.Count - 1 Step +1
+            For count2750 = 0 To frm_Data.o_controller_list.Rows.Count - 1 Step +1
                 Application.DoEvents()
-                If frm_main.o_controller_list.Rows(count2750).Cells(1).Value <> "" Then
-                    Select Case frm_main.o_controller_list.Rows(count2750).Cells(1).Value.ToString.ToUpper
+                If frm_Data.o_controller_list.Rows(count2750).Cells(1).Value <> "" Then
+                    Select Case frm_Data.o_controller_list.Rows(count2750).Cells(1).Value.ToString.ToUpper
                         Case StringTable.GetString(76977)
 
                             ' Cells(2) of the controller row is passed on as the address used in
                             ' the device URL.
-                            controller_add_method = frm_main.o_controller_list.Rows.Item(count2750).Cells(2).Value
-                            For z_loop = 0 To frm_main.o_node_list.Rows.Count - 1 Step +1
+                            controller_add_method = frm_Data.o_controller_list.Rows.Item(count2750).Cells(2).Value
+                            For z_loop = 0 To frm_Data.o_node_list.Rows.Count - 1 Step +1
                                 Application.DoEvents()
-                                If frm_main.o_node_list.Rows.Item(z_loop).Cells(27).Value = "zwave" Then
+                                If frm_Data.o_node_list.Rows.Item(z_loop).Cells(27).Value = "zwave" Then
 
-                                    If frm_main.o_node_list.Rows.Item(z_loop).Cells(0).Value <> "" Then
+                                    If frm_Data.o_node_list.Rows.Item(z_loop).Cells(0).Value <> "" Then
                                         ' Cells(4) holds "controller|node|instance|commandclass".
                                         ' Field 0 must match the controller's Cells(0), ignoring
                                         ' case and surrounding spaces.
-                                        str_full_temp_zwave = frm_main.o_node_list.Rows.Item(z_loop).Cells(4).Value.Split("|")
+                                        str_full_temp_zwave = frm_Data.o_node_list.Rows.Item(z_loop).Cells(4).Value.Split("|")
                                         ' Rows already marked not working are neither registered
                                         ' nor polled again. They only come back online through
                                         ' another online row in their Cells(12) group.
-                                        If frm_main.o_node_list.Rows.Item(z_loop).Cells(30).Value <> "Device Not Working Properly" Then
-                                            add_zwave_command_classes(frm_main.o_node_list.Rows.Item(z_loop).Cells(4).Value)
+                                        If frm_Data.o_node_list.Rows.Item(z_loop).Cells(30).Value <> "Device Not Working Properly" Then
+                                            add_zwave_command_classes(frm_Data.o_node_list.Rows.Item(z_loop).Cells(4).Value)
                                         End If
 
-                                        If frm_main.o_node_list.Rows.Item(z_loop).Cells(30).Value <> "Device Not Working Properly" Then
-                                            If str_full_temp_zwave(0).ToLower.Trim = frm_main.o_controller_list.Rows(count2750).Cells(0).Value.ToString.ToLower Then
+                                        If frm_Data.o_node_list.Rows.Item(z_loop).Cells(30).Value <> "Device Not Working Properly" Then
+                                            If str_full_temp_zwave(0).ToLower.Trim = frm_Data.o_controller_list.Rows(count2750).Cells(0).Value.ToString.ToLower Then
 
                                                 u_return = check_zwave_device_status(controller_add_method, str_full_temp_zwave(1), str_full_temp_zwave(2), str_full_temp_zwave(3))
-                                                frm_main.o_node_list.Rows.Item(z_loop).Cells(30).Value = u_return
+                                                frm_Data.o_node_list.Rows.Item(z_loop).Cells(30).Value = u_return
 
                                             End If
                                         End If
@@ -63,22 +63,22 @@ Partial Public Class frm_main
             ' Rows that share the Cells(12) value form a group, and each row is compared with
             ' itself too. One "Device Online" row makes every zwave row in the group online. With
             ' none online, all of them are marked not working.
-            For i275 = 0 To frm_main.o_node_list.Rows.Count - 1 Step +1
+            For i275 = 0 To frm_Data.o_node_list.Rows.Count - 1 Step +1
                 Application.DoEvents()
-                If frm_main.o_node_list.Rows.Item(i275).Cells(27).Value = "zwave" Then
+                If frm_Data.o_node_list.Rows.Item(i275).Cells(27).Value = "zwave" Then
                     zcount = 0
-                    For i2750 = 0 To frm_main.o_node_list.Rows.Count - 1 Step +1
+                    For i2750 = 0 To frm_Data.o_node_list.Rows.Count - 1 Step +1
                         Application.DoEvents()
-                        If frm_main.o_node_list.Rows.Item(i2750).Cells(12).Value = frm_main.o_node_list.Rows.Item(i275).Cells(12).Value Then
-                            If frm_main.o_node_list.Rows.Item(i2750).Cells(30).Value = "Device Online" Then
+                        If frm_Data.o_node_list.Rows.Item(i2750).Cells(12).Value = frm_Data.o_node_list.Rows.Item(i275).Cells(12).Value Then
+                            If frm_Data.o_node_list.Rows.Item(i2750).Cells(30).Value = "Device Online" Then
                                 zcount = -1
                             End If
                         End If
                     Next
                     If zcount = 0 Then
-                        frm_main.o_node_list.Rows.Item(i275).Cells(30).Value = "Device Not Working Properly"
+                        frm_Data.o_node_list.Rows.Item(i275).Cells(30).Value = "Device Not Working Properly"
                     Else
-                        frm_main.o_node_list.Rows.Item(i275).Cells(30).Value = "Device Online"
+                        frm_Data.o_node_list.Rows.Item(i275).Cells(30).Value = "Device Online"
                     End If
                 End If
             Next
@@ -237,16 +237,16 @@ Partial Public Class frm_main
     End Sub
 
     Private Sub check_add_modes()
-        For count2750 = 0 To frm_main.o_node_list.Rows.Count - 1 Step +1
+        For count2750 = 0 To frm_Data.o_node_list.Rows.Count - 1 Step +1
             Application.DoEvents()
 
-            If frm_main.o_node_list.Rows.Item(count2750).Cells(0).Value <> "" Then
+            If frm_Data.o_node_list.Rows.Item(count2750).Cells(0).Value <> "" Then
                 ' Only the first row with Cells(50) or Cells(51) equal to "False" is changed. The
                 ' sub then returns without looking at the remaining rows.
-                If frm_main.o_node_list.Rows.Item(count2750).Cells(50).Value = "False" Or frm_main.o_node_list.Rows.Item(count2750).Cells(51).Value = "False" Then
-                    frm_main.o_node_list.Rows.Item(count2750).Cells(7).Value = StringTable.GetString(13958)
-                    frm_main.o_node_list.Rows.Item(count2750).Cells(8).Value = StringTable.GetString(13958)
-                    frm_main.o_node_list.Rows.Item(count2750).Cells(16).Value = StringTable.GetString(13958)
+                If frm_Data.o_node_list.Rows.Item(count2750).Cells(50).Value = "False" Or frm_Data.o_node_list.Rows.Item(count2750).Cells(51).Value = "False" Then
+                    frm_Data.o_node_list.Rows.Item(count2750).Cells(7).Value = StringTable.GetString(13958)
+                    frm_Data.o_node_list.Rows.Item(count2750).Cells(8).Value = StringTable.GetString(13958)
+                    frm_Data.o_node_list.Rows.Item(count2750).Cells(16).Value = StringTable.GetString(13958)
                     Exit Sub
                 End If
             End If
@@ -260,7 +260,7 @@ Partial Public Class frm_main
     Private Sub correct_window_cover_status()
 
         Try
-            For i2750 = 0 To frm_main.o_node_list.Rows.Count - 1 Step +1
+            For i2750 = 0 To frm_Data.o_node_list.Rows.Count - 1 Step +1
                 Application.DoEvents()
             Next
 

@@ -11,7 +11,6 @@ Imports System.Text
 Imports System.Data.OleDb
 Imports System.net
 Imports system.IO.File
-Imports Interop.WMPLib
 Imports System.Windows.Forms
 Imports Newtonsoft
 Imports Newtonsoft.Json

@@ -2,7 +2,7 @@ Partial Public Class frm_main
     Inherits System.Windows.Forms.Form
 
     '-----------------------------------------------------------------------------------------------------------------------------
-    Private Sub frm_main_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frm_main_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim SQL_connection As System.Data.SqlClient.SqlConnection
         ' Left as Nothing until a version differs. VB compares Nothing as equal to "", so the
         ' update branch below sends nothing when every checked file matches.
@@ -43,7 +43,6 @@ Partial Public Class frm_main
         get_connectionstrings()
 
         If System.Net.Dns.GetHostName().ToUpper = "PROCESSOR-PC" Then DEVELOPMENT_DB_SW = 0 Else DEVELOPMENT_DB_SW = 0
-        SyncApplicationXmlFiles()
         backup_date = Now()
 
 
@@ -58,6 +57,7 @@ Partial Public Class frm_main
 
 
         Call set_path("")
+        SyncApplicationXmlFiles()
 
         create_folders()
         Application.DoEvents()
@@ -91,7 +91,7 @@ Partial Public Class frm_main
 
         ' The console starts only when the service is stopped. Otherwise the process logs and
         ' ends.
-        If soltazo_service_status = "Stopped" Then
+        If soltazo_service_status.ToUpper = "STOPPED" Then
 
             Try
                 processing_start_time = Now()
@@ -225,7 +225,7 @@ Partial Public Class frm_main
                                     email_body &= vbCrLf
                                     ' The notice is submitted before the stop calls, because End
                                     ' below terminates the process and nothing after it runs.
-                                    Messaging.XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, ADMIN_EMAIL_ADDRESS, email_body, email_sub, "", Messaging.MessageStatus.SendResult)
+                                    Messaging.XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, soltazo_public_variables.MSGWHEEL_USERID, soltazo_public_variables.MSGWHEEL_PASSWORD, soltazo_public_variables.ADMIN_EMAIL_ADDRESS, email_body, email_sub, "", Messaging.MessageStatus.SendResult)
                                     soltazo_logger.log("", vbTab & "Processor Update Warning Message/Email sent")
                                     ' Both stop calls run before End. update_system_state below is
                                     ' never reached on this path.
@@ -757,6 +757,7 @@ Partial Public Class frm_main
         soltazo_logger.log("", "Leaving App")
         ' Reached after a full start, after the locked-program path and after the outer Catch.
         ' Every other path has already ended the process with End.
+        start_file_watchers()
         RunMonitorLoop()
 
     End Sub

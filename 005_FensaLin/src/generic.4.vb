@@ -184,7 +184,7 @@ Partial Public Class generic
 
                 ' The update-file save runs only while a process named fensaLin is running,
                 ' and any failure in it is ignored.
-                If AlertState.IsProcessRunning("fensaLin") Then
+                If IsProcessRunning("fensaLin") Then
                     Try
                         save_update_file(Now, "46.vb")
                     Catch ex As Exception

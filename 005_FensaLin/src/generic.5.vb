@@ -26,7 +26,7 @@ Partial Public Class generic
         Forms2.AlertGridHolder.NodeGrid.o_node_list.Rows.Clear()
         ' Array.Clear resets both columns of every row, the alert key and the time, to their
         ' default value.
-        Array.Clear(Forms2.AlertGridHolder.AlertState.LAST_EMAIL_ALERT, 0, Forms2.AlertGridHolder.AlertState.LAST_EMAIL_ALERT.Length)
+        Array.Clear(AlertState.LAST_EMAIL_ALERT, 0, AlertState.LAST_EMAIL_ALERT.Length)
 
         Dim Current_XML As Integer
         ' Starts at -1 so that the first registered device lands in row 0. The counter moves only
@@ -372,10 +372,10 @@ Partial Public Class generic
                                 ' If Current_XML passes the array's upper bound, this assignment
                                 ' throws and the Catch below swallows it. The grid row already
                                 ' exists at that point, but it has no alert slot.
-                                Forms2.AlertGridHolder.AlertState.LAST_EMAIL_ALERT(Current_XML, 0) = alert_key
+                                AlertState.LAST_EMAIL_ALERT(Current_XML, 0) = alert_key
                                 ' The first alert for the device becomes due one minute after
                                 ' loading, in local time. A load at 10:00 gives 10:01.
-                                Forms2.AlertGridHolder.AlertState.LAST_EMAIL_ALERT(Current_XML, 1) = DateAdd(DateInterval.Minute, 1, Now())
+                                AlertState.LAST_EMAIL_ALERT(Current_XML, 1) = DateAdd(DateInterval.Minute, 1, Now())
                             End If
                         Catch ex As Exception
 

@@ -22,7 +22,7 @@ Partial Public Class generic
         ' A grid with one row is treated the same as an empty one and nothing is written.
         If AlertGridHolder.NodeGrid.o_node_list.Rows.Count > 1 Then
             ' Saving is skipped while the first-scan box is checked.
-            If AlertGridHolder.AlertState.o_first_scan.Checked = False Then
+            If AlertState.o_first_scan.Checked = False Then
                 'this next block of code will overwrite the SOLTAZO_Device_List.xml file located in the application execution folder w/ new version as-necessary
                 Dim ln_file_name As String = "SOLTAZO_Device_List.xml"
                 ' The temp file sits in the same folder as the target, so Rename only changes the
@@ -53,7 +53,7 @@ Partial Public Class generic
                                 .WriteStartAttribute("XML_VERSION")
                                 ' The root carries the XML_VERSION attribute taken from
                                 ' AlertState.
-                                .WriteString(AlertGridHolder.AlertState.XML_VERSION)
+                                .WriteString(soltazo_public_variables.XML_VERSION)
                                 .WriteEndAttribute()
                                 Dim ln_save_device_xml_catch_value As String = ""
                                 Dim ln_save_device_error_code As Integer

@@ -164,7 +164,7 @@ Partial Public Class generic
 
                     xmldoc.WriteStartElement("category_data")
                     xmldoc.WriteStartAttribute("XML_Version")
-                    xmldoc.WriteString(frm_main.XML_VERSION)
+                    xmldoc.WriteString(soltazo_public_variables.XML_VERSION)
                     xmldoc.WriteEndAttribute()
 
                     Dim i As Integer

@@ -12,7 +12,7 @@ Public Class soltazo_routine
         ' The grid is cleared before loading, so a missing or unreadable file leaves it empty, and
         ' a failure part way through leaves only the routines read so far. Errors are caught below
         ' and not reported.
-        frm_main.o_routine_data.Rows.Clear()
+        frm_Data.o_routine_data.Rows.Clear()
         Try
             Dim xml_doc As XmlDocument = New XmlDocument
             xml_doc.Load(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & _ROUTINE_XML_FILE_NAME)
@@ -83,13 +83,13 @@ Public Class soltazo_routine
                     ' ROUTINE_SESSION. Only the first matching node is used. A routine with no
                     ' matching node is dropped here, and the next save_routine_xml leaves it out
                     ' of the file.
-                    For i = 0 To frm_main.o_node_list.Rows.Count - 1
-                        If frm_main.o_node_list(4, i).Value = ROUTINE_SESSION Then
+                    For i = 0 To frm_Data.o_node_list.Rows.Count - 1
+                        If frm_Data.o_node_list(4, i).Value = ROUTINE_SESSION Then
                             ' Column layout shared with save_routine_xml: 0 session, 1 and 2
                             ' copied from node list columns 0 and 1, 3 to 11 fields, 12 and 13
                             ' empty, 14 root folder, 15 process.
-                            Dim new_row() As String = {ROUTINE_SESSION, frm_main.o_node_list(0, i).Value, frm_main.o_node_list(1, i).Value, ROUTINE_SESSION_NAME, ROUTINE_TABLE_NODE, ROUTINE_COMPONENT_EXE_NAME, ROUTINE_COMPONENT_PARAMETERS, ROUTINE_ADDIN_COMPONENT_EXE_NAME, ROUTINE_ADDIN_COMPONENT_PARAMETERS, ROUTINE_FSO_COMPONENT_EXE_NAME, ROUTINE_FSO_COMPONENT_PARAMETERS, ROUTINE_SHEDULE, "", "", ROUTINE_SESSION_ROOT_FOLDER_NAME, ROUTINE_PROCESS}
-                            frm_main.o_routine_data.Rows.Add(new_row)
+                            Dim new_row() As String = {ROUTINE_SESSION, frm_Data.o_node_list(0, i).Value, frm_Data.o_node_list(1, i).Value, ROUTINE_SESSION_NAME, ROUTINE_TABLE_NODE, ROUTINE_COMPONENT_EXE_NAME, ROUTINE_COMPONENT_PARAMETERS, ROUTINE_ADDIN_COMPONENT_EXE_NAME, ROUTINE_ADDIN_COMPONENT_PARAMETERS, ROUTINE_FSO_COMPONENT_EXE_NAME, ROUTINE_FSO_COMPONENT_PARAMETERS, ROUTINE_SHEDULE, "", "", ROUTINE_SESSION_ROOT_FOLDER_NAME, ROUTINE_PROCESS}
+                            frm_Data.o_routine_data.Rows.Add(new_row)
                             Exit For
                         End If
                     Next
@@ -113,31 +113,31 @@ Public Class soltazo_routine
         writer.WriteStartDocument()
 
         writer.WriteStartElement("ROUTINETRANSFER")
-        For i = 0 To frm_main.o_routine_data.Rows.Count - 1
+        For i = 0 To frm_Data.o_routine_data.Rows.Count - 1
             ' An error on one row is caught and the loop goes on to the next row.
             Try
                 ' Rows whose first column is empty, such as a blank row, are not written.
-                If frm_main.o_routine_data(0, i).Value <> "" Then
+                If frm_Data.o_routine_data(0, i).Value <> "" Then
                     writer.WriteStartElement(_ROUTINE_XML_SESSION_NODE)
 
                     ' Columns 1, 2, 12 and 13 are not saved. On load, 1 and 2 are filled again
                     ' from the node list.
-                    writer.WriteElementString("ROUTINE_SESSION", frm_main.o_routine_data(0, i).Value)
-                    writer.WriteElementString("ROUTINE_SESSION_NAME", frm_main.o_routine_data(3, i).Value)
-                    writer.WriteElementString("ROUTINE_TABLE_NODE", frm_main.o_routine_data(4, i).Value)
-                    writer.WriteElementString("ROUTINE_COMPONENT_EXE_NAME", frm_main.o_routine_data(5, i).Value)
-                    writer.WriteElementString("ROUTINE_COMPONENT_PARAMETERS", frm_main.o_routine_data(6, i).Value)
-                    writer.WriteElementString("ROUTINE_ADDIN_COMPONENT_EXE_NAME", frm_main.o_routine_data(7, i).Value)
-                    writer.WriteElementString("ROUTINE_ADDIN_COMPONENT_PARAMETERS", frm_main.o_routine_data(8, i).Value)
-                    writer.WriteElementString("ROUTINE_FSO_COMPONENT_EXE_NAME", frm_main.o_routine_data(9, i).Value)
-                    writer.WriteElementString("ROUTINE_FSO_COMPONENT_PARAMETERS", frm_main.o_routine_data(10, i).Value)
-                    writer.WriteElementString("ROUTINE_SHEDULE", frm_main.o_routine_data(11, i).Value)
+                    writer.WriteElementString("ROUTINE_SESSION", frm_Data.o_routine_data(0, i).Value)
+                    writer.WriteElementString("ROUTINE_SESSION_NAME", frm_Data.o_routine_data(3, i).Value)
+                    writer.WriteElementString("ROUTINE_TABLE_NODE", frm_Data.o_routine_data(4, i).Value)
+                    writer.WriteElementString("ROUTINE_COMPONENT_EXE_NAME", frm_Data.o_routine_data(5, i).Value)
+                    writer.WriteElementString("ROUTINE_COMPONENT_PARAMETERS", frm_Data.o_routine_data(6, i).Value)
+                    writer.WriteElementString("ROUTINE_ADDIN_COMPONENT_EXE_NAME", frm_Data.o_routine_data(7, i).Value)
+                    writer.WriteElementString("ROUTINE_ADDIN_COMPONENT_PARAMETERS", frm_Data.o_routine_data(8, i).Value)
+                    writer.WriteElementString("ROUTINE_FSO_COMPONENT_EXE_NAME", frm_Data.o_routine_data(9, i).Value)
+                    writer.WriteElementString("ROUTINE_FSO_COMPONENT_PARAMETERS", frm_Data.o_routine_data(10, i).Value)
+                    writer.WriteElementString("ROUTINE_SHEDULE", frm_Data.o_routine_data(11, i).Value)
                     ' Always written empty. read_routine_xml does not read these two elements
                     ' back.
                     writer.WriteElementString("ROUTINE_SHEDULE_TIME", "")
                     writer.WriteElementString("ROUTINE_SCHEDULE_WEEKDAY_LIST", "")
-                    writer.WriteElementString("ROUTINE_SESSION_ROOT_FOLDER_NAME", frm_main.o_routine_data(14, i).Value)
-                    writer.WriteElementString("ROUTINE_PROCESS", frm_main.o_routine_data(15, i).Value)
+                    writer.WriteElementString("ROUTINE_SESSION_ROOT_FOLDER_NAME", frm_Data.o_routine_data(14, i).Value)
+                    writer.WriteElementString("ROUTINE_PROCESS", frm_Data.o_routine_data(15, i).Value)
 
                     writer.WriteEndElement()
 

@@ -122,10 +122,10 @@ Public Class soltazo_trycatch
 
                                 subject = "Application error"
                                 ' Identities go to the log only in encrypted form.
-                                Call log("", "try_catch_error: sending as " + RijndaelSimple.Encrypt(MIDAVEL_ACCOUNT_ID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                Call log("", "try_catch_error: sending as " + RijndaelSimple.Encrypt(MIDAVEL_USERID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                Call log("", "try_catch_error: sending as " + RijndaelSimple.Encrypt(MSGWHEEL_ACCOUNT_ID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                Call log("", "try_catch_error: sending as " + RijndaelSimple.Encrypt(MSGWHEEL_USERID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
                                 Call log("", "try_catch_error: sending as " + RijndaelSimple.Encrypt(reply_to, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                XferQueue.SubmitXfer(MIDAVEL_ACCOUNT_ID, MIDAVEL_USERID, MIDAVEL_PASSWORD, "general", message, subject, uploaded_files, result)
+                                XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, "general", message, subject, uploaded_files, result)
 
                                 If LOG_LEVEL.ToUpper = "DEBUG" Then Call log("", "try_catch_error: after send")
 
@@ -136,10 +136,10 @@ Public Class soltazo_trycatch
                             Else
                                 ' Reached once error_count is 3 or more inside the window. This
                                 ' notice goes to reply_to rather than "general".
-                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MIDAVEL_ACCOUNT_ID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MIDAVEL_USERID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MSGWHEEL_ACCOUNT_ID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MSGWHEEL_USERID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
                                 Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(reply_to, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                XferQueue.SubmitXfer(MIDAVEL_ACCOUNT_ID, MIDAVEL_USERID, MIDAVEL_PASSWORD, reply_to, "The application has reported several errors within a short time. The details have been written to the log file.", "Repeated application errors", uploaded_files, result)
+                                XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, reply_to, "The application has reported several errors within a short time. The details have been written to the log file.", "Repeated application errors", uploaded_files, result)
                                 If result = -1 Then set_config6()
                             End If
                         End If
