@@ -38,10 +38,10 @@ Partial Public Class frm_main
 
                 ' The first row whose column 0 matches controller_id supplies the address from
                 ' column 2.
-                For f As Integer = 0 To frm_main.o_controller_list.Rows.Count - 1
+                For f As Integer = 0 To frm_Data.o_controller_list.Rows.Count - 1
                     Application.DoEvents()
-                    If frm_main.o_controller_list.Item(0, f).Value = controller_id Then
-                        ip_address = frm_main.o_controller_list.Item(2, f).Value
+                    If frm_Data.o_controller_list.Item(0, f).Value = controller_id Then
+                        ip_address = frm_Data.o_controller_list.Item(2, f).Value
                         Exit For
                     End If
                 Next

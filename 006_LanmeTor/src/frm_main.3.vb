@@ -52,7 +52,7 @@ Partial Public Class frm_main
         ' is logged.
         Try
             node_value = ""
-            For _i As Integer = 0 To frm_main.o_controller_list.Rows.Count - 1
+            For _i As Integer = 0 To frm_Data.o_controller_list.Rows.Count - 1
 
                 ' DoEvents keeps the form responsive during the long polling loop. Queued event
                 ' handlers run at this point, so grid contents can change between steps.
@@ -61,32 +61,32 @@ Partial Public Class frm_main
                 node_value = "1"
                 ' Column 1 is the controller state, and only rows reading ACTIVE, in any case, are
                 ' polled.
-                If frm_main.o_controller_list.Item(1, _i).Value <> "" Then
+                If frm_Data.o_controller_list.Item(1, _i).Value <> "" Then
                     node_value = "2"
 
-                    If frm_main.o_controller_list.Item(1, _i).Value.ToString.ToUpper = "ACTIVE" Then
+                    If frm_Data.o_controller_list.Item(1, _i).Value.ToString.ToUpper = "ACTIVE" Then
 
                         node_value = "3"
                         Dim _last_reboot As Long
 
                         ' Column 2 supplies the controller id and column 6 the location. Both go
                         ' into every request string built below.
-                        _controller_id = frm_main.o_controller_list.Item(2, _i).Value
-                        _location = frm_main.o_controller_list.Item(6, _i).Value
+                        _controller_id = frm_Data.o_controller_list.Item(2, _i).Value
+                        _location = frm_Data.o_controller_list.Item(6, _i).Value
                         'first loop through nodes relative to a controller here
-                        For _m = 0 To frm_main.o_node_list.Rows.Count - 1
+                        For _m = 0 To frm_Data.o_node_list.Rows.Count - 1
                             Application.DoEvents()
                             ' Column 51 must read TREND, column 0 must hold a node id, column 27
                             ' must read YES, and column 50 must not read TREND before the node is
                             ' polled.
-                            If frm_main.o_node_list.Item(51, _m).Value = "TREND" Then
+                            If frm_Data.o_node_list.Item(51, _m).Value = "TREND" Then
 
-                                If frm_main.o_node_list.Item(0, _m).Value <> "" Then
-                                    If frm_main.o_node_list.Item(51, _m).Value = "TREND" Then
+                                If frm_Data.o_node_list.Item(0, _m).Value <> "" Then
+                                    If frm_Data.o_node_list.Item(51, _m).Value = "TREND" Then
 
                                         node_value = "5"
-                                        If frm_main.o_node_list.Item(27, _m).Value.ToString.ToUpper = "YES" Then
-                                            If frm_main.o_node_list.Item(50, _m).Value.ToString.ToUpper <> "TREND" Then
+                                        If frm_Data.o_node_list.Item(27, _m).Value.ToString.ToUpper = "YES" Then
+                                            If frm_Data.o_node_list.Item(50, _m).Value.ToString.ToUpper <> "TREND" Then
 
                                                 node_value = "6"
 
@@ -95,21 +95,21 @@ Partial Public Class frm_main
 
                                                 Application.DoEvents()
                                                 Dim i_ As Integer = 0
-                                                Dim _node1 As String = frm_main.o_node_list.Item(4, _m).Value
-                                                Dim _node_name1 As String = frm_main.o_node_list.Item(27, _m).Value
-                                                Dim _type1 As String = frm_main.o_node_list.Item(13, _m).Value
-                                                Dim _node_id1 As String = frm_main.o_node_list.Item(0, _m).Value
-                                                Dim _translator1 As String = frm_main.o_node_list.Item(12, _m).Value
+                                                Dim _node1 As String = frm_Data.o_node_list.Item(4, _m).Value
+                                                Dim _node_name1 As String = frm_Data.o_node_list.Item(27, _m).Value
+                                                Dim _type1 As String = frm_Data.o_node_list.Item(13, _m).Value
+                                                Dim _node_id1 As String = frm_Data.o_node_list.Item(0, _m).Value
+                                                Dim _translator1 As String = frm_Data.o_node_list.Item(12, _m).Value
                                                 ' Column 4 holds "~"-separated fields: the
                                                 ' controller key, the translator, the address and
                                                 ' the command. Fewer than four fields makes an index
                                                 ' throw, which ends the pass through the outer
                                                 ' Catch.
-                                                data1 = (frm_main.o_node_list.Item(4, _m).Value).ToString.Split(New Char() {"~"c})
-                                                Dim existing_data_1 As String = frm_main.o_node_list.Item(39, _m).Value
+                                                data1 = (frm_Data.o_node_list.Item(4, _m).Value).ToString.Split(New Char() {"~"c})
+                                                Dim existing_data_1 As String = frm_Data.o_node_list.Item(39, _m).Value
                                                 translator_value = data1(0)
-                                                _data = (frm_main.o_node_list.Item(47, _m).Value)
-                                                _operand = (frm_main.o_node_list.Item(48, _m).Value)
+                                                _data = (frm_Data.o_node_list.Item(47, _m).Value)
+                                                _operand = (frm_Data.o_node_list.Item(48, _m).Value)
                                                 If existing_data_1 <> "" Then
                                                     If _type1 = "BI Input" Then
                                                         If existing_data_1 = "OFF" Then
@@ -128,7 +128,7 @@ Partial Public Class frm_main
                                                     Dim _address1_ As String = data1(2)
                                                     _command = data1(3)
                                                     _data = existing_data_1
-                                                    _node1 = frm_main.o_node_list.Item(4, _m).Value
+                                                    _node1 = frm_Data.o_node_list.Item(4, _m).Value
                                                     node_value = "7.6"
                                                 Else
                                                     _data = ""
@@ -145,12 +145,12 @@ Partial Public Class frm_main
                                                     ' case and surrounding spaces, and again below
                                                     ' exactly. A key that differs only in case or
                                                     ' spacing passes this test but is then skipped.
-                                                    If frm_main.o_controller_list.Item(0, _i).Value.ToString.ToLower.Trim = translator_value.ToLower.Trim Then
+                                                    If frm_Data.o_controller_list.Item(0, _i).Value.ToString.ToLower.Trim = translator_value.ToLower.Trim Then
 
                                                         node_value = "8"
-                                                        translator_data = (frm_main.o_node_list.Item(4, _m).Value).ToString.Split(New Char() {"~"c})
+                                                        translator_data = (frm_Data.o_node_list.Item(4, _m).Value).ToString.Split(New Char() {"~"c})
                                                         node_value = "9"
-                                                        If translator_data(0) = frm_main.o_controller_list.Item(0, _i).Value Then
+                                                        If translator_data(0) = frm_Data.o_controller_list.Item(0, _i).Value Then
 
                                                             node_value = "10"
                                                             _action = ""
@@ -159,7 +159,7 @@ Partial Public Class frm_main
                                                             _controller_temperature = ""
                                                             _controller_temperature_unit = ""
                                                             _command = translator_data(3)
-                                                            get_operand_and_commands(frm_main.o_node_list.Item(47, _m).Value, frm_main.o_node_list.Item(48, _m).Value, frm_main.o_node_list.Item(3, _m).Value, _node_name, _content, _controller_temperature, _previous_value)
+                                                            get_operand_and_commands(frm_Data.o_node_list.Item(47, _m).Value, frm_Data.o_node_list.Item(48, _m).Value, frm_Data.o_node_list.Item(3, _m).Value, _node_name, _content, _controller_temperature, _previous_value)
                                                             ' Commands not listed here poll nothing and leave
                                                             ' columns 7, 8 and 15 as they were.
                                                             Select Case _command.ToUpper
@@ -186,12 +186,12 @@ Partial Public Class frm_main
                                                                     ' response. Column 7 holds the code and column 8 the
                                                                     ' label shown to the user.
                                                                     If _status = "ERROR" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
 
                                                                     ElseIf _operand = "ERROR-NO RESPONSE" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
                                                                     Else
                                                                         Try
 
@@ -216,18 +216,18 @@ Partial Public Class frm_main
                                                                             ' If writing the result fails, for example when
                                                                             ' ToUpper is called on an unset reading, the node is
                                                                             ' marked ERROR.
-                                                                            frm_main.o_node_list.Item(7, _m).Value = _action.ToUpper
-                                                                            frm_main.o_node_list.Item(8, _m).Value = _action_verbose
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = _action.ToUpper
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = _action_verbose
 
                                                                         Catch ex As Exception
-                                                                            frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                            frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
                                                                         End Try
                                                                     End If
                                                                     ' The timestamp is written on every outcome, errors
                                                                     ' included, so column 15 records the last poll
                                                                     ' attempt, not the last good reading.
-                                                                    frm_main.o_node_list.Item(15, _m).Value = Now
+                                                                    frm_Data.o_node_list.Item(15, _m).Value = Now
 
                                                                 Case "BCV PSW"
 
@@ -238,26 +238,26 @@ Partial Public Class frm_main
                                                                     _status = get_trend_data(_type1, _location, "SET~A" & _controller_id & "~N" & _location & "~BCV", _translator1, _command, _action, _operand)
 
                                                                     If _status = "ERROR" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
 
                                                                     ElseIf _operand = "ERROR-NO RESPONSE" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
                                                                     Else
                                                                         Try
-                                                                            frm_main.o_node_list.Item(7, _m).Value = _action.ToUpper
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = _action.ToUpper
                                                                             ' Column 7 gets the raw reading in upper case, and
                                                                             ' column 8 gets the same reading followed by the
                                                                             ' unit.
-                                                                            frm_main.o_node_list.Item(8, _m).Value = _action & _controller_temperature_unit
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = _action & _controller_temperature_unit
 
                                                                         Catch ex As Exception
-                                                                            frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                            frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
                                                                         End Try
                                                                     End If
-                                                                    frm_main.o_node_list.Item(15, _m).Value = Now
+                                                                    frm_Data.o_node_list.Item(15, _m).Value = Now
 
                                                                 Case "BCV HS"
 
@@ -293,23 +293,23 @@ Partial Public Class frm_main
                                                                     End Try
 
                                                                     If _status = "ERROR" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
 
                                                                     ElseIf _operand = "ERROR-NO RESPONSE" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
                                                                     Else
                                                                         Try
-                                                                            frm_main.o_node_list.Item(7, _m).Value = _action.ToUpper
-                                                                            frm_main.o_node_list.Item(8, _m).Value = _action_verbose
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = _action.ToUpper
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = _action_verbose
 
                                                                         Catch ex As Exception
-                                                                            frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                            frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
                                                                         End Try
                                                                     End If
-                                                                    frm_main.o_node_list.Item(15, _m).Value = Now
+                                                                    frm_Data.o_node_list.Item(15, _m).Value = Now
 
                                                                 Case "BCV RH"
 
@@ -321,25 +321,25 @@ Partial Public Class frm_main
                                                                     _status = get_trend_data(_type1, _location, "SET~A" & _controller_id & "~N" & _location & "~BCV", _translator1, _command, _action, _operand)
 
                                                                     If _status = "ERROR" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
 
                                                                     ElseIf _operand = "ERROR-NO RESPONSE" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
                                                                     Else
                                                                         Try
-                                                                            frm_main.o_node_list.Item(7, _m).Value = _action.ToUpper
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = _action.ToUpper
                                                                             ' Column 8 keeps the raw reading with its original
                                                                             ' case, and only column 7 is upper-cased.
-                                                                            frm_main.o_node_list.Item(8, _m).Value = _action
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = _action
 
                                                                         Catch ex As Exception
-                                                                            frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                            frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
                                                                         End Try
                                                                     End If
-                                                                    frm_main.o_node_list.Item(15, _m).Value = Now
+                                                                    frm_Data.o_node_list.Item(15, _m).Value = Now
 
                                                                 Case "BCV TEMP"
 
@@ -351,8 +351,8 @@ Partial Public Class frm_main
                                                                     _status = get_trend_data(_type1, _location, "SET~A" & _controller_id & "~N" & _location & "~BCV", _translator1, _command, _action, _operand)
 
                                                                     If _status = "ERROR" Then
-                                                                        frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                        frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                        frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
                                                                     Else
                                                                         Try
                                                                             ' The reading is divided by 100 and passed through
@@ -371,24 +371,24 @@ Partial Public Class frm_main
                                                                         ' reading that cannot be converted shows ERROR
                                                                         ' whatever _operand holds.
                                                                         If _action = "ERROR" Then
-                                                                            frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                            frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
 
                                                                         ElseIf _operand = "ERROR-NO RESPONSE" Then
-                                                                            frm_main.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
-                                                                            frm_main.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
+                                                                            frm_Data.o_node_list.Item(7, _m).Value = "ERROR-NO RESPONSE"
+                                                                            frm_Data.o_node_list.Item(8, _m).Value = "ERROR-NO RESPONSE"
                                                                         Else
                                                                             Try
-                                                                                frm_main.o_node_list.Item(7, _m).Value = _action.ToUpper
-                                                                                frm_main.o_node_list.Item(8, _m).Value = _action & _controller_temperature_unit
+                                                                                frm_Data.o_node_list.Item(7, _m).Value = _action.ToUpper
+                                                                                frm_Data.o_node_list.Item(8, _m).Value = _action & _controller_temperature_unit
 
                                                                             Catch ex As Exception
-                                                                                frm_main.o_node_list.Item(7, _m).Value = "ERROR"
-                                                                                frm_main.o_node_list.Item(8, _m).Value = "ERROR"
+                                                                                frm_Data.o_node_list.Item(7, _m).Value = "ERROR"
+                                                                                frm_Data.o_node_list.Item(8, _m).Value = "ERROR"
                                                                             End Try
                                                                         End If
                                                                     End If
-                                                                    frm_main.o_node_list.Item(15, _m).Value = Now
+                                                                    frm_Data.o_node_list.Item(15, _m).Value = Now
 
                                                             End Select
 
@@ -398,16 +398,16 @@ Partial Public Class frm_main
                                                             ' otherwise, so later passes compare against this
                                                             ' baseline, not against the previous poll.
                                                             If o_first_scan.Checked = True Then
-                                                                frm_main.o_node_list.Item(16, _m).Value = frm_main.o_node_list.Item(7, _m).Value
+                                                                frm_Data.o_node_list.Item(16, _m).Value = frm_Data.o_node_list.Item(7, _m).Value
                                                             End If
                                                             Try
                                                                 ' This check also runs when the command matched no
                                                                 ' case and columns 7 and 8 were left untouched. The
                                                                 ' CHANGED and ADDED marks are set here but never
                                                                 ' cleared.
-                                                                If frm_main.o_node_list.Item(7, _m).Value <> frm_main.o_node_list.Item(16, _m).Value Then
-                                                                    frm_main.o_node_list.Item(36, _m).Value = "CHANGED"
-                                                                    frm_main.o_node_list.Item(38, _m).Value = "ADDED"
+                                                                If frm_Data.o_node_list.Item(7, _m).Value <> frm_Data.o_node_list.Item(16, _m).Value Then
+                                                                    frm_Data.o_node_list.Item(36, _m).Value = "CHANGED"
+                                                                    frm_Data.o_node_list.Item(38, _m).Value = "ADDED"
                                                                 End If
                                                             Catch ex As Exception
 
@@ -418,8 +418,8 @@ Partial Public Class frm_main
                                             End If
                                         End If
                                     Else
-                                        frm_main.o_node_list.Item(7, _m).Value = "UNKNOWN"
-                                        frm_main.o_node_list.Item(8, _m).Value = "UNKNOWN"
+                                        frm_Data.o_node_list.Item(7, _m).Value = "UNKNOWN"
+                                        frm_Data.o_node_list.Item(8, _m).Value = "UNKNOWN"
                                     End If
                                 End If
                             End If

@@ -139,7 +139,7 @@ Partial Public Class frm_main
                                                                     If Dir(UPDATE_PATH & "nodes.txt") <> "" Then
 
                                                                         ' Outside a debugger, the scan goes on only while
-                                                                        ' get_service_status reports "Running" for the
+                                                                        ' get_service_status reports STATE_RUNNING for the
                                                                         ' watchdog service. Any other answer runs End, which
                                                                         ' stops the whole process at once: the rest of the
                                                                         ' pass is not done, and nodes not yet reached keep
@@ -157,7 +157,7 @@ Partial Public Class frm_main
                                                                             ' LOG_LEVEL like the other log lines.
                                                                             If o_setup_log_level.Text.ToUpper = "DEBUG" Then log(SCAN_GROUP, "Watchdog service is " & controller_direct_status)
 
-                                                                            If controller_direct_status <> "Running" Then
+                                                                            If controller_direct_status <> STATE_RUNNING Then
                                                                                 End
                                                                             End If
                                                                         End If

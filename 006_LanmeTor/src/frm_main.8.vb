@@ -32,19 +32,19 @@ Partial Public Class frm_main
         ' An error that escapes the inner handlers stops the remaining rows, but the end-of-task
         ' log below still runs.
         Try
-            For i As Integer = 0 To frm_main.o_node_list.Rows.Count - 1
+            For i As Integer = 0 To frm_Data.o_node_list.Rows.Count - 1
                 ' Keeps the form responsive during the WMI calls and the nested row loops.
                 System.Windows.Forms.Application.DoEvents()
 
-                If frm_main.o_node_list.Item(0, i).Value <> "" Then
+                If frm_Data.o_node_list.Item(0, i).Value <> "" Then
 
-                    If frm_main.o_node_list.Item(51, i).Value = STRING_TRUE Then
+                    If frm_Data.o_node_list.Item(51, i).Value = STRING_TRUE Then
 
-                        If frm_main.o_node_list.Item(27, i).Value = STRING_TRUE Then
+                        If frm_Data.o_node_list.Item(27, i).Value = STRING_TRUE Then
 
                             ' Only column 50 is compared without regard to case. Columns 51 and 27
                             ' must equal STRING_TRUE exactly.
-                            If frm_main.o_node_list.Item(50, i).Value.ToString.ToUpper <> STRING_TRUE Then
+                            If frm_Data.o_node_list.Item(50, i).Value.ToString.ToUpper <> STRING_TRUE Then
 
                                 ' The query text does not depend on row i, so every qualifying row
                                 ' repeats the same query.
@@ -118,60 +118,60 @@ Partial Public Class frm_main
 
                                             ' Walks every row, checking only columns 0 and 27, not
                                             ' just row i.
-                                            For j As Integer = 0 To frm_main.o_node_list.Rows.Count - 1
+                                            For j As Integer = 0 To frm_Data.o_node_list.Rows.Count - 1
                                                 System.Windows.Forms.Application.DoEvents()
 
-                                                If frm_main.o_node_list.Item(0, j).Value <> "" Then
+                                                If frm_Data.o_node_list.Item(0, j).Value <> "" Then
 
-                                                    If frm_main.o_node_list.Item(27, j).Value = STRING_TRUE Then
+                                                    If frm_Data.o_node_list.Item(27, j).Value = STRING_TRUE Then
                                                         System.Windows.Forms.Application.DoEvents()
 
                                                         ' Field 2 must equal the WMI adapter Name, and field
                                                         ' 3 selects which metric is written.
-                                                        data = frm_main.o_node_list.Item(4, j).Value.Split(",")
+                                                        data = frm_Data.o_node_list.Item(4, j).Value.Split(",")
                                                         Try
                                                             If data(2) = .Name Then
 
                                                                 If data(3) = MSG_BYTES_IN Then
                                                                     ' Columns 7 and 8 get the same text, except for
                                                                     ' MSG_PACKETS_OUT, where column 7 is upper-cased.
-                                                                    frm_main.o_node_list.Item(7, j).Value = s_bytes_in
-                                                                    frm_main.o_node_list.Item(8, j).Value = s_bytes_in
-                                                                    frm_main.o_node_list.Item(15, j).Value = Now()
+                                                                    frm_Data.o_node_list.Item(7, j).Value = s_bytes_in
+                                                                    frm_Data.o_node_list.Item(8, j).Value = s_bytes_in
+                                                                    frm_Data.o_node_list.Item(15, j).Value = Now()
                                                                 End If
 
                                                                 If data(3) = MSG_BYTES_OUT Then
-                                                                    frm_main.o_node_list.Item(7, j).Value = s_bytes_out
-                                                                    frm_main.o_node_list.Item(8, j).Value = s_bytes_out
-                                                                    frm_main.o_node_list.Item(15, j).Value = Now()
+                                                                    frm_Data.o_node_list.Item(7, j).Value = s_bytes_out
+                                                                    frm_Data.o_node_list.Item(8, j).Value = s_bytes_out
+                                                                    frm_Data.o_node_list.Item(15, j).Value = Now()
                                                                 End If
 
                                                                 If data(3) = MSG_PACKETS_IN Then
-                                                                    frm_main.o_node_list.Item(7, j).Value = s_packets_in
-                                                                    frm_main.o_node_list.Item(8, j).Value = s_packets_in
-                                                                    frm_main.o_node_list.Item(15, j).Value = Now()
+                                                                    frm_Data.o_node_list.Item(7, j).Value = s_packets_in
+                                                                    frm_Data.o_node_list.Item(8, j).Value = s_packets_in
+                                                                    frm_Data.o_node_list.Item(15, j).Value = Now()
                                                                 End If
 
                                                                 If data(3) = MSG_PACKETS_OUT Then
-                                                                    frm_main.o_node_list.Item(7, j).Value = s_real_mac_address.ToUpper
-                                                                    frm_main.o_node_list.Item(8, j).Value = s_real_mac_address
-                                                                    frm_main.o_node_list.Item(15, j).Value = Now()
+                                                                    frm_Data.o_node_list.Item(7, j).Value = s_real_mac_address.ToUpper
+                                                                    frm_Data.o_node_list.Item(8, j).Value = s_real_mac_address
+                                                                    frm_Data.o_node_list.Item(15, j).Value = Now()
                                                                 End If
 
                                                                 ' On the first scan the baseline in column 16 copies
                                                                 ' column 7, so the check below finds no change on
                                                                 ' that pass.
                                                                 If o_first_scan.Checked = True Then
-                                                                    frm_main.o_node_list.Item(16, j).Value = frm_main.o_node_list.Item(7, j).Value
+                                                                    frm_Data.o_node_list.Item(16, j).Value = frm_Data.o_node_list.Item(7, j).Value
                                                                 End If
 
                                                                 Try
                                                                     ' Any later difference from the baseline sets the
                                                                     ' delta message and the flag, and nothing here
                                                                     ' clears them.
-                                                                    If frm_main.o_node_list.Item(7, j).Value <> frm_main.o_node_list.Item(16, j).Value Then
-                                                                        frm_main.o_node_list.Item(36, j).Value = MSG_USAGE_DELTA
-                                                                        frm_main.o_node_list.Item(38, j).Value = STRING_TRUE
+                                                                    If frm_Data.o_node_list.Item(7, j).Value <> frm_Data.o_node_list.Item(16, j).Value Then
+                                                                        frm_Data.o_node_list.Item(36, j).Value = MSG_USAGE_DELTA
+                                                                        frm_Data.o_node_list.Item(38, j).Value = STRING_TRUE
                                                                     End If
                                                                 Catch ex As Exception
 

@@ -138,20 +138,20 @@ Partial Public Class frm_main
         Try
             initialize_grid()
 
-            For bng_a As Integer = 0 To My.Forms.grid_nva.o_node_list.Rows.Count - 1
-                If My.Forms.grid_nva.o_node_list.Item(51, bng_a).Value = dg_col.true_value Then
+            For bng_a As Integer = 0 To frm_Data.o_node_list.Rows.Count - 1
+                If frm_Data.o_node_list.Item(51, bng_a).Value = dg_col.true_value Then
                     Application.DoEvents()
-                    temp_grid_cur_status = My.Forms.grid_nva.o_node_list.Item(7, bng_a).Value
-                    Dim node_refid As Object = My.Forms.grid_nva.o_node_list.Item(4, bng_a).Value
+                    temp_grid_cur_status = frm_Data.o_node_list.Item(7, bng_a).Value
+                    Dim node_refid As Object = frm_Data.o_node_list.Item(4, bng_a).Value
                     Dim node_status As Object = temp_grid_cur_status
                     get_status_name_from_refid(node_refid, node_status)
                     temp_grid_cur_status = node_status
                     Try
-                        If My.Forms.grid_nva.o_node_list.Item(7, bng_a).Value.ToString.ToUpper <> temp_grid_cur_status.ToUpper Then
+                        If frm_Data.o_node_list.Item(7, bng_a).Value.ToString.ToUpper <> temp_grid_cur_status.ToUpper Then
                             temp_server_action = ""
                             temp_server_action_operand = ""
                             temp_server_action_command = ""
-                            soltazo_general1.get_operand_and_commands(My.Forms.grid_nva.o_node_list.Item(47, bng_a).Value, My.Forms.grid_nva.o_node_list.Item(48, bng_a).Value, My.Forms.grid_nva.o_node_list.Item(3, bng_a).Value, temp_server_action, temp_server_action_operand, temp_server_action_command, extra_result)
+                            soltazo_general1.get_operand_and_commands(frm_Data.o_node_list.Item(47, bng_a).Value, frm_Data.o_node_list.Item(48, bng_a).Value, frm_Data.o_node_list.Item(3, bng_a).Value, temp_server_action, temp_server_action_operand, temp_server_action_command, extra_result)
 
                             splitted_action_commands = temp_server_action_command.Split("~")
 
@@ -168,18 +168,18 @@ Partial Public Class frm_main
 
                             If name_of_status <> "" Then
 
-                                If My.Forms.grid_nva.o_node_list.Item(7, bng_a).Value.ToString.ToUpper <> temp_grid_cur_status.ToUpper Then
+                                If frm_Data.o_node_list.Item(7, bng_a).Value.ToString.ToUpper <> temp_grid_cur_status.ToUpper Then
                                     If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
-                                        soltazo_logger.log(SCAN_GROUP, "process_pending_action() => SERVER_ACTION - " & temp_grid_cur_status & " - refid " & My.Forms.grid_nva.o_node_list.Item(12, bng_a).Value)
+                                        soltazo_logger.log(SCAN_GROUP, "process_pending_action() => SERVER_ACTION - " & temp_grid_cur_status & " - refid " & frm_Data.o_node_list.Item(12, bng_a).Value)
                                     End If
-                                    If Dir(UPDATE_PATH & "ack_" & My.Forms.grid_nva.o_node_list.Item(12, bng_a).Value & ".xml", vbNormal) <> "" Then
-                                        My.Forms.grid_nva.o_node_list.Item(7, bng_a).Value = dg_col.s_completed
-                                        My.Forms.grid_nva.o_node_list.Item(8, bng_a).Value = dg_col.s_completed
+                                    If Dir(UPDATE_PATH & "ack_" & frm_Data.o_node_list.Item(12, bng_a).Value & ".xml", vbNormal) <> "" Then
+                                        frm_Data.o_node_list.Item(7, bng_a).Value = dg_col.s_completed
+                                        frm_Data.o_node_list.Item(8, bng_a).Value = dg_col.s_completed
                                     End If
-                                    My.Forms.grid_nva.o_node_list.Item(7, bng_a).Value = temp_grid_cur_status.ToUpper
-                                    My.Forms.grid_nva.o_node_list.Item(8, bng_a).Value = name_of_status
-                                    My.Forms.grid_nva.o_node_list.Item(15, bng_a).Value = Now
-                                    generic.save_scanned_data_xml(My.Forms.grid_nva.o_node_list.Item(4, bng_a).Value)
+                                    frm_Data.o_node_list.Item(7, bng_a).Value = temp_grid_cur_status.ToUpper
+                                    frm_Data.o_node_list.Item(8, bng_a).Value = name_of_status
+                                    frm_Data.o_node_list.Item(15, bng_a).Value = Now
+                                    generic.save_scanned_data_xml(frm_Data.o_node_list.Item(4, bng_a).Value)
                                 End If
                             End If
                         End If

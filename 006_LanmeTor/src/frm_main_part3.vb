@@ -160,7 +160,7 @@ Repeat_normal_Scan_:
             If IsProcessRunning(processName) Then
                 ' Date parts are not zero-padded, so month 1 day 12 and month 11 day 2 both give
                 ' "112".
-                common_file.save_generic_file(seconds, Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & "_" & SCAN_GROUP & ".log", soltazo_public_variables.UPDATE_PATH)
+                common_file.save_generic_file(seconds, Now.Year & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second & "_" & SCAN_GROUP & ".log", soltazo_public_variables.UPDATE_PATH, "write")
             End If
 
         End If
