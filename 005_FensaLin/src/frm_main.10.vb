@@ -273,7 +273,7 @@ Partial Public Class frm_main
                                 system_status_changed()
                             End If
 
-                            If result.ToUpper.IndexOf(UPDATE_FILE_ALERTS_ONLY) = -1 Then
+                            If result.ToUpper.IndexOf(UPDATE_FILE_CAMERAS_ONLY) = -1 Then
                                 save_update_file(result, UPDATE_FILE_CAMERAS_ONLY)
                             End If
 

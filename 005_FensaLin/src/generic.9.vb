@@ -17,10 +17,13 @@ Partial Public Class generic
         End Try
     End Function
 
-    ''' <summary>Writes an update (token) file UPDATE_PATH &amp; name holding content.</summary>
+    ''' <summary>
+    ''' Writes the update (token) file UPDATE_PATH &amp; name: content, "~" and the token itself, so
+    ''' a pass that reads the file back sees the token and does not write it again.
+    ''' </summary>
     Public Shared Sub save_update_file(ByVal content As Object, ByVal name As String)
         Try
-            File.WriteAllText(soltazo_public_variables.UPDATE_PATH & name, "" & content)
+            File.WriteAllText(soltazo_public_variables.UPDATE_PATH & name, content & "~" & name)
         Catch ex As Exception
             soltazo_logger.log("", "save_update_file failed: " & name)
         End Try
