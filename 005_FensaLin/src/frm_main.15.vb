@@ -178,7 +178,7 @@ Partial Public Class frm_main
                                 Select Case o_event_list.Item(7, processing_record).Value.ToString.ToUpper
                                     Case "NONE"
                                         event_due = 0
-                                    Case "Daily"
+                                    Case "DAILY"
                                         temp_commandline_array = temp_commandline_array(0).Split(New Char() {":"c})
                                         temp_commandline_array = temp_commandline_array(1).Split(New Char() {" "c})
                                         next_run_time = FormatDateTime(o_event_list.Item(8, processing_record).Value.Replace(",", " "), DateFormat.GeneralDate)
@@ -190,7 +190,7 @@ Partial Public Class frm_main
                                                 End If
                                             End If
                                         End If
-                                    Case "Minute"
+                                    Case "MINUTE"
                                         ' Column 8 gives minutes, e.g. "15" gives 900 seconds and
                                         ' "0.5" gives 30. The event is due when more seconds than
                                         ' that have passed since the last run.
@@ -198,7 +198,7 @@ Partial Public Class frm_main
                                         If CInt(DateDiff(DateInterval.Second, event_datetime, Now())) > temp_scheduled_time Then
                                             event_due = -1
                                         End If
-                                    Case "Hour"
+                                    Case "HOUR"
                                         ' Column 8 gives the minute past the hour. With "15" and a
                                         ' last run at 14:05, this builds 14:15 and then adds one
                                         ' hour to give 15:15.

@@ -430,10 +430,14 @@ Partial Public Class frm_main
         Next
     End Sub
 
-    ''' <summary>Runs the event rules (ProcessEventRows) on every event row.</summary>
+    ''' <summary>
+    ''' Runs the event rules on every event row: first its schedule (ProcessScheduledEvents sets
+    ''' STOPPED/IDLE by the time window and weekdays), then the alert rules (ProcessEventRows).
+    ''' </summary>
     Public Sub update_alerts()
         For r As Integer = 0 To frm_Data.o_event_list.Rows.Count - 1
             If "" & frm_Data.o_event_list(0, r).Value = "" Then Continue For
+            ProcessScheduledEvents(frm_Data.o_event_list(0, r).Value)
             Dim new_event As Integer = 0
             Dim processed As Integer = 0
             ProcessEventRows(r, new_event, processed)
