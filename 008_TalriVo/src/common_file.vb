@@ -64,7 +64,7 @@ Public Class common_file
     ''' <summary>
     ''' "append" adds to the end of an existing file. "write" and any other cmd replace the file.
     ''' </summary>
-    Public Shared Sub save_generic_file(ByVal value As String, ByVal file_name As String, ByVal fle_pth As String, ByVal cmd As String)
+    Public Shared Sub save_generic_file(ByVal value As String, ByVal file_name As String, ByVal fle_pth As String, Optional ByVal cmd As String = "")
         Dim objStreamWriter As StreamWriter
         Dim var_path As String = soltazo_public_variables.UPDATE_PATH
         Try
