@@ -1,7 +1,6 @@
 Imports System.ComponentModel
 Imports EASendMail
 Imports System.Web.HttpUtility
-Imports System.Math
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
 Imports System.IO
