@@ -68,14 +68,14 @@ Public Class GeneralTests
         Try
             Assert.Equal("200", soltazo_general1.get_http_status("http://127.0.0.1:" & port & "/status" & vbLf))
             Assert.Equal("0", soltazo_general1.get_http_status("http://127.0.0.1:" & port & "/missing"))
-            Environment.SetEnvironmentVariable("CLOUD_STATUS_URL", "http://127.0.0.1:" & port & "/status")
+            Environment.SetEnvironmentVariable("CLOUD_STATUS_HOST", "127.0.0.1:" & port)
             soltazo_general1.check_cloud_status()
             Assert.Equal(0, soltazo_public_variables.CLOUD_STATUS)
-            Environment.SetEnvironmentVariable("CLOUD_STATUS_URL", "http://127.0.0.1:" & port & "/down")
+            Environment.SetEnvironmentVariable("CLOUD_STATUS_HOST", "127.0.0.1:" & free_port())
             soltazo_general1.check_cloud_status()
             Assert.Equal(-1, soltazo_public_variables.CLOUD_STATUS)
         Finally
-            Environment.SetEnvironmentVariable("CLOUD_STATUS_URL", Nothing)
+            Environment.SetEnvironmentVariable("CLOUD_STATUS_HOST", Nothing)
             listener.Stop()
         End Try
     End Sub
