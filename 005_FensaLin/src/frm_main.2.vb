@@ -162,14 +162,14 @@ Partial Public Class frm_main
                                     Call log_sync_event(result, NodeGrid.o_controller_list.Item(2, i).Value)
                                 End If
                             Case "FALSE"
-                                POST = System.Net.WebRequest.Create("http://localhost/soltazo_private_variables.json")
+                                POST = System.Net.WebRequest.Create("http://" & If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost") & "/soltazo_private_variables.json")
                                 POST.Method = "GET"
                                 POST.Headers("requester_id") = "SOLTAZO Monitor v" & NodeGrid.o_controller_list.Item(6, i).Value
                                 POST.Timeout = 2000
                                 POSTresponse = POST.GetResponse()
                                 result = New System.IO.StreamReader(POSTresponse.GetResponseStream()).ReadToEnd()
                                 Dim js As New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim output() As Object = js.Deserialize(result, GetType(Object))
+                                Dim output() As Object = js.DeserializeObject(result)
                                 ' The reply must be a JSON array of objects. Any key named
                                 ' RUNNING, in any case, marks the controller running, whatever its
                                 ' value.

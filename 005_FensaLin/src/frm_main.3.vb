@@ -32,7 +32,7 @@ Partial Public Class frm_main
         If LOG_LEVEL.ToUpper = "DEBUG" Then
             log("", "SENDIT-START")
         End If
-        Dim device_url As String
+        Dim device_url As String = controller_ip
         ' Keeps value as it was on entry. get_reference receives it alongside value, which may
         ' have been set to "error".
         current_value = value
@@ -61,9 +61,9 @@ Partial Public Class frm_main
                 Select Case controller_type
                     Case "Sub"
                         compare_value = GetHueSensorState(controller_name, access_token, "http://" & controller_ip & ":8081/macros/sub/" & access_token & "", device_id, command_class, address_name, address_name_2)
-                        ' The retry path runs only when address_name_2 equals "ERROR" after the
-                        ' sensor call.
-                        If address_name_2 = "ERROR" Then
+                        ' The retry path runs when the sensor call returns "ERROR" (the hub's
+                        ' sub answers no readable sensor state).
+                        If compare_value = "ERROR" Then
                             Select Case command_class.ToString.ToUpper
                                 Case "HISTORYGRAPHDATA"
                                     Do While compare_value <> value

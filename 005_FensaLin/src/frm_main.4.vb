@@ -38,7 +38,7 @@ Partial Public Class frm_main
         Dim serialised = New System.Web.Script.Serialization.JavaScriptSerializer()
         ' The reply must be a JSON array at the top level, or the cast to Object() fails. Each
         ' element is then read as a name/value object.
-        Dim data As Object() = serialised.Deserialize(CStr(_json_data), GetType(Object))
+        Dim data As Object() = serialised.DeserializeObject(CStr(_json_data))
         Dim result_key As String
         For i As Integer = 0 To data.Length - 1
             Dim item As Dictionary(Of String, Object) = data(i)

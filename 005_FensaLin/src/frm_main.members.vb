@@ -43,12 +43,12 @@ Partial Public Class frm_main
     End Function
 
     ''' <summary>
-    ''' Writes a device's reading back into its o_node_list row (reference in column 4): the
-    ''' value the device reports (current_value, else the value sent) into column 7 and the time
-    ''' into column 15.
+    ''' Writes a command's outcome back into its device's o_node_list row (reference in column 4):
+    ''' value as the send left it (the value reached, or "error"/"ERR" when the retries ran out;
+    ''' else current_value, the value asked for) into column 7 and the time into column 15.
     ''' </summary>
     Public Sub get_reference(ByVal reference_id As Object, ByVal value As Object, ByVal current_value As Object)
-        Dim reading As String = If("" & current_value <> "", "" & current_value, "" & value)
+        Dim reading As String = If("" & value <> "", "" & value, "" & current_value)
         For r As Integer = 0 To frm_Data.o_node_list.Rows.Count - 1
             If "" & frm_Data.o_node_list(4, r).Value = "" & reference_id AndAlso "" & reference_id <> "" Then
                 frm_Data.o_node_list(7, r).Value = reading

@@ -14,7 +14,9 @@ Public Class soltazo_philips
     ''' </summary>
     Public Shared Function get_access_token() ' phillips hue function
         Dim device_name As String() = New String(99) {}
-        Dim httpreq As HttpWebRequest = WebRequest.Create("http://localhost:80/api/")
+        ' The local endpoint is the setting LOCAL_HTTP_HOST (host[:port]), by default this machine's port 80.
+        Dim local_host As String = If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost:80")
+        Dim httpreq As HttpWebRequest = WebRequest.Create("http://" & local_host & "/api/")
         httpreq.Method = "GET"
         httpreq.Timeout = 2000
         Dim httpres As HttpWebResponse
@@ -22,7 +24,7 @@ Public Class soltazo_philips
         Dim reader As StreamReader = New StreamReader(httpres.GetResponseStream)
         Dim line As String = reader.ReadToEnd()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer
-        Dim jsonObj As Object() = serializer.Deserialize(line, GetType(Object))
+        Dim jsonObj As Object() = serializer.DeserializeObject(line)
         Dim ILine As Dictionary(Of String, Object)
         Dim ILItem As KeyValuePair(Of String, Object)
 
@@ -42,7 +44,7 @@ Public Class soltazo_philips
         Next
 
         Dim RequestData As HttpWebRequest
-        RequestData = HttpWebRequest.Create("http://localhost:80/api/" & username & "/devices")
+        RequestData = HttpWebRequest.Create("http://" & local_host & "/api/" & username & "/devices")
 
         RequestData.Timeout = 2000
         RequestData.Method = "PUT"
@@ -95,7 +97,7 @@ Public Class soltazo_philips
             Dim SOLTAZO_ADMIN_DBO As New SqlConnection(common_database.SOLTAZO_ADMIN_CONNECTIONSTRING)
             SOLTAZO_ADMIN_DBO.Open()
 
-            Dim httpreq As HttpWebRequest = WebRequest.Create("http://localhost:80/api/")
+            Dim httpreq As HttpWebRequest = WebRequest.Create("http://" & If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost:80") & "/api/")
             httpreq.Method = "GET"
 
             httpreq.Headers("Authorization") = "Bearer " & access_token
@@ -114,7 +116,7 @@ Public Class soltazo_philips
 
 
             Dim serializer As JavaScriptSerializer = New JavaScriptSerializer
-            Dim jsonObj As Object() = serializer.Deserialize(line, GetType(Object))
+            Dim jsonObj As Object() = serializer.DeserializeObject(line)
             Dim ILine As Dictionary(Of String, Object)
             Dim ILItem As KeyValuePair(Of String, Object)
 
@@ -625,7 +627,7 @@ Public Class soltazo_philips
 
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer
         Dim value As String
-        Dim jsonObj As Object() = serializer.Deserialize(response, GetType(Object))
+        Dim jsonObj As Object() = serializer.DeserializeObject(response)
 
         Dim ILine As Dictionary(Of String, Object)
         Dim ILItem As KeyValuePair(Of String, Object)
@@ -633,9 +635,9 @@ Public Class soltazo_philips
         For Each ILine In jsonObj
             For Each ILItem In ILine
                 ' The members are read by late binding, so this depends on Option Strict being
-                ' off.
+                ' off. Each entry is a name/value pair: the name is the state path, the value its result.
                 For Each instance_data As Object In ILine(ILItem.Key)
-                    Dim response_type As String = instance_data.response_type
+                    Dim response_type As String = instance_data.key
                     value = instance_data.value
 
                 Next
