@@ -59,10 +59,10 @@ Public Class soltazo_user_config
                 Try
                     Dim doc As New System.Xml.XmlDocument
                     doc.Load(pth & "\" & cnfg_fn)
-                    ' save_configuration_xml nests one soltazo_user_config element inside another, and
-                    ' this list holds both in document order. Each node adds its own grid row, and
-                    ' the parsed variables are not reset between nodes.
-                    quantity = doc.GetElementsByTagName("soltazo_user_config")
+                    ' save_configuration_xml nests one soltazo_user_config element inside another;
+                    ' only the innermost one holds the settings, so only it fills row 0. Each node
+                    ' adds its own grid row, and the parsed variables are not reset between nodes.
+                    quantity = doc.SelectNodes("//soltazo_user_config[not(soltazo_user_config)]")
                     Dim node As XmlNode
                     For Each node In quantity
                         If node.NodeType <> XmlNodeType.XmlDeclaration Then

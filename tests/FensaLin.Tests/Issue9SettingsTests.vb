@@ -1,0 +1,113 @@
+Imports System.IO
+Imports System.Xml
+Imports FensaLin
+Imports Messaging.Forms2.AlertGridHolder
+
+' Issue 9: the settings and inventory files under APPLICATION_XML_FILE_PATH and their grids. Each
+' test writes its files in its own folder; tags that come from hidden strings are placeholders.
+Public Class Issue9SettingsTests
+    Implements IDisposable
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "fensalin_i9_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        soltazo_public_variables.APPLICATION_XML_FILE_PATH = folder
+        soltazo_public_variables.UPDATE_PATH = folder
+        soltazo_public_variables.LOG_FILE_PATH = folder
+        soltazo_public_variables.LOG_LEVEL = ""
+        For Each grid As DataGridView In {NodeGrid.o_user_config, NodeGrid.o_node_list, NodeGrid.o_controller_list, NodeGrid.o_event_list, NodeGrid.o_device_specification, FensaLin.My.MyProject.Forms.frm_Data.o_category_list, FensaLin.My.MyProject.Forms.frm_Data.o_routine_data}
+            grid.Rows.Clear()
+        Next
+        FensaLin.My.MyProject.Forms.frm_main.o_first_scan.Checked = False
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(folder, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Shared Function enc(ByVal s As String) As String
+        Return RijndaelSimple.Encrypt(s, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize)
+    End Function
+
+    Private Shared Function dec(ByVal s As String) As String
+        Return RijndaelSimple.Decrypt(s, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize)
+    End Function
+
+    Private Shared Function cells(ByVal grid As DataGridView, ByVal row As Integer, ByVal ParamArray cols() As Integer) As String()
+        Dim r(cols.Length - 1) As String
+        For i As Integer = 0 To cols.Length - 1
+            r(i) = Convert.ToString(grid(cols(i), row).Value)
+        Next
+        Return r
+    End Function
+
+    Private Shared Function rows(ByVal grid As DataGridView) As Integer
+        Return grid.Rows.Count - If(grid.AllowUserToAddRows, 1, 0)
+    End Function
+
+    ' Job 1: the settings row saved to user_config.settings (secrets encrypted) reads back into row
+    ' 0; empty fields get their defaults.
+    <Fact>
+    Public Sub UserConfigSavesAndReadsBackRowZero()
+        Dim values(42) As Object
+        For c As Integer = 0 To 42
+            values(c) = "v" & c
+        Next
+        values(3) = "INFO"
+        values(18) = ""
+        NodeGrid.o_user_config.Rows.Add(values)
+        soltazo_user_config.save_configuration_xml(folder)
+
+        Dim text As String = File.ReadAllText(folder & "user_config.settings")
+        Assert.DoesNotContain("<appWebPassphrase>v2<", text)
+        Assert.Contains("<appWebDefaultURL>v5<", text)
+        Assert.False(File.Exists(folder & "tmp.settings"))
+
+        soltazo_user_config.read_configuration_xml(folder)
+        Dim same() As Integer = {0, 1, 2, 3, 4, 5, 6, 7, 8, 11, 14, 15, 16, 17, 19, 20, 21, 22, 23, 27, 28, 29, 30, 31, 32, 33, 34, 35, 36, 37, 38, 39, 40, 41, 42}
+        Assert.Equal(same.Select(Function(c) "" & values(c)).ToArray(), cells(NodeGrid.o_user_config, 0, same))
+        Assert.Equal("fusion", NodeGrid.o_user_config(18, 0).Value)
+        Assert.Equal("v40", soltazo_public_variables.MSGWHEEL_USERID)
+        Assert.Equal("INFO", soltazo_public_variables.LOG_LEVEL)
+    End Sub
+
+    Private Sub save_settings(ByVal values() As Object)
+        NodeGrid.o_user_config.Rows.Clear()
+        NodeGrid.o_user_config.Rows.Add(values)
+        soltazo_user_config.save_configuration_xml(folder)
+        NodeGrid.o_user_config.Rows.Clear()
+    End Sub
+
+    ' Job 1: set_configuration_variables fills the setup controls and globals from the file;
+    ' set_config6 counts today's sends and starts again at 1 on a later day.
+    <Fact>
+    Public Sub SetupControlsFilledAndDailyCounterBumped()
+        Dim values(42) As Object
+        For c As Integer = 0 To 42
+            values(c) = ""
+        Next
+        values(1) = "ACC9"
+        values(6) = Now & "~2"
+        values(4) = "admin@mail.example"
+        values(42) = "Eastern"
+        save_settings(values)
+        Dim form As frm_main = FensaLin.My.MyProject.Forms.frm_main
+        generic.set_configuration_variables()
+        Assert.Equal({"ACC9", "ACC9", "Eastern", "admin@mail.example", common_constants.FALSE_CONST},
+                     {soltazo_public_variables.ACCOUNT_ID, form.o_diy_account_id.Text, soltazo_public_variables.TIME_ZONE_NAME, form.o_setup_admin_email_address.Text, form.o_setup_heartbeat_alerts.Text})
+        Assert.Equal(20, form.o_setup_scan_delay.Items.Count)
+
+        soltazo_user_config.set_config6()
+        soltazo_user_config.read_configuration_xml(folder)
+        Assert.EndsWith("~3", CStr(NodeGrid.o_user_config(6, 0).Value))
+
+        values(6) = Now.AddDays(-1) & "~7"
+        save_settings(values)
+        soltazo_user_config.set_config6()
+        soltazo_user_config.read_configuration_xml(folder)
+        Assert.EndsWith("~1", CStr(NodeGrid.o_user_config(6, 0).Value))
+    End Sub
+End Class
