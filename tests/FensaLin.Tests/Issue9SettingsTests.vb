@@ -110,4 +110,56 @@ Public Class Issue9SettingsTests
         soltazo_user_config.read_configuration_xml(folder)
         Assert.EndsWith("~1", CStr(NodeGrid.o_user_config(6, 0).Value))
     End Sub
+
+    Private Shared Function article(ByVal ref As String, ByVal uuid As String, ByVal ip As String, ByVal ui_name As String, ByVal bridge As String, ByVal brand As String) As String
+        Return "<article><controller_reference>" & ref & "</controller_reference><controller_uuid>" & uuid & "</controller_uuid><controller_tcp_ip_address>" & ip &
+            "</controller_tcp_ip_address><controller_ui_name>" & enc(ui_name) & "</controller_ui_name><controller_brand>" & enc(bridge) & "</controller_brand><controller_bridge_name>" & brand &
+            "</controller_bridge_name><controller_last_firmware_update_body>" & enc("fw") & "</controller_last_firmware_update_body></article>"
+    End Function
+
+    ' Job 2: controllers.xml fills o_controller_list; the Hue bridge's new address from the local
+    ' bridge list is saved back and reads back the same; Temp_controllers.xml replaces the table once.
+    <Fact>
+    Public Sub ControllersLoadAndHueAddressSavedBack()
+        Dim listener As New System.Net.HttpListener
+        Dim free As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, System.Net.IPEndPoint).Port
+        free.Stop()
+        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Start()
+        Dim server As New Threading.Thread(Sub()
+                                                Try
+                                                    While True
+                                                        Dim ctx = listener.GetContext()
+                                                        Dim body = Text.Encoding.ASCII.GetBytes(If(ctx.Request.Url.AbsolutePath = "/api/nupnp", "[{""id"":""001788fffe0a"",""internalipaddress"":""127.0.0.1""}]", "[]"))
+                                                        ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                                        ctx.Response.Close()
+                                                    End While
+                                                Catch ex As Exception
+                                                End Try
+                                            End Sub)
+        server.IsBackground = True
+        server.Start()
+        Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", "127.0.0.1:" & port)
+        Try
+            File.WriteAllText(folder & "controllers.xml", "<controllers>" & article("HUE1", "001788FFFE0A", "127.0.0.9", "Hall bridge", "DEVICE_HUE", "Philips") & article("ZW1", "u2", "127.0.0.8", "Z-Wave", "DEVICE_ZWAVE", "Maker") & "</controllers>")
+            generic.read_controller_xml()
+            Assert.Equal(2, rows(NodeGrid.o_controller_list))
+            Assert.Equal({"HUE1", "001788FFFE0A", "127.0.0.1", "Hall bridge", "DEVICE_HUE", "Philips", "fw"}, cells(NodeGrid.o_controller_list, 0, 0, 1, 2, 3, 4, 5, 6))
+            Assert.Equal("127.0.0.8", frm_main.ZWAVE_CONTROLLER_STATUS(1, 0))
+            NodeGrid.o_controller_list.Rows.Clear()
+            generic.read_controller_xml()
+            Assert.Equal({"HUE1", "127.0.0.1", "ZW1", "127.0.0.8", "DEVICE_ZWAVE"}, {cells(NodeGrid.o_controller_list, 0, 0, 2), cells(NodeGrid.o_controller_list, 1, 0, 2, 4)}.SelectMany(Function(a) a).ToArray())
+        Finally
+            listener.Close()
+            Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", Nothing)
+        End Try
+
+        File.WriteAllText(folder & "Temp_controllers.xml", "<controllers>" & article("NEW1", "u3", "127.0.0.7", "Cellar", "DEVICE_ZWAVE", "Maker") & "</controllers>")
+        generic.read_controller_update_xml()
+        Assert.Equal(1, rows(NodeGrid.o_controller_list))
+        Assert.Equal({"NEW1", "127.0.0.7", "Cellar", "08/01/2015 01:01 AM"}, cells(NodeGrid.o_controller_list, 0, 0, 2, 3, 7))
+        Assert.False(File.Exists(folder & "Temp_controllers.xml"))
+    End Sub
 End Class
