@@ -266,12 +266,11 @@ Partial Public Class generic
                                 ' The swap needs both flags: no row or loop error on this attempt,
                                 ' and at least one Device element written. If every row was
                                 ' removed or had a blank IP, the old file stays and the temp file
-                                ' is deleted further down. The original file must already exist:
-                                ' Kill raises an error when it is missing, which sends control to
-                                ' the retry handler below.
+                                ' is deleted further down. A missing original (the first save) is
+                                ' not deleted, so the new file still takes its name.
                                 If lb_xml_write_error = 0 And ln_save_device_error_code = -1 Then
                                     'Delete the original SOLTAZO_Device_List.xml
-                                    Kill(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & ln_file_name)
+                                    If Dir(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & ln_file_name) <> "" Then Kill(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & ln_file_name)
                                     'Rename this new XML from SOLTAZO_Device_List.xml~ to SOLTAZO_Device_List.xml
                                     'Continue to loop until SOLTAZO_Device_List.xml is created.
                                     Do

@@ -162,4 +162,36 @@ Public Class Issue9SettingsTests
         Assert.Equal({"NEW1", "127.0.0.7", "Cellar", "08/01/2015 01:01 AM"}, cells(NodeGrid.o_controller_list, 0, 0, 2, 3, 7))
         Assert.False(File.Exists(folder & "Temp_controllers.xml"))
     End Sub
+
+    ' One devices.xml CONFIG element: tags are the StringTable placeholders "s" & n.
+    Private Shared Function config(ByVal name As String, ByVal ref As String, ByVal value As String, ByVal feature As String) As String
+        Return "<CONFIG><s134830>" & enc(name) & "</s134830><s20567>" & enc(ref) & "</s20567><s30919>" & value & "</s30919><s135358>" & enc(feature) & "</s135358><s99089>cam</s99089></CONFIG>"
+    End Function
+
+    ' Job 3: devices.xml fills o_node_list and LAST_EMAIL_ALERT; update_OT_code.generic rewrites
+    ' the matching row and saves SOLTAZO_Device_List.xml (its first save too), which holds the rows.
+    <Fact>
+    Public Sub DevicesLoadUpdateAndSave()
+        Environment.SetEnvironmentVariable("SQL_DATABASE_FILE", folder & "soltazo.db")
+        File.WriteAllText(folder & "devices.xml", "<devices>" & config("Front door", "REF1", "ON", "F1") & config("No key", " ", "OFF", "F2") & config("Porch", "REF2", "OFF", "F3") & "</devices>")
+        generic.read_device_xml()
+        Assert.Equal(2, rows(NodeGrid.o_node_list))
+        Assert.Equal({"Front door", "REF1", "ON", "cam", "ON", "F1", "alerts@mail.example"}, cells(NodeGrid.o_node_list, 0, 0, 4, 7, 15, 16, 49, 52))
+        Assert.Equal({"REF1", "REF2"}, {frm_main.LAST_EMAIL_ALERT(0, 0), frm_main.LAST_EMAIL_ALERT(1, 0)})
+
+        File.WriteAllText(folder & "update_OT_code.generic", "<update><data_element><DATA_TYPE>Back door</DATA_TYPE><ENCRYPTED_ELEMENT_VALUE>" & enc("REF2") &
+                          "</ENCRYPTED_ELEMENT_VALUE><FEATURE_VALUE>F3</FEATURE_VALUE><LONG_DESCRIPTION>Garden</LONG_DESCRIPTION></data_element></update>")
+        generic.read_device_update_xml()
+        Environment.SetEnvironmentVariable("SQL_DATABASE_FILE", Nothing)
+        Assert.Equal({"Back door", "Garden"}, cells(NodeGrid.o_node_list, 1, 0, 23))
+        Assert.False(File.Exists(folder & "update_OT_code.generic"))
+
+        Dim doc As New XmlDocument
+        doc.Load(folder & "SOLTAZO_Device_List.xml")
+        Dim devices As XmlNodeList = doc.GetElementsByTagName("Device")
+        Assert.Equal(2, devices.Count)
+        Assert.Equal({"Front door", "REF1", "ON", "F1"}, {dec(devices(0)("IP_Address").InnerText), dec(devices(0)("OS_Type").InnerText), devices(0)("Hostname").InnerText, dec(devices(0)("LastBootUpTime").InnerText)})
+        Assert.Equal({"Back door", "Garden"}, {dec(devices(1)("IP_Address").InnerText), dec(devices(1)("Service_Contract").InnerText)})
+        Assert.False(File.Exists(folder & "SOLTAZO_Device_List.xml~"))
+    End Sub
 End Class
