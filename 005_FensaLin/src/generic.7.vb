@@ -77,7 +77,7 @@ Partial Public Class generic
         End If
 
         Dim xmlfile As String
-        xmlfile = soltazo_public_variables.APPLICATION_XML_FILE_PATH & "category.xml"
+        xmlfile = soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\category.xml"
 
         ' Up to five attempts, 500ms apart. After the fifth failure the method ends with only the
         ' log lines to show it.

@@ -194,4 +194,44 @@ Public Class Issue9SettingsTests
         Assert.Equal({"Back door", "Garden"}, {dec(devices(1)("IP_Address").InnerText), dec(devices(1)("Service_Contract").InnerText)})
         Assert.False(File.Exists(folder & "SOLTAZO_Device_List.xml~"))
     End Sub
+
+    ' Job 4: device_specification.xml fills o_device_specification (secrets decrypted); the save
+    ' writes each row under the hidden names' placeholders, secrets encrypted.
+    <Fact>
+    Public Sub DeviceSpecificationReadAndSave()
+        File.WriteAllText(folder & "device_specification.xml", "<specs><o_device_specification><o_strId>7</o_strId><uuid>U-1</uuid><key>" & enc("k1") & "</key><host_name>" & enc("host1") &
+                          "</host_name><client_sourced_uuid>c1</client_sourced_uuid><loc_gps_lat>" & enc("45.5") & "</loc_gps_lat><last_reboot>r1</last_reboot><modified_uuid>m1</modified_uuid></o_device_specification></specs>")
+        generic.read_device_specification_xml()
+        Dim spec As DataGridView = NodeGrid.o_device_specification
+        Assert.Equal(1, rows(spec))
+        Assert.Equal({"7", "U-1", "k1", "host1", "c1", "45.5", "r1", "", "m1"}, cells(spec, 0, 0, 1, 4, 6, 14, 23, 29, 34, 35))
+
+        frm_main.save_device_specification_xml()
+        Dim doc As New XmlDocument
+        doc.Load(folder & language.language_constant_58 & language.language_constant_300)
+        Dim record As XmlNode = doc.DocumentElement(language.language_constant_112)
+        Assert.Equal(language.language_constant_182, doc.DocumentElement.Name)
+        Assert.Equal({"7", "k1", "host1", "c1", "m1"}, {record(language.language_constant_67).InnerText, dec(record(language.language_constant_98).InnerText), dec(record(language.language_constant_100).InnerText),
+                                                         record(language.language_constant_108).InnerText, record(language.language_constant_189).InnerText})
+    End Sub
+
+    ' Job 5: category.xml goes through update_category_list into o_category_list and is saved back;
+    ' the folder is given without a closing separator, as the program's start folder is.
+    <Fact>
+    Public Sub CategoriesReadSaveAndReadBack()
+        Dim categories As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_category_list
+        soltazo_public_variables.APPLICATION_XML_FILE_PATH = folder.TrimEnd(Path.DirectorySeparatorChar)
+        File.WriteAllText(folder & "category.xml", "<category_data><category_entry><category_name>LIGHTS</category_name><subcategory_name>DIMMER</subcategory_name><category_display>Dimmers</category_display></category_entry>" &
+                          "<category_entry><category_name>LIGHTS</category_name><subcategory_name>DIMMER</subcategory_name><category_display>Dim lights</category_display></category_entry>" &
+                          "<category_entry><category_name>DOORS</category_name><category_display>Doors</category_display></category_entry></category_data>")
+        generic.read_category_xml()
+        Assert.Equal(2, rows(categories))
+        Assert.Equal({"LIGHTS", "DIMMER", "Dim lights", "DOORS", "", "Doors"}, cells(categories, 0, 0, 1, 2).Concat(cells(categories, 1, 0, 1, 2)).ToArray())
+
+        categories(2, 1).Value = "Entry doors"
+        generic.save_category_xml()
+        categories.Rows.Clear()
+        generic.read_category_xml()
+        Assert.Equal({"LIGHTS", "DIMMER", "Dim lights", "DOORS", "", "Entry doors"}, cells(categories, 0, 0, 1, 2).Concat(cells(categories, 1, 0, 1, 2)).ToArray())
+    End Sub
 End Class
