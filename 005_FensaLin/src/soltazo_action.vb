@@ -624,9 +624,10 @@ Public Class soltazo_action
 
 
                 'Add the version to the file tag
-                .WriteStartAttribute("1b21ec327e5fc1fa1")
+                .WriteStartAttribute("_1b21ec327e5fc1fa1")
                 ' The version is written as an attribute of the root element. read_action_xml does
-                ' not read it.
+                ' not read it. An XML name cannot begin with a digit (the file would not load), so
+                ' the attribute's name starts with "_".
                 .WriteString(XML_VERSION)
                 .WriteEndAttribute()
 

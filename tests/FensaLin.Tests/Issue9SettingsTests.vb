@@ -234,4 +234,50 @@ Public Class Issue9SettingsTests
         generic.read_category_xml()
         Assert.Equal({"LIGHTS", "DIMMER", "Dim lights", "DOORS", "", "Entry doors"}, cells(categories, 0, 0, 1, 2).Concat(cells(categories, 1, 0, 1, 2)).ToArray())
     End Sub
+
+    Private Shared Function grid_text(ByVal grid As DataGridView) As String()
+        Dim all As New List(Of String)
+        For r As Integer = 0 To rows(grid) - 1
+            all.Add(String.Join("|", cells(grid, r, Enumerable.Range(0, grid.Columns.Count).ToArray())))
+        Next
+        Return all.ToArray()
+    End Function
+
+    ' Job 6: action.xml (events, actions, schedules) flattens into o_event_list; a schedule linked to
+    ' a device that is gone is dropped, an action's is marked; the save reads back the same rows.
+    ' remove_invalid_actions drops the event's invalid action and saves.
+    <Fact>
+    Public Sub ActionsReadSaveReadBackAndInvalidRemoved()
+        For Each ref As String In {"DEV1", "DEV2"}
+            Dim r As Integer = NodeGrid.o_node_list.Rows.Add()
+            NodeGrid.o_node_list(0, r).Value = "Device " & ref
+            NodeGrid.o_node_list(4, r).Value = ref
+        Next
+        File.WriteAllText(folder & "action.xml", "<c13a46ac1d2b8c5>" &
+            "<event><Temp_ID>" & enc("E1") & "</Temp_ID><field1>" & enc("Morning") & "</field1><field2>" & enc("x") & "</field2><started>S</started><Triggered>0</Triggered><package>" & enc("GRP") & "</package><remote_pc>pc1</remote_pc>" &
+            "<action><Temp_ID>" & enc("A1") & "</Temp_ID><action_id>" & enc("DEV1") & "</action_id><next_action_id>A2</next_action_id><timer_id>5</timer_id></action>" &
+            "<date_time_trigger><Temp_ID>" & enc("T1") & "</Temp_ID><date_time_trigger_id>" & enc("DEV2") & "</date_time_trigger_id><time_start>" & enc("07:00") & "</time_start><run_once></run_once><repeatN /><repeatTimes /><specific_days_of_week>1,2</specific_days_of_week></date_time_trigger></event>" &
+            "<event><Temp_ID>" & enc("E2") & "</Temp_ID><field1>" & enc("Night") & "</field1><field2>" & enc("y") & "</field2><started>S2</started><package>" & enc("GRP") & "</package>" &
+            "<action><Temp_ID>" & enc("A3") & "</Temp_ID><action_id>" & enc("GONE") & "</action_id></action>" &
+            "<date_time_trigger><Temp_ID>" & enc("T2") & "</Temp_ID><date_time_trigger_id>" & enc("GONE2") & "</date_time_trigger_id></date_time_trigger></event></c13a46ac1d2b8c5>")
+        soltazo_action.read_action_xml()
+        Dim events As DataGridView = NodeGrid.o_event_list
+        Dim loaded() As String = grid_text(events)
+        Assert.Equal(5, loaded.Length)
+        Assert.Equal({"E1", "Morning", "S", "GRP", "pc1"}, cells(events, 0, 0, 1, 4, 12, 14))
+        Assert.Equal({"E1", "A1", "DEV1", "A2", "5"}, cells(events, 1, 0, 15, 16, 17, 19))
+        Assert.Equal({"E1", "T1", "DEV2", "07:00", "1,2", "0"}, cells(events, 2, 0, 25, 26, 37, 42, 44))
+        Assert.Equal({"E2", "", "E2", "GONE", ""}, cells(events, 3, 0, 4).Concat(cells(events, 4, 0, 16, 4)).ToArray())
+
+        soltazo_action.save_action_xml()
+        Assert.False(File.Exists(folder & "action_temp.xml") OrElse File.Exists(folder & "action_save.xml"))
+        Assert.DoesNotContain(">DEV1<", File.ReadAllText(folder & "action.xml"))
+        soltazo_action.read_action_xml()
+        Assert.Equal(loaded, grid_text(events))
+
+        soltazo_action.remove_invalid_actions()
+        Assert.Equal(4, rows(events))
+        soltazo_action.read_action_xml()
+        Assert.Equal(loaded.Take(3).ToArray(), grid_text(events))
+    End Sub
 End Class
