@@ -206,10 +206,11 @@ Partial Public Class frm_main
 
         ' call to shut scanners down
         Dim myProcesses1 As Process() = Process.GetProcesses()
-        ' All DGH_SCANNER processes are killed before start_device_scanners is called, so no old
-        ' instance is still running when it starts.
+        ' All scanner processes (soltazo_device_status_monitor, the program start_device_scanners
+        ' launches) are killed before start_device_scanners is called, so no old instance is still
+        ' running when it starts.
         For Each each_proc1 As Process In myProcesses1
-            If each_proc1.ProcessName.ToUpper.IndexOf("DGH_SCANNER") > -1 Then
+            If each_proc1.ProcessName.ToUpper.IndexOf("SOLTAZO_DEVICE_STATUS_MONITOR") > -1 Then
                 each_proc1.Kill()
             End If
         Next

@@ -24,7 +24,7 @@ Partial Public Class frm_main
                 End Using
             End Using
         Catch ex As Exception
-            If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "get_url_content failed: " & CStr(url) & " " & ex.Message)
+            If ("" & LOG_LEVEL).ToUpper = "DEBUG" Then log("", "get_url_content failed: " & CStr(url) & " " & ex.Message)
             Return ""
         End Try
     End Function
@@ -390,10 +390,47 @@ Partial Public Class frm_main
         restart_CamMon()
     End Sub
 
-    ''' <summary>Starts the camera supervisor (camera_monitor.exe) that relaunches the cameras.</summary>
+    ''' <summary>
+    ''' Relaunches the monitor of each active camera (o_node_list column 27 "-1", column 13 IPCAM
+    ''' or IPPCAM) that has no ip_cctv process: its copy UPDATE_PATH\cameras\&lt;col12&gt;\ocv\ip_cctv.exe,
+    ''' which CleanUpCameraMonitors deletes, is taken again from the program's ip_cctv.exe and
+    ''' started with the command line &lt;encrypted update path&gt;~&lt;col12&gt; that
+    ''' CleanUpCameraMonitors reads back.
+    ''' </summary>
     Public Sub start_supervisor()
-        LaunchUpdater("MIN")
+        For row As Integer = 0 To frm_Data.o_node_list.Rows.Count - 1
+            Try
+                Dim camera_type As String = "" & frm_Data.o_node_list(13, row).Value
+                If "" & frm_Data.o_node_list(27, row).Value <> "-1" OrElse (camera_type <> "IPCAM" AndAlso camera_type <> "IPPCAM") Then Continue For
+                Dim camera As String = ("" & frm_Data.o_node_list(12, row).Value).Replace("""", "")
+                If camera = "" OrElse camera_monitor_running(camera) Then Continue For
+                Dim folder As String = UPDATE_PATH & "cameras\" & camera & "\ocv\"
+                Dim exe As String = folder & "ip_cctv.exe"
+                If Not File.Exists(exe) AndAlso File.Exists(APPLICATION_XML_FILE_PATH & "ip_cctv.exe") Then
+                    Directory.CreateDirectory(folder)
+                    File.Copy(APPLICATION_XML_FILE_PATH & "ip_cctv.exe", exe)
+                End If
+                If File.Exists(exe) Then Process.Start(New ProcessStartInfo(exe, ENCRYPTED_UPDATE_PATH & "~" & camera) With {.WindowStyle = ProcessWindowStyle.Minimized})
+            Catch ex As Exception
+                log("", "start_supervisor: camera " & row & " not started: " & ex.Message)
+            End Try
+        Next
     End Sub
+
+    ''' <summary>True when an ip_cctv process runs with a command line whose field after "~" is the camera.</summary>
+    Private Function camera_monitor_running(ByVal camera As String) As Boolean
+        For Each running As Process In Process.GetProcesses()
+            Try
+                If running.ProcessName.ToUpper.IndexOf("IP_CCTV") = -1 Then Continue For
+                For Each mo As System.Management.ManagementObject In New System.Management.ManagementObjectSearcher("SELECT * FROM Win32_Process WHERE ProcessID = " & running.Id).Get()
+                    Dim cl() As String = CStr(mo("CommandLine")).Split("~"c)
+                    If cl.Length > 1 AndAlso cl(1).Replace("""", "") = camera Then Return True
+                Next
+            Catch ex As Exception
+            End Try
+        Next
+        Return False
+    End Function
 
     ''' <summary>Camera audio/video scanning: the camera monitor runs while cameras are active.</summary>
     Public Sub start_audio_video()
@@ -432,7 +469,7 @@ Partial Public Class frm_main
     ''' <summary>Polls each bridge marked ON in o_controller_list for its status.</summary>
     Public Sub proc_bridges()
         For r As Integer = 0 To frm_Data.o_controller_list.Rows.Count - 1
-            If "" & frm_Data.o_controller_list(4, r).Value.ToString.ToUpper.Trim = "ON" Then check_bridge_status(frm_Data.o_controller_list(0, r).Value)
+            If ("" & frm_Data.o_controller_list(4, r).Value).ToUpper.Trim = "ON" Then check_bridge_status(frm_Data.o_controller_list(0, r).Value)
         Next
     End Sub
 
