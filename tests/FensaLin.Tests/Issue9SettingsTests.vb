@@ -280,4 +280,27 @@ Public Class Issue9SettingsTests
         soltazo_action.read_action_xml()
         Assert.Equal(loaded.Take(3).ToArray(), grid_text(events))
     End Sub
+
+    ' Job 7: the routine file fills o_routine_data for routines whose device exists (names from the
+    ' device row) and is saved back; the saved file reads back into the same rows.
+    <Fact>
+    Public Sub RoutinesReadSaveAndReadBack()
+        Dim routines As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_routine_data
+        Dim r As Integer = NodeGrid.o_node_list.Rows.Add()
+        NodeGrid.o_node_list(0, r).Value = "Backup PC"
+        NodeGrid.o_node_list(1, r).Value = "pc-01"
+        NodeGrid.o_node_list(4, r).Value = "DEV9"
+        File.WriteAllText(folder & soltazo_routine.ROUTINE_XML_FILE_NAME, "<ROUTINETRANSFER><ROUTINE><ROUTINE_SESSION>DEV9</ROUTINE_SESSION><ROUTINE_SESSION_NAME>Nightly</ROUTINE_SESSION_NAME>" &
+                          "<ROUTINE_COMPONENT_EXE_NAME>job.exe</ROUTINE_COMPONENT_EXE_NAME><ROUTINE_COMPONENT_PARAMETERS>-a</ROUTINE_COMPONENT_PARAMETERS><ROUTINE_SHEDULE>02:00</ROUTINE_SHEDULE>" &
+                          "<ROUTINE_SESSION_ROOT_FOLDER_NAME>C:\jobs</ROUTINE_SESSION_ROOT_FOLDER_NAME><ROUTINE_PROCESS>job</ROUTINE_PROCESS></ROUTINE>" &
+                          "<ROUTINE><ROUTINE_SESSION>GONE</ROUTINE_SESSION><ROUTINE_SESSION_NAME>Old</ROUTINE_SESSION_NAME></ROUTINE></ROUTINETRANSFER>")
+        soltazo_routine.read_routine_xml()
+        Dim loaded() As String = grid_text(routines)
+        Assert.Equal({"DEV9|Backup PC|pc-01|Nightly||job.exe|-a|||||02:00|||C:\jobs|job"}, loaded)
+
+        soltazo_routine.save_routine_xml()
+        soltazo_routine.read_routine_xml()
+        Assert.Equal(loaded, grid_text(routines))
+        Assert.DoesNotContain("GONE", File.ReadAllText(folder & soltazo_routine.ROUTINE_XML_FILE_NAME))
+    End Sub
 End Class
