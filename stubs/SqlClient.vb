@@ -1,13 +1,15 @@
 ' Stand-in for SQL Server's client (System.Data.SqlClient): SqlConnection, SqlCommand,
 ' SqlDataReader, SqlTransaction and the parameter list, with only the members the parts call.
-' Each call is handed on to SQLite through Mono's Mono.Data.Sqlite; the SQL text passes unchanged,
-' so SQL that SQLite does not accept fails as a server would refuse it.
+' Each call is handed on to SQLite through Mono's Mono.Data.Sqlite; the SQL text passes unchanged
+' (only SQL Server's "SELECT TOP (n)" becomes SQLite's LIMIT n), so SQL that SQLite does not
+' accept fails as a server would refuse it.
 ' The database file: "Data Source=<file>.db" in the connection string, else the environment setting
 ' SQL_DATABASE_FILE, else <temp>/soltazo_sql/soltazo.db. On each open the tables of the schema file
 ' sql_schema.sql (beside the program) are created where absent. No licence row is shipped or made.
 ' A part takes it with <Import Project="../../stubs/SqlClient.props" /> (this file, Mono.Data.Sqlite and the
 ' schema); its types take the place of System.Data's own there.
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Namespace Global.System.Data.SqlClient
@@ -71,6 +73,9 @@ Namespace Global.System.Data.SqlClient
         Public ReadOnly Parameters As SqlParameterCollection
 
         Public Sub New(ByVal commandText As String, ByVal connection As SqlConnection)
+            ' SQL Server's "SELECT TOP (n) ..." is SQLite's "SELECT ... LIMIT n".
+            Dim top As Match = Regex.Match(commandText, "^(\s*select\s+)top\s*\(\s*(\d+)\s*\)\s*", RegexOptions.IgnoreCase)
+            If top.Success Then commandText = top.Groups(1).Value & commandText.Substring(top.Length) & " limit " & top.Groups(2).Value
             inner = New SqliteCommand(commandText, connection.Inner)
             Parameters = New SqlParameterCollection(inner)
         End Sub

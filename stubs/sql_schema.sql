@@ -18,3 +18,11 @@ CREATE TABLE IF NOT EXISTS XFERS (
 CREATE TABLE IF NOT EXISTS AM_CONTROLLERS (
     DESCRIPTION TEXT, CONTROLLER_COUNT TEXT, NAME TEXT, OWNER_ACCT_ID TEXT, CONTROLLER_ID TEXT,
     USER_NAME TEXT, MFG_NAME TEXT, CONTROLLER_TYPE TEXT, CREATE_DATE TEXT);
+
+-- 006 frm_main_sub fun_correct_status: node value history, and the daily counter per node and day.
+CREATE TABLE IF NOT EXISTS ied_data (
+    account_id TEXT, plant_id TEXT, node_id TEXT, parent_node_id TEXT, time_stamp TEXT,
+    data_value TEXT, report TEXT, p_setting TEXT, historian TEXT, note TEXT, create_date TEXT,
+    id_key INTEGER PRIMARY KEY AUTOINCREMENT);
+CREATE TABLE IF NOT EXISTS ied_daily_counter (
+    account_id TEXT, plant_id TEXT, node_id TEXT, counter_date TEXT, counter_value REAL);

@@ -109,8 +109,8 @@ Partial Public Class frm_main
                     SQL = SQL & "where account_id=" & ACCOUNT_ID & " and "
                     SQL = SQL & "plant_id=" & o_node_list(11, node_index).Value & " and "
                     SQL = SQL & "node_id=" & o_node_list(5, node_index).Value & " and "
-                    SQL = SQL & "data_value=@data_value order by id_key desc"
                     SQL = SQL & "parent_node_id=" & o_node_list(1, node_index).Value & " and "
+                    SQL = SQL & "data_value=@data_value order by id_key desc"
 
                     If LOG_LEVEL.ToUpper = "DEBUG" Then
                         log(SCAN_GROUP, "about to read last non successful date related with data_value")

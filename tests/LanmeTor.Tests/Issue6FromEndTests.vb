@@ -1,0 +1,114 @@
+Imports System.IO
+Imports System.Net
+Imports System.Reflection
+Imports LanmeTor
+Imports Mono.Data.Sqlite
+
+' Issue 6, the scanner jobs taken from the last one back (13 down to 9).
+Public Class Issue6FromEndTests
+    Implements IDisposable
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "lanmetor_jobs_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly started As New List(Of Process)
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        Environment.SetEnvironmentVariable("SQL_DATABASE_FILE", Path.Combine(folder, "soltazo.db"))
+        soltazo_public_variables.UPDATE_PATH = folder & Path.DirectorySeparatorChar
+        soltazo_public_variables.APPLICATION_XML_FILE_PATH = folder
+        soltazo_public_variables.LOG_LEVEL = ""
+        data.o_node_list.Rows.Clear()
+        data.o_finger.Rows.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each p As Process In started
+            Try
+                p.Kill()
+            Catch ex As Exception
+            End Try
+        Next
+        data.o_finger.Rows.Clear()
+        Try
+            Directory.Delete(folder, True)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Shared ReadOnly Property data As frm_Data
+        Get
+            Return LanmeTor.My.MyProject.Forms.frm_Data
+        End Get
+    End Property
+
+    ' A node row of 63 cells: column 0 the name, the given (column, value) pairs set, the others "".
+    Private Shared Function node(ByVal name As String, ParamArray cells() As Object) As Object()
+        Dim row(62) As Object
+        For c As Integer = 0 To 62
+            row(c) = ""
+        Next
+        row(0) = name
+        For i As Integer = 0 To cells.Length - 1 Step 2
+            row(CInt(cells(i))) = cells(i + 1)
+        Next
+        Return row
+    End Function
+
+    Private Shared Function run(ByVal form As frm_main, ByVal method As String, ParamArray args() As Object) As Object
+        Return GetType(frm_main).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(form, args)
+    End Function
+
+    ' A placeholder process of the given name (a copy of sleep).
+    Private Sub process_running(ByVal name As String)
+        Dim exe As String = Path.Combine(folder, name)
+        File.Copy("/bin/sleep", exe)
+        started.Add(Process.Start(exe, "60"))
+    End Sub
+
+    ' Runs sql with @v = v on the stand-in's database file; gives the first value read.
+    Private Function sql(ByVal text As String, Optional ByVal v As String = "") As Object
+        Using c As New SqliteConnection("Data Source=" & Path.Combine(folder, "soltazo.db"))
+            c.Open()
+            Dim cm As New SqliteCommand(text, c)
+            cm.Parameters.AddWithValue("@v", v)
+            Return cm.ExecuteScalar()
+        End Using
+    End Function
+
+    ' Job 13: the status is mapped and recorded; the ied_data history SQL runs only when the
+    ' licence grid's field 1 is "0", its visible select on the SQL stand-in, its insert (11 columns,
+    ' 6 values, no ")") failing as a server would.
+    <Fact>
+    Public Sub CorrectStatusIsMappedAndRecordedAndHistorySqlRunsBehindTheFingerField()
+        process_running(soltazo_constants.c_ss6OVFZiILqRWRaotfPgkI) ' node status XML is written only while it runs
+        soltazo_public_variables.ACCOUNT_ID = "3"
+        soltazo_public_variables.ALERTS_ENABLED = True
+        data.o_node_list.Rows.Add(node("N1", 1, "9", 2, "Hall", 4, "R1", 5, "5", 7, "0", 11, "7", 59, "CB.TXT", 60, "STATUS.TXT"))
+        data.o_finger.Rows.Add()
+        data.o_finger(1, 0).Value = "2027-01-01"
+        Dim form As New frm_main()
+        form.connMisc = Activator.CreateInstance(GetType(frm_main).GetField("connMisc").FieldType, "")
+        form.connMisc.Open()
+        Dim history As String = "insert into ied_data (account_id, plant_id, node_id, parent_node_id, data_value) values ('3', '7', '5', '9', @v)"
+        sql(history, "1")
+
+        run(form, "fun_correct_status", 0, "1", "", "", "On|1~Off|0", "1", "120", "5000", "7", "900")
+        Assert.Equal({"1", "On", "1"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(14, 0).Value})
+        Assert.Single(Directory.GetFiles(folder, "norvadex*.xml"))
+        Assert.StartsWith("R1~1~On~1~", File.ReadAllText(Path.Combine(folder, "cmd_R1.txt")))
+        Assert.Single(Directory.GetFiles(folder, soltazo_constants.c_dqfzJHe7SGAzJEU1iHNP & "*"))
+        Assert.Single(Directory.GetFiles(folder, "nva_*.xml"))
+        Assert.Null(form.sql_timestamp(0, 4)) ' refused: no history read
+
+        data.o_finger(1, 0).Value = "0"
+        data.o_node_list(7, 0).Value = "0"
+        run(form, "fun_correct_status", 0, "1", "", "", "On|1~Off|0", "1", "120", "5000", "7", "900")
+        Assert.Equal("1", form.sql_timestamp(0, 4)) ' the last value, read back from ied_data
+
+        sql(history, "0")
+        run(form, "fun_correct_status", 0, "0", "", "", "On|1~Off|0", "0", "120", "5000", "7", "900")
+        Assert.Equal({"0", "Off", "1"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(14, 0).Value})
+        Assert.Equal(2, CInt(sql("select count(*) from ied_data")))
+        form.connMisc.Close()
+    End Sub
+
+End Class
