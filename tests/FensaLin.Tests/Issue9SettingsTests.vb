@@ -303,4 +303,31 @@ Public Class Issue9SettingsTests
         Assert.Equal(loaded, grid_text(routines))
         Assert.DoesNotContain("GONE", File.ReadAllText(folder & soltazo_routine.ROUTINE_XML_FILE_NAME))
     End Sub
+
+    ' Fault paths: an unreachable bridge list keeps the stored Hue address and leaves
+    ' controllers.xml as it was; a broken update file changes no device and is still deleted; a
+    ' missing settings file leaves the settings grid empty.
+    <Fact>
+    Public Sub FaultPathsKeepStoredData()
+        Dim closed As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        closed.Start()
+        Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", "127.0.0.1:" & CType(closed.LocalEndpoint, System.Net.IPEndPoint).Port)
+        closed.Stop()
+        Dim text As String = "<controllers>" & article("HUE1", "001788FFFE0A", "127.0.0.9", "Hall bridge", "DEVICE_HUE", "Philips") & "</controllers>"
+        File.WriteAllText(folder & "controllers.xml", text)
+        generic.read_controller_xml()
+        Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", Nothing)
+        Assert.Equal("127.0.0.9", NodeGrid.o_controller_list(2, 0).Value)
+        Assert.Equal(text, File.ReadAllText(folder & "controllers.xml"))
+
+        File.WriteAllText(folder & "devices.xml", "<devices>" & config("Front door", "REF1", "ON", "F1") & "</devices>")
+        generic.read_device_xml()
+        File.WriteAllText(folder & "update_OT_code.generic", "<update><data_element><DATA_TYPE>Back door</DATA_TYPE><ENCRYPTED_ELEMENT_VALUE>not encrypted</ENCRYPTED_ELEMENT_VALUE><FEATURE_VALUE>F1</FEATURE_VALUE></data_element></update>")
+        generic.read_device_update_xml()
+        Assert.Equal("Front door", NodeGrid.o_node_list(0, 0).Value)
+        Assert.False(File.Exists(folder & "update_OT_code.generic"))
+
+        soltazo_user_config.read_configuration_xml(folder)
+        Assert.Equal(0, rows(NodeGrid.o_user_config))
+    End Sub
 End Class
