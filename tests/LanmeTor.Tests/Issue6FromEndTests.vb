@@ -111,4 +111,28 @@ Public Class Issue6FromEndTests
         form.connMisc.Close()
     End Sub
 
+    ' Job 12: the network-card counters come through the WMI stand-in (from /proc/net/dev) into the
+    ' rows whose column 4 names the card and the counter; the first scan sets the baseline, a later
+    ' difference flags the row.
+    <Fact>
+    Public Sub CardUsageComesFromWmiAndChangesAreFlagged()
+        Dim watched() As Object = {27, frm_main.STRING_TRUE, 51, frm_main.STRING_TRUE}
+        data.o_node_list.Rows.Add(node("LO", watched.Concat({4, "a,b,lo," & frm_main.MSG_PACKETS_IN}).ToArray()))
+        data.o_node_list.Rows.Add(node("IFB", watched.Concat({4, "a,b,ifb0," & frm_main.MSG_BYTES_IN}).ToArray()))
+        data.o_node_list.Rows.Add(node("NONE", watched.Concat({4, "a,b,none," & frm_main.MSG_BYTES_IN}).ToArray()))
+        Dim form As New frm_main()
+        form.o_first_scan.Checked = True
+        run(form, "get_mac_usage_data")
+        Assert.Equal({"1.00 GBP", "1.00 GBP", "1.00 GBP"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(16, 0).Value}) ' loopback: as much sent as received
+        Assert.Equal({"0.00 GB", ""}, {data.o_node_list(7, 1).Value, data.o_node_list(36, 1).Value})
+        Assert.IsType(Of Date)(data.o_node_list(15, 1).Value)
+        Assert.Equal("", data.o_node_list(7, 2).Value)
+
+        form.o_first_scan.Checked = False
+        data.o_node_list(16, 1).Value = "9.99 GB"
+        run(form, "get_mac_usage_data")
+        Assert.Equal({frm_main.MSG_USAGE_DELTA, frm_main.STRING_TRUE}, {data.o_node_list(36, 1).Value, data.o_node_list(38, 1).Value})
+        Assert.Equal("", data.o_node_list(36, 0).Value)
+    End Sub
+
 End Class
