@@ -207,11 +207,12 @@ Partial Public Class frm_main
         ' call to shut scanners down
         Dim myProcesses1 As Process() = Process.GetProcesses()
         ' All scanner processes (soltazo_device_status_monitor, the program start_device_scanners
-        ' launches) are killed before start_device_scanners is called, so no old instance is still
-        ' running when it starts.
+        ' launches) are killed, and their end awaited, before start_device_scanners is called, so
+        ' no old instance is still running when it starts.
         For Each each_proc1 As Process In myProcesses1
             If each_proc1.ProcessName.ToUpper.IndexOf("SOLTAZO_DEVICE_STATUS_MONITOR") > -1 Then
                 each_proc1.Kill()
+                each_proc1.WaitForExit(5000)
             End If
         Next
 
