@@ -46,9 +46,9 @@ Partial Public Class frm_main
                     End If
                 Next
 
-                ' The reference is colon-separated. The thermostat branch reads field 4, so it
+                ' The reference is the "~" list of column 4. The thermostat branch reads field 4, so it
                 ' needs at least five fields, or the handler below logs the failure.
-                url_id = reference_id.Split(":")
+                url_id = reference_id.Split("~")
 
 
                 tries = 0

@@ -20,6 +20,9 @@ Partial Public Class frm_main
     ' The scanner service is SOLTAZO\Scanner (scanner_tick); its watchdog runs beside it.
     Public Const SOLTAZO_watchdog_service_name As String = "SOLTAZO\Watchdog"
     Public Const TARGET_TYPE_CHILKAT_XML As String = "TARGET_TYPE_CHILKAT_XML"
+    ' scan_from_mnu_Click's mark of a node to check (columns 27 and 47). Without it the name bound
+    ' to the form's Enabled property, and "TRUE" never equals True as text, so no node was checked.
+    Public Shadows Const ENABLED As String = "ENABLED"
     Public Const NODE_CLASS_PING As String = "PING"
     Public Const NODE_CLASS_HTTP As String = "HTTP"
     Public Const NODE_CLASS_PROTOCOL_TCP_IP As String = "TCP_IP"
@@ -69,6 +72,14 @@ Partial Public Class frm_main
             End If
         Next
     End Sub
+
+    ' The backend that check_backend_status asks; the setting BACKEND_HOST (host[:port]) points it
+    ' elsewhere (runs and tests: this machine).
+    Private Shared Function backend_host() As String
+        Dim host As String = Environment.GetEnvironmentVariable("BACKEND_HOST")
+        If String.IsNullOrEmpty(host) Then host = "203.0.113.10"
+        Return host
+    End Function
 
     ''' <summary>
     ''' Hidden-string lookup: a placeholder made of the key alone, never the hidden text.

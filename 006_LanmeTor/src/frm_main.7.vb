@@ -117,7 +117,7 @@ Partial Public Class frm_main
                                                 End If
                                                 frm_nodes.o_node_list(7, row_num).Value = iDEV_NAME(1)
                                                 frm_nodes.o_node_list(8, row_num).Value = iDEV_NAME(0)
-                                                save_console_node_status_xml(frm_nodes.o_node_list(7, row_num).Value, UPDATE_PATH, SCAN_GROUP)
+                                                save_console_node_status_xml(frm_nodes.o_node_list(4, row_num).Value, UPDATE_PATH, SCAN_GROUP)
                                                 Exit For
                                             End If
                                         Next

@@ -93,7 +93,7 @@ Partial Public Class frm_main
         Try
             If Not System.Diagnostics.Debugger.IsAttached Then
                 For my_x As Integer = 1 To 3
-                    Dim url_str As Object = "http://203.0.113.10/admin/fetch_nodes.php?scanned_by=YOUR_LOGIN_ID&user_password=YOUR_PASSWORD&show_key=YOUR_SHOW_KEY"
+                    Dim url_str As Object = "http://" & backend_host() & "/admin/fetch_nodes.php?scanned_by=YOUR_LOGIN_ID&user_password=YOUR_PASSWORD&show_key=YOUR_SHOW_KEY"
                     Dim url_option As Object = "YOUR_URL_OPTION"
                     If CStr(get_url_content(url_str, url_option, "", dg_col.true_value)).ToUpper.IndexOf("ASDASDASD") > -1 Then
                         o_cloud_status.Checked = True
@@ -202,7 +202,7 @@ Partial Public Class frm_main
         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
             soltazo_logger.log(SCAN_GROUP, "reset_internet() => Entering ")
         End If
-        If Dir(UPDATE_PATH & "ack_*") = "" Then
+        If Dir(UPDATE_PATH & "ack_*") <> "" Then
             Try
                 node_user = "SOLTAZO SETUP"
                 If o_first_scan.Checked = False Then
