@@ -118,7 +118,8 @@ Public Class Issue9SettingsTests
     End Function
 
     ' Job 2: controllers.xml fills o_controller_list; the Hue bridge's new address from the local
-    ' bridge list is saved back and reads back the same; Temp_controllers.xml replaces the table once.
+    ' bridge list is saved back and reads back the same (a bridge the list lacks keeps its own);
+    ' Temp_controllers.xml replaces the table once.
     <Fact>
     Public Sub ControllersLoadAndHueAddressSavedBack()
         Dim listener As New System.Net.HttpListener
@@ -143,14 +144,14 @@ Public Class Issue9SettingsTests
         server.Start()
         Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", "127.0.0.1:" & port)
         Try
-            File.WriteAllText(folder & "controllers.xml", "<controllers>" & article("HUE1", "001788FFFE0A", "127.0.0.9", "Hall bridge", "DEVICE_HUE", "Philips") & article("ZW1", "u2", "127.0.0.8", "Z-Wave", "DEVICE_ZWAVE", "Maker") & "</controllers>")
+            File.WriteAllText(folder & "controllers.xml", "<controllers>" & article("HUE1", "001788FFFE0A", "127.0.0.9", "Hall bridge", "DEVICE_HUE", "Philips") & article("HUE2", "OTHER", "127.0.0.6", "Attic bridge", "DEVICE_HUE", "Philips") & article("ZW1", "u2", "127.0.0.8", "Z-Wave", "DEVICE_ZWAVE", "Maker") & "</controllers>")
             generic.read_controller_xml()
-            Assert.Equal(2, rows(NodeGrid.o_controller_list))
+            Assert.Equal(3, rows(NodeGrid.o_controller_list))
             Assert.Equal({"HUE1", "001788FFFE0A", "127.0.0.1", "Hall bridge", "DEVICE_HUE", "Philips", "fw"}, cells(NodeGrid.o_controller_list, 0, 0, 1, 2, 3, 4, 5, 6))
-            Assert.Equal("127.0.0.8", frm_main.ZWAVE_CONTROLLER_STATUS(1, 0))
+            Assert.Equal("127.0.0.8", frm_main.ZWAVE_CONTROLLER_STATUS(2, 0))
             NodeGrid.o_controller_list.Rows.Clear()
             generic.read_controller_xml()
-            Assert.Equal({"HUE1", "127.0.0.1", "ZW1", "127.0.0.8", "DEVICE_ZWAVE"}, {cells(NodeGrid.o_controller_list, 0, 0, 2), cells(NodeGrid.o_controller_list, 1, 0, 2, 4)}.SelectMany(Function(a) a).ToArray())
+            Assert.Equal({"HUE1", "127.0.0.1", "HUE2", "127.0.0.6", "ZW1", "127.0.0.8", "DEVICE_ZWAVE"}, {cells(NodeGrid.o_controller_list, 0, 0, 2), cells(NodeGrid.o_controller_list, 1, 0, 2), cells(NodeGrid.o_controller_list, 2, 0, 2, 4)}.SelectMany(Function(a) a).ToArray())
         Finally
             listener.Close()
             Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", Nothing)
