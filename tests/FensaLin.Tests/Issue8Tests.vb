@@ -15,6 +15,9 @@ Public Class Issue8Tests
     Private ReadOnly form As frm_main = FensaLin.My.MyProject.Forms.frm_main
     Private ReadOnly data As frm_Data = FensaLin.My.MyProject.Forms.frm_Data
 
+    ' The flags the jobs change, put back after each test.
+    Private ReadOnly saved_flags() As Integer = {soltazo_public_variables.SYSTEM_ENABLED, soltazo_public_variables.ALERTS_ENABLED, soltazo_public_variables.CAMERAS_ENABLED, soltazo_public_variables.EVENTS_ENABLED}
+
     Public Sub New()
         Directory.CreateDirectory(update_path)
         Directory.CreateDirectory(app_path)
@@ -40,7 +43,13 @@ Public Class Issue8Tests
             End Try
         Next
         Environment.SetEnvironmentVariable("SERVICE_STATE_PATH", Nothing)
-        Thread.Sleep(1200)
+        soltazo_public_variables.SYSTEM_ENABLED = saved_flags(0)
+        soltazo_public_variables.ALERTS_ENABLED = saved_flags(1)
+        soltazo_public_variables.CAMERAS_ENABLED = saved_flags(2)
+        soltazo_public_variables.EVENTS_ENABLED = saved_flags(3)
+        soltazo_public_variables.LOG_LEVEL = ""
+        form.o_hidden_update_cloud.Checked = False
+        Thread.Sleep(300)
         Try
             Directory.Delete(folder, True)
         Catch ex As Exception
