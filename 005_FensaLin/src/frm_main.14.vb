@@ -128,7 +128,7 @@ Partial Public Class frm_main
                     ' inspected.
                     For Each clsProcess As Process In Process.GetProcesses()
                         update_file_response = "getting processes for ini"
-                        If clsProcess.ProcessName.ToUpper.IndexOf("SOLTAZO_DEVICE_STATUS_MONITOR") > -1 Then
+                        If listed_process_name(clsProcess).ToUpper.IndexOf("SOLTAZO_DEVICE_STATUS_MONITOR") > -1 Then
                             'do processing
 
                             update_file_response = "get dev version"

@@ -72,7 +72,7 @@ Partial Public Class frm_main
             For Each each_proc As Process In myProcesses
                 ' This is a substring match on the upper-cased name, so every process whose name
                 ' contains CAMERA_MONITOR is killed.
-                If each_proc.ProcessName.ToUpper.IndexOf("CAMERA_MONITOR") > -1 Then
+                If listed_process_name(each_proc).ToUpper.IndexOf("CAMERA_MONITOR") > -1 Then
                     ' Because of Exit While, the body runs at most once, and only while
                     ' devicemanager is still running.
                     While (IsProcessRunning("devicemanager") = True)
@@ -130,7 +130,7 @@ Partial Public Class frm_main
                 ' find camera monitor processes
                 Dim myProcesses As Process() = Process.GetProcesses()
                 For Each each_proc As Process In myProcesses
-                    If each_proc.ProcessName.ToUpper.IndexOf("IP_CCTV") > -1 Then
+                    If listed_process_name(each_proc).ToUpper.IndexOf("IP_CCTV") > -1 Then
                         running_cams += 1
                     End If
                 Next
@@ -149,7 +149,7 @@ Partial Public Class frm_main
                                     Dim pid As Short = 0
                                     Dim myProcesses1 As Process() = Process.GetProcesses()
                                     For Each each_proc1 As Process In myProcesses1
-                                        If each_proc1.ProcessName.ToUpper.IndexOf("IP_CCTV") > -1 Then
+                                        If listed_process_name(each_proc1).ToUpper.IndexOf("IP_CCTV") > -1 Then
                                             Dim searcher1 As New System.Management.ManagementObjectSearcher(
                                               "SELECT * FROM Win32_Process WHERE ProcessID = " & CInt(each_proc1.Id))
                                             For Each mo As System.Management.ManagementObject In searcher1.Get()
@@ -210,7 +210,7 @@ Partial Public Class frm_main
         ' launches) are killed, and their end awaited, before start_device_scanners is called, so
         ' no old instance is still running when it starts.
         For Each each_proc1 As Process In myProcesses1
-            If each_proc1.ProcessName.ToUpper.IndexOf("SOLTAZO_DEVICE_STATUS_MONITOR") > -1 Then
+            If listed_process_name(each_proc1).ToUpper.IndexOf("SOLTAZO_DEVICE_STATUS_MONITOR") > -1 Then
                 each_proc1.Kill()
                 each_proc1.WaitForExit(5000)
             End If

@@ -386,12 +386,12 @@ Partial Public Class frm_main
                     generic.execute_group_events(Messaging.StringTable.GetString(78088))
 
                     For Each running_process As Process In Process.GetProcesses()
-                        process_list = process_list + running_process.ProcessName + Messaging.StringTable.GetString(4169)
+                        process_list = process_list + listed_process_name(running_process) + Messaging.StringTable.GetString(4169)
                         Try
                             ' ProcessName is upper-cased before the search, so the table string
                             ' must be upper-case to match. The same holds for the file-name test
                             ' below.
-                            If running_process.ProcessName.ToUpper.IndexOf(Messaging.StringTable.GetString(78119)) > -1 Then
+                            If listed_process_name(running_process).ToUpper.IndexOf(Messaging.StringTable.GetString(78119)) > -1 Then
                                 ' Kill is repeated until IsProcessRunning reports the named
                                 ' process gone. An exception from Kill leaves this loop and moves
                                 ' on to the next process.
