@@ -23,39 +23,37 @@ Public Class Issue10MessagingTests
         Public Sub New()
             listener.Start()
             Port = CType(listener.LocalEndpoint, IPEndPoint).Port
-            Dim t As New Thread(AddressOf Serve)
-            t.IsBackground = True
-            t.Start()
+            listener.BeginAcceptTcpClient(AddressOf Serve, Nothing)
         End Sub
 
-        Private Sub Serve()
+        ' Answers one client at a time in accept callbacks: no thread stays blocked once Stop is called.
+        Private Sub Serve(ByVal accepted As IAsyncResult)
             Try
-                While True
-                    Using client As TcpClient = listener.AcceptTcpClient()
-                        Dim r As New StreamReader(client.GetStream())
-                        Dim w As New StreamWriter(client.GetStream())
-                        w.AutoFlush = True
-                        w.Write("220 localhost" & vbCrLf)
-                        Dim line As String = r.ReadLine()
-                        While line IsNot Nothing AndAlso Not line.ToUpper.StartsWith("QUIT")
-                            If line.ToUpper.StartsWith("DATA") Then
-                                w.Write("354 go on" & vbCrLf)
-                                Dim data As New Text.StringBuilder
-                                line = r.ReadLine()
-                                While line IsNot Nothing AndAlso line <> "."
-                                    data.AppendLine(line)
-                                    line = r.ReadLine()
-                                End While
-                                SyncLock Messages
-                                    Messages.Add(data.ToString())
-                                End SyncLock
-                            End If
-                            w.Write("250 ok" & vbCrLf)
+                Using client As TcpClient = listener.EndAcceptTcpClient(accepted)
+                    Dim r As New StreamReader(client.GetStream())
+                    Dim w As New StreamWriter(client.GetStream())
+                    w.AutoFlush = True
+                    w.Write("220 localhost" & vbCrLf)
+                    Dim line As String = r.ReadLine()
+                    While line IsNot Nothing AndAlso Not line.ToUpper.StartsWith("QUIT")
+                        If line.ToUpper.StartsWith("DATA") Then
+                            w.Write("354 go on" & vbCrLf)
+                            Dim data As New Text.StringBuilder
                             line = r.ReadLine()
-                        End While
-                        w.Write("221 bye" & vbCrLf)
-                    End Using
-                End While
+                            While line IsNot Nothing AndAlso line <> "."
+                                data.AppendLine(line)
+                                line = r.ReadLine()
+                            End While
+                            SyncLock Messages
+                                Messages.Add(data.ToString())
+                            End SyncLock
+                        End If
+                        w.Write("250 ok" & vbCrLf)
+                        line = r.ReadLine()
+                    End While
+                    w.Write("221 bye" & vbCrLf)
+                End Using
+                listener.BeginAcceptTcpClient(AddressOf Serve, Nothing)
             Catch ex As Exception
             End Try
         End Sub
@@ -73,6 +71,7 @@ Public Class Issue10MessagingTests
         soltazo_public_variables.LOG_FILE_PATH = folder
         soltazo_public_variables.LOG_LEVEL = ""
         soltazo_public_variables.ALERTS_ENABLED = True
+        soltazo_public_variables.ADMIN_EMAIL_ADDRESS = "" ' a settings test may leave one that is no address
         soltazo_public_variables.MSGWHEEL_ACCOUNT_ID = "1001"
         soltazo_public_variables.MSGWHEEL_USERID = "user"
         soltazo_public_variables.MSGWHEEL_PASSWORD = "pwd"

@@ -70,27 +70,27 @@ Public Class Issue11DevicesTests
             End Try
         Loop
         listeners.Add(listener)
-        Dim t As New Thread(Sub()
-                                Try
-                                    While True
-                                        Dim ctx = listener.GetContext()
-                                        Dim body As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
-                                        Dim target As String = Uri.UnescapeDataString(ctx.Request.RawUrl)
-                                        requests.Enqueue(ctx.Request.HttpMethod & " " & target & " " & body & " " & ctx.Request.Headers("requester_id"))
-                                        Dim reply As String = answer(ctx.Request.HttpMethod, target, body)
-                                        If reply Is Nothing Then
-                                            ctx.Response.StatusCode = 405
-                                        Else
-                                            Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
-                                            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                                        End If
-                                        ctx.Response.Close()
-                                    End While
-                                Catch ex As Exception
-                                End Try
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
+        Dim serve As AsyncCallback = Nothing
+        serve = Sub(pending)
+                    Try
+                        Dim ctx = listener.EndGetContext(pending)
+                        Dim body As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
+                        Dim target As String = Uri.UnescapeDataString(ctx.Request.RawUrl)
+                        requests.Enqueue(ctx.Request.HttpMethod & " " & target & " " & body & " " & ctx.Request.Headers("requester_id"))
+                        Dim reply As String = answer(ctx.Request.HttpMethod, target, body)
+                        If reply Is Nothing Then
+                            ctx.Response.StatusCode = 405
+                        Else
+                            Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
+                            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                        End If
+                        ctx.Response.Close()
+                        listener.BeginGetContext(serve, Nothing)
+                    Catch ex As Exception
+                    End Try
+                End Sub
+        listener.BeginGetContext(serve, Nothing)
     End Sub
 
     Private Function run(ByVal name As String, ParamArray args() As Object) As Object

@@ -117,25 +117,25 @@ Public Class Issue8Tests
         http.Prefixes.Add("http://127.0.0.1:" & port & "/")
         http.Start()
         ' The device takes the value a command names and answers a status query (no value) with it.
-        Dim server As New Thread(Sub()
-                                     Try
-                                         Dim current As String = ""
-                                         While True
-                                             Dim ctx = http.GetContext()
-                                             SyncLock requests
-                                                 requests.Add(ctx.Request.Url.AbsolutePath)
-                                             End SyncLock
-                                             Dim parts() As String = ctx.Request.Url.AbsolutePath.TrimEnd("/"c).Split("/"c)
-                                             If parts(parts.Length - 1) <> "command" Then current = parts(parts.Length - 1)
-                                             Dim body = Text.Encoding.ASCII.GetBytes(current)
-                                             ctx.Response.OutputStream.Write(body, 0, body.Length)
-                                             ctx.Response.Close()
-                                         End While
-                                     Catch ex As Exception
-                                     End Try
-                                 End Sub)
-        server.IsBackground = True
-        server.Start()
+        ' Requests are answered one at a time in callbacks, so no thread stays blocked in the listener.
+        Dim current As String = ""
+        Dim serve As AsyncCallback = Nothing
+        serve = Sub(pending)
+                    Try
+                        Dim ctx = http.EndGetContext(pending)
+                        SyncLock requests
+                            requests.Add(ctx.Request.Url.AbsolutePath)
+                        End SyncLock
+                        Dim parts() As String = ctx.Request.Url.AbsolutePath.TrimEnd("/"c).Split("/"c)
+                        If parts(parts.Length - 1) <> "command" Then current = parts(parts.Length - 1)
+                        Dim body = Text.Encoding.ASCII.GetBytes(current)
+                        ctx.Response.OutputStream.Write(body, 0, body.Length)
+                        ctx.Response.Close()
+                        http.BeginGetContext(serve, Nothing)
+                    Catch ex As Exception
+                    End Try
+                End Sub
+        http.BeginGetContext(serve, Nothing)
 
         Dim node As Integer = add_row(data.o_node_list, 0, "Garage door", 4, "ref1", 23, "Garage")
         Dim category As Integer = add_row(data.o_category_list, 0, "Garage")
@@ -159,8 +159,11 @@ Public Class Issue8Tests
         File.WriteAllText(update_path & "UPDATE_FILE_LOG_1", "front door")
         File.WriteAllText(update_path & "UPDATE_FILE_ACTION_1", "door_open")
         File.WriteAllText(update_path & "UPDATE_FILE_CLOUD_1", encrypt("zone1@5@1@37@on@ref1@x@off@dev5"))
-        run("ProcessUpdateFiles", New Object)
-        http.Stop()
+        Try
+            run("ProcessUpdateFiles", New Object)
+        Finally
+            http.Close()
+        End Try
 
         Assert.Equal(frm_main.ARMED_STATUS_ALARMED, data.o_node_list(50, node).Value)
         Assert.Equal(frm_main.text_33, data.o_category_list(2, category).Value)

@@ -44,20 +44,20 @@ Public Class StartTests
         Dim listener As New HttpListener
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
-        Dim server As New Thread(Sub()
-                                     Try
-                                         While True
-                                             Dim ctx = listener.GetContext()
-                                             If ctx.Request.Url.AbsolutePath = "/ping" Then Interlocked.Increment(pings)
-                                             Dim body = Text.Encoding.ASCII.GetBytes("IT WORKED")
-                                             ctx.Response.OutputStream.Write(body, 0, body.Length)
-                                             ctx.Response.Close()
-                                         End While
-                                     Catch ex As Exception
-                                     End Try
-                                 End Sub)
-        server.IsBackground = True
-        server.Start()
+        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
+        Dim serve As AsyncCallback = Nothing
+        serve = Sub(pending)
+                    Try
+                        Dim ctx = listener.EndGetContext(pending)
+                        If ctx.Request.Url.AbsolutePath = "/ping" Then Interlocked.Increment(pings)
+                        Dim body = Text.Encoding.ASCII.GetBytes("IT WORKED")
+                        ctx.Response.OutputStream.Write(body, 0, body.Length)
+                        ctx.Response.Close()
+                        listener.BeginGetContext(serve, Nothing)
+                    Catch ex As Exception
+                    End Try
+                End Sub
+        listener.BeginGetContext(serve, Nothing)
 
         Dim start As New ProcessStartInfo("mono", """" & GetType(frm_main).Assembly.Location & """")
         start.UseShellExecute = False
@@ -65,12 +65,15 @@ Public Class StartTests
         start.EnvironmentVariables("SERVICE_STATE_PATH") = services
         start.EnvironmentVariables("CLOUD_STATUS_HOST") = "127.0.0.1:" & port
         start.EnvironmentVariables("SQL_DATABASE_FILE") = Path.Combine(folder, "soltazo.db")
-        Using p As Process = Process.Start(start)
-            Dim ended As Boolean = p.WaitForExit(90000)
-            If Not ended Then p.Kill()
-            listener.Stop()
-            Assert.True(ended, "the program did not end at the licence check")
-        End Using
+        Try
+            Using p As Process = Process.Start(start)
+                Dim ended As Boolean = p.WaitForExit(90000)
+                If Not ended Then p.Kill()
+                Assert.True(ended, "the program did not end at the licence check")
+            End Using
+        Finally
+            listener.Close()
+        End Try
         Assert.Equal(1, pings)
         Assert.Equal("Stopped", File.ReadAllText(Path.Combine(services, "FENSALIN.state")).Trim())
     End Sub

@@ -11,6 +11,7 @@ Imports LanmeTor
 Public Class ClassesTests
     Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "lanmetor_tests_" & Guid.NewGuid().ToString("N"))
+    Private listener As HttpListener
 
     Public Sub New()
         Directory.CreateDirectory(folder)
@@ -25,6 +26,7 @@ Public Class ClassesTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If listener IsNot Nothing Then listener.Close()
         Try
             Directory.Delete(folder, True)
         Catch ex As Exception
@@ -103,25 +105,25 @@ Public Class ClassesTests
         probe.Start()
         Dim url As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
         probe.Stop()
-        Dim listener As New HttpListener()
+        listener = New HttpListener()
         listener.Prefixes.Add(url)
         listener.Start()
-        Dim t As New Thread(Sub()
-                                Try
-                                    While True
-                                        Dim ctx = listener.GetContext()
-                                        SyncLock requests
-                                            requests.Add(ctx.Request.HttpMethod & " " & ctx.Request.Url.AbsolutePath & " " & New StreamReader(ctx.Request.InputStream).ReadToEnd())
-                                        End SyncLock
-                                        Dim answer = Text.Encoding.UTF8.GetBytes("{}")
-                                        ctx.Response.OutputStream.Write(answer, 0, answer.Length)
-                                        ctx.Response.Close()
-                                    End While
-                                Catch ex As Exception
-                                End Try
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+        ' Requests are answered in callbacks, so no thread stays blocked in the listener.
+        Dim handle As AsyncCallback = Nothing
+        handle = Sub(pending)
+                     Try
+                         Dim ctx = listener.EndGetContext(pending)
+                         SyncLock requests
+                             requests.Add(ctx.Request.HttpMethod & " " & ctx.Request.Url.AbsolutePath & " " & New StreamReader(ctx.Request.InputStream).ReadToEnd())
+                         End SyncLock
+                         Dim answer = Text.Encoding.UTF8.GetBytes("{}")
+                         ctx.Response.OutputStream.Write(answer, 0, answer.Length)
+                         ctx.Response.Close()
+                         listener.BeginGetContext(handle, Nothing)
+                     Catch ex As Exception
+                     End Try
+                 End Sub
+        listener.BeginGetContext(handle, Nothing)
         Return url
     End Function
 

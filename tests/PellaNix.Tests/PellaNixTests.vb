@@ -46,18 +46,18 @@ Public Class PellaNixTests
         listener = New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
-        Dim t As New Thread(Sub()
-                                Try
-                                    While listener.IsListening
-                                        Dim ctx As HttpListenerContext = listener.GetContext()
-                                        handler(ctx)
-                                        ctx.Response.Close()
-                                    End While
-                                Catch ex As Exception
-                                End Try
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
+        Dim serve As AsyncCallback = Nothing
+        serve = Sub(pending)
+                    Try
+                        Dim ctx As HttpListenerContext = listener.EndGetContext(pending)
+                        handler(ctx)
+                        ctx.Response.Close()
+                        listener.BeginGetContext(serve, Nothing)
+                    Catch ex As Exception
+                    End Try
+                End Sub
+        listener.BeginGetContext(serve, Nothing)
         Return "http://127.0.0.1:" & port
     End Function
 

@@ -32,23 +32,23 @@ Module TestSupport
         End Try
     End Function
 
-    ' A local HTTP server on 127.0.0.1 that answers /status with 200 and anything else with 404.
+    ' A local HTTP server on 127.0.0.1 that answers /status with 200 and anything else with 404,
+    ' in callbacks, so no thread stays blocked in the listener once it is closed.
     Function start_status_server(ByVal port As Integer) As HttpListener
         Dim listener As New HttpListener
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
-        Dim t As New Thread(Sub()
-                                Try
-                                    Do
-                                        Dim ctx As HttpListenerContext = listener.GetContext()
-                                        ctx.Response.StatusCode = If(ctx.Request.Url.AbsolutePath = "/status", 200, 404)
-                                        ctx.Response.Close()
-                                    Loop
-                                Catch ex As Exception
-                                End Try
-                            End Sub)
-        t.IsBackground = True
-        t.Start()
+        Dim serve As AsyncCallback = Nothing
+        serve = Sub(pending)
+                    Try
+                        Dim ctx As HttpListenerContext = listener.EndGetContext(pending)
+                        ctx.Response.StatusCode = If(ctx.Request.Url.AbsolutePath = "/status", 200, 404)
+                        ctx.Response.Close()
+                        listener.BeginGetContext(serve, Nothing)
+                    Catch ex As Exception
+                    End Try
+                End Sub
+        listener.BeginGetContext(serve, Nothing)
         Return listener
     End Function
 End Module
