@@ -85,8 +85,17 @@ Public Class ScannerTests
         Return port
     End Function
 
+    ' A test's server. It stays open to the end of the run: Mono 6.8 can crash when the test domain
+    ' unloads after an HttpListener was closed. (FensaLin's tests wait for the fixed port 8083.)
+    Private Class server
+        Implements IDisposable
+        Public listener As HttpListener
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+
     ' A local HTTP server on 127.0.0.1:port that answers each request with answer(raw url, body).
-    Friend Shared Function serve(ByVal port As Integer, ByVal answer As Func(Of String, String, String)) As HttpListener
+    Private Shared Function serve(ByVal port As Integer, ByVal answer As Func(Of String, String, String)) As IDisposable
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         For attempt As Integer = 1 To 60 ' another test run may hold the port for a while
@@ -118,7 +127,7 @@ Public Class ScannerTests
                                  End Sub)
         worker.IsBackground = True
         worker.Start()
-        Return listener
+        Return New server With {.listener = listener}
     End Function
 
     Private Shared Sub run(ByVal form As frm_main, ByVal method As String, ParamArray args() As Object)
@@ -186,7 +195,7 @@ Public Class ScannerTests
         data.o_node_list.Rows.Add(node("N1", 4, "CTL1~5~6~79", 12, "G1", 27, frm_main.SOLTAZO_DIS_ENABLED, 51, "T", 47, "MAKER", 48, "M1", 3, "SWITCH"))
         data.o_node_list.Rows.Add(node("N2", 4, "CTL1~7~8~2", 12, "G2", 27, frm_main.SOLTAZO_DIS_ENABLED, 51, "T", 16, "42"))
         Dim asked As New List(Of String)
-        Using gateway As HttpListener = serve(8083, Function(url, sent)
+        Using gateway As IDisposable = serve(8083, Function(url, sent)
                                                         SyncLock asked
                                                             asked.Add(url)
                                                         End SyncLock
@@ -196,7 +205,6 @@ Public Class ScannerTests
                                                     End Function)
             Dim form As New frm_main()
             run(form, "schedule_loop")
-            gateway.Stop()
         End Using
 
         Assert.Contains(asked, Function(u) u.EndsWith("nodeget_G1_"))
@@ -220,7 +228,7 @@ Public Class ScannerTests
         Dim applies As Boolean = True
         data.o_controller_list.Rows.Add("ZW1", "", "127.0.0.1:" & port, "", "", "", "", "")
         data.o_node_list.Rows.Add(node("N1", 4, "ZW1~3~0~38", 39, "50"))
-        Using zway As HttpListener = serve(port, Function(url, sent)
+        Using zway As IDisposable = serve(port, Function(url, sent)
                                                      Dim m = Text.RegularExpressions.Regex.Match(url, "/zway/v1/Run/devices\[3\]\.instances\[0\]\.commandClasses\[38\]\.Set\((\d+)\)$")
                                                      If m.Success Then
                                                          If applies Then level = m.Groups(1).Value
@@ -253,7 +261,7 @@ Public Class ScannerTests
         data.o_node_list.Rows.Add(node("T2", 4, "TR1~x~a~BCV RH", 12, "127.0.0.1:" & port, 27, "yes", 51, "TREND"))
         data.o_node_list.Rows.Add(node("T3", 4, "TR1~x~a~BCV RH", 12, "127.0.0.1:" & free_port(), 27, "yes", 51, "TREND"))
         Dim asked As New List(Of String)
-        Using translator As HttpListener = serve(port, Function(url, sent)
+        Using translator As IDisposable = serve(port, Function(url, sent)
                                                            asked.Add(Uri.UnescapeDataString(url))
                                                            Return If(url.Contains("TEMP"), "2537", "45")
                                                        End Function)
@@ -270,7 +278,7 @@ Public Class ScannerTests
     Public Sub HueBridgeGivesBulbAndSensorReadings()
         Dim port As Integer = free_port()
         Dim auth As String = ""
-        Using bridge As HttpListener = serve(port, Function(url, sent)
+        Using bridge As IDisposable = serve(port, Function(url, sent)
                                                        If url.EndsWith("/lights") Then Return "{""1"":{""uniqueid"":""aa-1"",""type"":""Extended color light"",""state"":{""on"":true,""bri"":200,""reachable"":true}}}"
                                                        Return "{""5"":{""uniqueid"":""bb-2"",""type"":""ZLLTemperature"",""state"":{""temperature"":2150},""config"":{""reachable"":false,""battery"":80}}}"
                                                    End Function)
@@ -284,7 +292,7 @@ Public Class ScannerTests
             Assert.Equal("OK", m.Invoke(form, args))
             Assert.Equal({"2150", "FALSE"}, {args(5), args(6)})
         End Using
-        Dim closed() As Object = {"LIGHT", "TOKEN", "http://127.0.0.1:" & port & "/lights", "AA-1", "", "old", "old"}
+        Dim closed() As Object = {"LIGHT", "TOKEN", "http://127.0.0.1:" & free_port() & "/lights", "AA-1", "", "old", "old"}
         Assert.Equal("FAIL", GetType(frm_main).GetMethod("get_hue_data", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(New frm_main(), closed))
         Assert.Equal("old", closed(5))
     End Sub
@@ -311,7 +319,7 @@ Public Class ScannerTests
         Dim port As Integer = free_port()
         Dim answer As String = "nodes asdasdasd", calls As Integer = 0
         Environment.SetEnvironmentVariable("BACKEND_HOST", "127.0.0.1:" & port)
-        Using backend As HttpListener = serve(port, Function(url, sent)
+        Using backend As IDisposable = serve(port, Function(url, sent)
                                                         calls += 1
                                                         Return If(url.StartsWith("/admin/fetch_nodes.php?scanned_by="), answer, "")
                                                     End Function)
@@ -357,7 +365,7 @@ Public Class ScannerTests
         data.o_node_list.Rows.Add(node("P1", common.Concat({13, "PING", 5, "127.0.0.1"}).ToArray()))
         data.o_node_list.Rows.Add(node("H1", common.Concat({13, "HTTP", 5, "http://127.0.0.1:" & http_port & "/"}).ToArray()))
         data.o_node_list.Rows.Add(node("C1", common.Concat({13, "TCP_IP", 32, "127.0.0.1", 55, CStr(tcp_port)}).ToArray()))
-        Using web As HttpListener = serve(http_port, Function(url, sent) "hello")
+        Using web As IDisposable = serve(http_port, Function(url, sent) "hello")
             run(New frm_main(), "scan_from_mnu_Click")
         End Using
         tcp.Stop()
@@ -374,7 +382,7 @@ Public Class ScannerTests
         Environment.SetEnvironmentVariable("TPLINK_CLOUD_URL", "http://127.0.0.1:" & port)
         data.o_node_commands.Rows.Add("X", "", "TP_LINK_SMARTPLUG", "HS1", "PLUG", "", "", "", "", "", "", "", "", "On|ON~Off|OFF")
         data.o_node_list.Rows.Add(node("PL1", 4, "R1", 5, "DEV1", 27, "HIGH", 51, "schedular", 47, "TP_LINK_SMARTPLUG", 48, "HS1", 3, "PLUG", 28, "user", 29, "pw"))
-        Using cloud As HttpListener = serve(port, Function(url, sent)
+        Using cloud As IDisposable = serve(port, Function(url, sent)
                                                       If sent.Contains("""login""") AndAlso sent.Contains("""user""") Then Return "{""error_code"":0,""result"":{""token"":""TK1""}}"
                                                       If url.Contains("token=TK1") AndAlso sent.Contains("DEV1") Then Return "{""error_code"":0,""result"":{""responseData"":""{\""system\"":{\""get_sysinfo\"":{\""relay_state\"":1,\""rssi\"":-40}}}""}}"
                                                       Return "{""error_code"":-1}"
@@ -389,7 +397,7 @@ Public Class ScannerTests
     Public Sub WebsiteNodeIsOnline()
         Dim port As Integer = free_port()
         data.o_node_list.Rows.Add(node("W1", 4, "W1~http://127.0.0.1:" & port & "/", 27, "WEBSITE"))
-        Using site As HttpListener = serve(port, Function(url, sent) "hello")
+        Using site As IDisposable = serve(port, Function(url, sent) "hello")
             run(New frm_main(), "delete_completed_keyboarding")
         End Using
         Assert.Equal({"online", "online"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value})
@@ -404,7 +412,7 @@ Public Class ScannerTests
         data.o_node_list.Rows.Add(node("IF1", 27, "1", 50, "x", 47, "YES", 48, "TWO"))
         data.o_node_list.Rows.Add(node("PS1", 27, "2", 50, "x", 47, "YES", 12, "K2", 7, "OLD"))
         Dim form As New frm_main()
-        Using tokens As HttpListener = serve(port, Function(url, sent) If(url.StartsWith("/token?account_id=A1&"), "ID9|T1|T2|T3", ""))
+        Using tokens As IDisposable = serve(port, Function(url, sent) If(url.StartsWith("/token?account_id=A1&"), "ID9|T1|T2|T3", ""))
             run(form, "do_IF_scans")
             run(form, "do_scans_output")
         End Using
