@@ -160,7 +160,9 @@ Partial Public Class frm_main
     ''' writes.
     ''' </summary>
     Private Sub initialize_grid()
-        If frm_Data.o_node_list.Rows.Count > 1 Then Exit Sub
+        For Each row As DataGridViewRow In frm_Data.o_node_list.Rows
+            If Not row.IsNewRow Then Exit Sub
+        Next
         generic.read_scanned_data_xml()
     End Sub
 
