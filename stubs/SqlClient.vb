@@ -5,7 +5,7 @@
 ' accept fails as a server would refuse it.
 ' The database file: "Data Source=<file>.db" in the connection string, else the environment setting
 ' SQL_DATABASE_FILE, else <temp>/soltazo_sql/soltazo.db. On each open the tables of the schema file
-' sql_schema.sql (beside the program) are created where absent. No licence row is shipped or made.
+' sql_schema.sql (006_LanmeTor/src, copied beside the program) are created where absent. No licence row is shipped or made.
 ' A part takes it with <Import Project="../../stubs/SqlClient.props" /> (this file, Mono.Data.Sqlite and the
 ' schema); its types take the place of System.Data's own there.
 Imports System.IO

@@ -74,10 +74,10 @@ Partial Public Class frm_main
     End Sub
 
     ' The backend that check_backend_status asks; the setting BACKEND_HOST (host[:port]) points it
-    ' elsewhere (runs and tests: this machine).
+    ' elsewhere (default and tests: this machine).
     Private Shared Function backend_host() As String
         Dim host As String = Environment.GetEnvironmentVariable("BACKEND_HOST")
-        If String.IsNullOrEmpty(host) Then host = "203.0.113.10"
+        If String.IsNullOrEmpty(host) Then host = "127.0.0.1"
         Return host
     End Function
 

@@ -117,7 +117,7 @@ Partial Public Class frm_main
     ' The TP-Link cloud; the setting TPLINK_CLOUD_URL points it elsewhere (tests: this machine).
     Private Shared Function tplink_cloud_url() As String
         Dim url As String = Environment.GetEnvironmentVariable("TPLINK_CLOUD_URL")
-        If String.IsNullOrEmpty(url) Then url = "https://wap.tplinkcloud.com"
+        If String.IsNullOrEmpty(url) Then url = "http://127.0.0.1"
         Return url
     End Function
 

@@ -1,4 +1,5 @@
--- Tables of the SQL Server stand-in (stubs/SqlClient.vb), created on each open where absent.
+-- Tables of the parts' SQL Server databases, as the visible SQL uses them; the SQL Server stand-in
+-- (stubs/SqlClient.vb) creates them on each open where absent.
 -- Columns and their order as the visible SQL uses them; every value is kept as text.
 -- Parts that need more tables add them here.
 
