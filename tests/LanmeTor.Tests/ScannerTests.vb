@@ -348,27 +348,29 @@ Public Class ScannerTests
         Dim tcp As New Sockets.TcpListener(IPAddress.Loopback, 0)
         tcp.Start()
         Dim tcp_port As Integer = CType(tcp.LocalEndpoint, IPEndPoint).Port
-        Dim tcp_worker As New Thread(Sub()
-                                         Try
-                                             Using c As Sockets.TcpClient = tcp.AcceptTcpClient()
-                                                 Dim hello() As Byte = Text.Encoding.ASCII.GetBytes("READY 1" & vbCrLf)
-                                                 c.GetStream().Write(hello, 0, hello.Length)
-                                             End Using
-                                         Catch ex As Exception
-                                         End Try
-                                     End Sub)
-        tcp_worker.IsBackground = True
-        tcp_worker.Start()
+        ' Accepted in a callback, so no thread stays blocked in the listener once it is stopped.
+        tcp.BeginAcceptTcpClient(Sub(pending)
+                                     Try
+                                         Using c As Sockets.TcpClient = tcp.EndAcceptTcpClient(pending)
+                                             Dim hello() As Byte = Text.Encoding.ASCII.GetBytes("READY 1" & vbCrLf)
+                                             c.GetStream().Write(hello, 0, hello.Length)
+                                         End Using
+                                     Catch ex As Exception
+                                     End Try
+                                 End Sub, Nothing)
         ' Column 47 is both the ENABLED mark and the make of the command list.
         data.o_node_commands.Rows.Add("X", "", frm_main.ENABLED, "M1", "CHECK", "", "", "", "", "", "", "", "", "Up|SUCCESS~Down|TIMEDOUT~Web|200")
         Dim common() As Object = {27, frm_main.ENABLED, 51, frm_main.TARGET_TYPE_CHILKAT_XML, 47, "enabled", 48, "M1", 3, "CHECK"}
         data.o_node_list.Rows.Add(node("P1", common.Concat({13, "PING", 5, "127.0.0.1"}).ToArray()))
         data.o_node_list.Rows.Add(node("H1", common.Concat({13, "HTTP", 5, "http://127.0.0.1:" & http_port & "/"}).ToArray()))
         data.o_node_list.Rows.Add(node("C1", common.Concat({13, "TCP_IP", 32, "127.0.0.1", 55, CStr(tcp_port)}).ToArray()))
-        Using web As IDisposable = serve(http_port, Function(url, sent) "hello")
-            run(New frm_main(), "scan_from_mnu_Click")
-        End Using
-        tcp.Stop()
+        Try
+            Using web As IDisposable = serve(http_port, Function(url, sent) "hello")
+                run(New frm_main(), "scan_from_mnu_Click")
+            End Using
+        Finally
+            tcp.Stop()
+        End Try
         Assert.Equal({"SUCCESS", "Up"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value})
         Assert.Equal({"200", "Web"}, {data.o_node_list(7, 1).Value, data.o_node_list(8, 1).Value})
         Assert.Equal({"READY 1", "READY 1"}, {data.o_node_list(7, 2).Value, data.o_node_list(8, 2).Value})
