@@ -6,6 +6,7 @@ Imports FensaLin
 
 ' The program's start and its file watchers share Shared paths and frm_Data: one test at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestFramework("TestSupport.XServerHold", "FensaLin.Tests")>
 
 Public Class StartTests
     Implements IDisposable

@@ -7,6 +7,7 @@ Imports LanmeTor
 
 ' The classes keep their state in Shared fields, environment settings and frm_Data: one test at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestFramework("TestSupport.XServerHold", "LanmeTor.Tests")>
 
 Public Class ClassesTests
     Implements IDisposable

@@ -8,6 +8,8 @@ Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports PellaNix
 
+<Assembly: TestFramework("TestSupport.XServerHold", "PellaNix.Tests")>
+
 ' The jobs of 001_PellaNix. The camera is a local HttpListener on 127.0.0.1. Paths that end the
 ' process run the program itself: mono PellaNix.exe "<encrypted UPDATE_PATH>~cam1".
 Public Class PellaNixTests

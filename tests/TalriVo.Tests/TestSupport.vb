@@ -3,6 +3,8 @@ Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
 
+<Assembly: TestFramework("TestSupport.XServerHold", "TalriVo.Tests")>
+
 Module TestSupport
     Function temp_folder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "talrivo_" & Guid.NewGuid().ToString("N"))
