@@ -15,7 +15,7 @@ Public Class Issue11DevicesTests
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "fensalin_i11_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
     Private ReadOnly listeners As New List(Of HttpListener)
     Private ReadOnly requests As New ConcurrentQueue(Of String)
-    Private ReadOnly settings() As String = {"LOCAL_HTTP_HOST", "CLOUD_STATUS_HOST", "CLOUD_STATUS_URL"}
+    Private ReadOnly settings() As String = {"LOCAL_HTTP_HOST", "CLOUD_STATUS_HOST"}
     Private ReadOnly form As frm_main
 
     Public Sub New()
@@ -255,7 +255,7 @@ Public Class Issue11DevicesTests
     Public Sub CloudSyncRefusedWithoutLicenceAndUpdateMarkerProcessed()
         Dim port As Integer = free_port()
         serve(port, Function(method, target, body) "IT WORKED")
-        Environment.SetEnvironmentVariable("CLOUD_STATUS_URL", "http://127.0.0.1:" & port & "/status")
+        Environment.SetEnvironmentVariable("CLOUD_STATUS_HOST", "127.0.0.1:" & port)
         common_database.SOLTAZO_USER_CONNECTIONSTRING = "Data Source=" & folder & "user.db"
         soltazo_public_variables.LICENSE_DAYS_REMAINING = 0
         form.o_hidden_update_cloud.Checked = True
