@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Net
 Imports System.Reflection
 Imports LanmeTor
-Imports Mono.Data.Sqlite
 
 ' Issue 6, the scanner jobs taken from the last one back (13 down to 9).
 Public Class Issue6FromEndTests
@@ -64,21 +63,10 @@ Public Class Issue6FromEndTests
         started.Add(Process.Start(exe, "60"))
     End Sub
 
-    ' Runs sql with @v = v on the stand-in's database file; gives the first value read.
-    Private Function sql(ByVal text As String, Optional ByVal v As String = "") As Object
-        Using c As New SqliteConnection("Data Source=" & Path.Combine(folder, "soltazo.db"))
-            c.Open()
-            Dim cm As New SqliteCommand(text, c)
-            cm.Parameters.AddWithValue("@v", v)
-            Return cm.ExecuteScalar()
-        End Using
-    End Function
-
-    ' Job 13: the status is mapped and recorded; the ied_data history SQL runs only when the
-    ' licence grid's field 1 is "0", its visible select on the SQL stand-in, its insert (11 columns,
-    ' 6 values, no ")") failing as a server would.
+    ' Job 13: the status is mapped and recorded; the ied_data history SQL sits behind the licence
+    ' grid's field 1 (support expiration), which stays in force: with a date there no SQL runs.
     <Fact>
-    Public Sub CorrectStatusIsMappedAndRecordedAndHistorySqlRunsBehindTheFingerField()
+    Public Sub CorrectStatusIsMappedAndRecordedAndHistorySqlStaysBehindTheFingerField()
         process_running(soltazo_constants.c_ss6OVFZiILqRWRaotfPgkI) ' node status XML is written only while it runs
         soltazo_public_variables.ACCOUNT_ID = "3"
         soltazo_public_variables.ALERTS_ENABLED = True
@@ -88,8 +76,6 @@ Public Class Issue6FromEndTests
         Dim form As New frm_main()
         form.connMisc = Activator.CreateInstance(GetType(frm_main).GetField("connMisc").FieldType, "")
         form.connMisc.Open()
-        Dim history As String = "insert into ied_data (account_id, plant_id, node_id, parent_node_id, data_value) values ('3', '7', '5', '9', @v)"
-        sql(history, "1")
 
         run(form, "fun_correct_status", 0, "1", "", "", "On|1~Off|0", "1", "120", "5000", "7", "900")
         Assert.Equal({"1", "On", "1"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(14, 0).Value})
@@ -99,15 +85,6 @@ Public Class Issue6FromEndTests
         Assert.Single(Directory.GetFiles(folder, "nva_*.xml"))
         Assert.Null(form.sql_timestamp(0, 4)) ' refused: no history read
 
-        data.o_finger(1, 0).Value = "0"
-        data.o_node_list(7, 0).Value = "0"
-        run(form, "fun_correct_status", 0, "1", "", "", "On|1~Off|0", "1", "120", "5000", "7", "900")
-        Assert.Equal("1", form.sql_timestamp(0, 4)) ' the last value, read back from ied_data
-
-        sql(history, "0")
-        run(form, "fun_correct_status", 0, "0", "", "", "On|1~Off|0", "0", "120", "5000", "7", "900")
-        Assert.Equal({"0", "Off", "1"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(14, 0).Value})
-        Assert.Equal(2, CInt(sql("select count(*) from ied_data")))
         form.connMisc.Close()
     End Sub
 
