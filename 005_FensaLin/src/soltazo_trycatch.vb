@@ -23,8 +23,8 @@ Public Class soltazo_trycatch
             If Not System.Diagnostics.Debugger.IsAttached Then
                 critical_error_count = critical_error_count + 1
 
-                ' Only the call that brings critical_error_count to 1 goes on; a call made while
-                ' a report is under way does nothing. The count is taken back below.
+                ' Only the call that brings critical_error_count to 1 goes on. Later calls do
+                ' nothing unless the caller resets the count.
                 If critical_error_count = 1 Then
 
                     Try ' want to continue processing
@@ -152,7 +152,6 @@ Public Class soltazo_trycatch
                     End Try
 
                 End If
-                critical_error_count = critical_error_count - 1
 
             End If
         Catch ex As Exception

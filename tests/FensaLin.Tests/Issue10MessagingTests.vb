@@ -145,25 +145,28 @@ Public Class Issue10MessagingTests
         Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("second attachment")), mail)
     End Sub
 
-    ' Job 2: five errors inside 60 s give three error reports and then the limit notice; each
-    ' goes to SubmitXfer (refused here). Once the window is over a report goes out again.
+    ' Job 2: five errors inside 60 s, each in a pass after which the monitor loop resets the
+    ' critical count, give three error reports and then the limit notice; each goes to SubmitXfer
+    ' (refused here). Once the window is over a report goes out again; without the reset, none.
     <Fact>
     Public Sub TryCatchErrorReportsAtMostThreeInSixtySeconds()
         File.WriteAllText(folder & "app.xml", "<app/>")
         Dim critical As Integer = 0, errors As Integer = 0, error_time As Date
         For i As Integer = 1 To 5
             soltazo_trycatch.try_catch_error("1001", "reply@example.com", True, critical, errors, error_time, "custom", 5, "desc", "src", "err")
+            critical = 0
         Next
         Dim text As String = log_text()
         Assert.Equal(3 * 3, count(text, "try_catch_error: sending as"))
         Assert.Equal(2 * 3, count(text, "error limit reached"))
         Assert.Equal(5, count(text, "s12829"))
         Assert.Equal(4, errors)
-        Assert.Equal(0, critical)
 
         error_time = Now.AddSeconds(-61)
         soltazo_trycatch.try_catch_error("1001", "reply@example.com", True, critical, errors, error_time, "custom", 5, "desc", "src", "err")
         Assert.Equal(0, errors)
+        Assert.Equal(4 * 3, count(log_text(), "try_catch_error: sending as"))
+        soltazo_trycatch.try_catch_error("1001", "reply@example.com", True, critical, errors, error_time, "custom", 5, "desc", "src", "err")
         Assert.Equal(4 * 3, count(log_text(), "try_catch_error: sending as"))
         Assert.Empty(sink.Messages)
     End Sub
