@@ -174,7 +174,7 @@ Partial Public Class frm_main
         Try
             Dim file_name As String = cmd_status_file(refid, UPDATE_PATH, "")
             If File.Exists(file_name) Then
-                status = File.ReadAllText(file_name).Split("~"c)(1).Trim
+                status = File.ReadAllText(file_name).Substring(CStr(refid).Length + 1).Split("~"c)(0).Trim ' the refid may itself hold "~"
             End If
         Catch ex As Exception
             log(SCAN_GROUP, "get_status_name_from_refid() => " & refid)

@@ -300,9 +300,9 @@ Public Class ScannerTests
     <Fact>
     Public Sub PendingActionIsAppliedAndAckFilesReReadControllersAndGo()
         data.o_node_commands.Rows.Add("X", "", "MAKER", "M1", "SWITCH", "", "", "", "", "", "", "", "", "On|ON~Off|OFF")
-        data.o_node_list.Rows.Add(node("N1", 4, "R1", 12, "K1", 7, "OFF", 51, "T", 47, "MAKER", 48, "M1", 3, "SWITCH"))
+        data.o_node_list.Rows.Add(node("N1", 4, "R1~A", 12, "K1", 7, "OFF", 51, "T", 47, "MAKER", 48, "M1", 3, "SWITCH"))
         Dim form As New frm_main()
-        run(form, "save_cmd_status", "R1", "on", "On", update_path, "", "")
+        run(form, "save_cmd_status", "R1~A", "on", "On", update_path, "", "")
         run(form, "process_pending_action")
         Assert.Equal({"ON", "On"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value})
         Assert.Equal("On", scanned_nodes(update_path & "scanned_data.xml")("N1")("c8").InnerText)
