@@ -44,14 +44,6 @@ Public Class Issue11DevicesTests
         End Try
     End Sub
 
-    Private Shared Function free_port() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
     ' A server on 127.0.0.1:port; answer gets (method, unescaped path and query, body) and returns
     ' the reply, Nothing for 405. Each request is kept as "METHOD path body requester_id". A device
     ' port that the product fixes (8081, 8083) may be held by another part's test for a while.

@@ -123,10 +123,7 @@ Public Class Issue9SettingsTests
     <Fact>
     Public Sub ControllersLoadAndHueAddressSavedBack()
         Dim listener As New System.Net.HttpListener
-        Dim free As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        free.Start()
-        Dim port As Integer = CType(free.LocalEndpoint, System.Net.IPEndPoint).Port
-        free.Stop()
+        Dim port As Integer = free_port()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
         ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
@@ -310,10 +307,7 @@ Public Class Issue9SettingsTests
     ' missing settings file leaves the settings grid empty.
     <Fact>
     Public Sub FaultPathsKeepStoredData()
-        Dim closed As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
-        closed.Start()
-        Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", "127.0.0.1:" & CType(closed.LocalEndpoint, System.Net.IPEndPoint).Port)
-        closed.Stop()
+        Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", "127.0.0.1:" & free_port()) ' nothing listens there
         Dim text As String = "<controllers>" & article("HUE1", "001788FFFE0A", "127.0.0.9", "Hall bridge", "DEVICE_HUE", "Philips") & "</controllers>"
         File.WriteAllText(folder & "controllers.xml", text)
         generic.read_controller_xml()

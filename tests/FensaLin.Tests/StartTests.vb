@@ -23,14 +23,6 @@ Public Class StartTests
         End Try
     End Sub
 
-    Private Shared Function free_port() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
     ' Job 1: the program started as a user starts it passes the service, cloud and administrator
     ' gates, finds no licence record, stops its services and ends at the licence check.
     <Fact>

@@ -102,10 +102,7 @@ Public Class ClassesTests
 
     ' A local Shelly cloud: answers each request with 200 and keeps what it was sent.
     Private Function serve(ByVal requests As List(Of String)) As String
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim url As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
-        probe.Stop()
+        Dim url As String = "http://127.0.0.1:" & free_port() & "/"
         listener = New HttpListener()
         listener.Prefixes.Add(url)
         listener.Start()

@@ -77,14 +77,6 @@ Public Class ScannerTests
         Return row
     End Function
 
-    Private Shared Function free_port() As Integer
-        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
     ' A test's server. It stays open to the end of the run: Mono 6.8 can crash when the test domain
     ' unloads after an HttpListener was closed. (FensaLin's tests wait for the fixed port 8083.)
     Private Class server

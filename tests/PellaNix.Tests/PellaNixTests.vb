@@ -41,10 +41,7 @@ Public Class PellaNixTests
 
     ' The camera stand-in: answers every request through handler, on a free local port.
     Private Function StartCamera(ByVal handler As Action(Of HttpListenerContext)) As String
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
+        Dim port As Integer = free_port()
         listener = New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()

@@ -12,14 +12,6 @@ Module TestSupport
         Return folder
     End Function
 
-    Function free_port() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
     Function http_get(ByVal url As String, ByRef content_type As String) As Object
         Try
             Using resp As HttpWebResponse = WebRequest.Create(url).GetResponse()
