@@ -231,6 +231,7 @@ Partial Public Class frm_main
                     Application.DoEvents()
 
                     respHTML = New StreamReader(resp.GetResponseStream).ReadToEnd
+                    resp.Close()
                     ' Remembers the scheme that got a response so later calls to any camera start
                     ' with it.
                     AUTH_METHOD = auth_string

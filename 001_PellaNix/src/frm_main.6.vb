@@ -62,28 +62,29 @@ Partial Public Class frm_main
 
     ''' <summary>
     ''' HTTP GET of the snapshot at url into folder (under file_name, or the url's own file name).
-    ''' Returns the saved file's path, or "" when the download fails. User and password in the url
+    ''' Returns the saved file's path; when the download fails, the same path with no file there
+    ''' (a partial one is removed), so the caller's Dir test fails. User and password in the url
     ''' answer a Basic or Digest challenge.
     ''' </summary>
     Friend Function download_image(ByVal url As String, ByVal folder As String, ByVal file_name As String) As String
+        Dim destination As String = Path.Combine(folder, If(file_name = "", "snapshot.jpg", file_name))
         Try
             Dim address As New Uri(url)
-            If file_name = "" Then file_name = Path.GetFileName(address.AbsolutePath)
-            If file_name = "" Then file_name = "snapshot.jpg"
+            If file_name = "" AndAlso Path.GetFileName(address.AbsolutePath) <> "" Then destination = Path.Combine(folder, Path.GetFileName(address.AbsolutePath))
             Dim req = CType(WebRequest.Create(address), HttpWebRequest)
             req.Timeout = 4000
             If address.UserInfo <> "" Then
                 Dim user_password() As String = Uri.UnescapeDataString(address.UserInfo).Split(":"c)
                 req.Credentials = New NetworkCredential(user_password(0), If(user_password.Length > 1, user_password(1), ""))
             End If
-            Dim destination As String = Path.Combine(folder, file_name)
             Using resp = req.GetResponse(), body = resp.GetResponseStream(), saved = File.Create(destination)
                 body.CopyTo(saved)
             End Using
             Return destination
         Catch ex As Exception
             log("", "download_image " & url & " failed: " & ex.Message)
-            Return ""
+            If File.Exists(destination) Then File.Delete(destination)
+            Return destination
         End Try
     End Function
 

@@ -5,10 +5,10 @@ Partial Public Class frm_main
     ' Tokens in the names of the update files in UPDATE_PATH (matched upper-cased), and the token
     ' files the update pass writes.
     Public Const UPDATE_FILE_CATEGORY As String = "UPDATE_FILE_CATEGORY"
-    Public Const UPDATE_FILE_DEVICE As String = "UPDATE_FILE_DEVICE"
+    Public Const UPDATE_FILE_DEVICE As String = "UPDATE_FILE_DEVICE_STATUS"
     Public Const UPDATE_FILE_SYSTEM As String = "UPDATE_FILE_SYSTEM"
     Public Const UPDATE_FILE_ALERTS_ONLY As String = "UPDATE_FILE_ALERTS_ONLY"
-    Public Const UPDATE_FILE_CAMERA As String = "UPDATE_FILE_CAMERA"
+    Public Const UPDATE_FILE_CAMERA As String = "UPDATE_FILE_CAMERA_STATUS"
     Public Const UPDATE_FILE_CAMERAS_ONLY As String = "UPDATE_FILE_CAMERAS_ONLY"
     Public Const UPDATE_FILE_POWER As String = "UPDATE_FILE_POWER"
     Public Const UPDATE_FILE_CLASS_ALARM As String = "UPDATE_FILE_CLASS_ALARM"

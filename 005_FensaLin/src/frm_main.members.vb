@@ -59,7 +59,7 @@ Partial Public Class frm_main
 
     ''' <summary>The same write-back under the name razberry_sendit uses.</summary>
     Public Sub copy_into_reference_value(ByVal reference_id As Object, ByVal value As Object, ByVal expected_value As Object)
-        get_reference(reference_id, value, "")
+        get_reference(reference_id, value, expected_value)
     End Sub
 
     ''' <summary>Deletes a file; a missing or locked file is left and logged.</summary>
@@ -234,32 +234,6 @@ Partial Public Class frm_main
 
     ' ---- node commands, actions, images --------------------------------------------------------
 
-    Private ReadOnly Property node_commands_file As String
-        Get
-            Return APPLICATION_XML_FILE_PATH & "node_commands.xml"
-        End Get
-    End Property
-
-    ''' <summary>Loads node_commands.xml (one &lt;command&gt; per row, &lt;c0&gt;.. per column) into o_node_commands.</summary>
-    Public Sub read_node_commands_xml()
-        Try
-            If Not File.Exists(node_commands_file) Then Exit Sub
-            Dim doc As New XmlDocument
-            doc.Load(node_commands_file)
-            frm_Data.o_node_commands.Rows.Clear()
-            For Each node As XmlNode In doc.GetElementsByTagName("command")
-                Dim values(frm_Data.o_node_commands.Columns.Count - 1) As Object
-                For c As Integer = 0 To values.Length - 1
-                    Dim cell As XmlNode = node.SelectSingleNode("c" & c)
-                    values(c) = If(cell Is Nothing, "", cell.InnerText)
-                Next
-                frm_Data.o_node_commands.Rows.Add(values)
-            Next
-        Catch ex As Exception
-            log("", "read_node_commands_xml failed: " & ex.Message)
-        End Try
-    End Sub
-
     ''' <summary>Writes o_node_commands to node_commands.xml for the account.</summary>
     Public Sub save_node_commands_xml(ByVal account_id As String)
         Try
@@ -395,7 +369,7 @@ Partial Public Class frm_main
     ''' <summary>
     ''' Relaunches the monitor of each active camera (o_node_list column 27 "-1", column 13 IPCAM
     ''' or IPPCAM) that has no ip_cctv process: its copy UPDATE_PATH\cameras\&lt;col12&gt;\ocv\ip_cctv.exe,
-    ''' which CleanUpCameraMonitors deletes, is taken again from the program's ip_cctv.exe and
+    ''' which CleanUpCameraMonitors deletes, is taken again from APPLICATION_XML_FILE_PATH\ip_cctv.exe and
     ''' started with the command line &lt;encrypted update path&gt;~&lt;col12&gt; that
     ''' CleanUpCameraMonitors reads back.
     ''' </summary>
@@ -408,9 +382,9 @@ Partial Public Class frm_main
                 If camera = "" OrElse camera_monitor_running(camera) Then Continue For
                 Dim folder As String = UPDATE_PATH & "cameras\" & camera & "\ocv\"
                 Dim exe As String = folder & "ip_cctv.exe"
-                If Not File.Exists(exe) AndAlso File.Exists(APPLICATION_XML_FILE_PATH & "ip_cctv.exe") Then
+                If Not File.Exists(exe) AndAlso File.Exists(APPLICATION_XML_FILE_PATH & "\ip_cctv.exe") Then
                     Directory.CreateDirectory(folder)
-                    File.Copy(APPLICATION_XML_FILE_PATH & "ip_cctv.exe", exe)
+                    File.Copy(APPLICATION_XML_FILE_PATH & "\ip_cctv.exe", exe)
                 End If
                 If File.Exists(exe) Then Process.Start(New ProcessStartInfo(exe, ENCRYPTED_UPDATE_PATH & "~" & camera) With {.WindowStyle = ProcessWindowStyle.Minimized})
             Catch ex As Exception

@@ -51,4 +51,31 @@ Partial Public Class generic
             End If
         Next
     End Sub
+
+    Public Shared ReadOnly Property node_commands_file As String
+        Get
+            Return soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\node_commands.xml"
+        End Get
+    End Property
+
+    ''' <summary>Loads node_commands.xml (one &lt;command&gt; per row, &lt;c0&gt;.. per column) into o_node_commands; 005 and 006 start with it.</summary>
+    Public Shared Sub read_node_commands_xml()
+        Try
+            If Not File.Exists(node_commands_file) Then Exit Sub
+            Dim doc As New Xml.XmlDocument
+            doc.Load(node_commands_file)
+            frm_Data.o_node_commands.Rows.Clear()
+            For Each node As Xml.XmlNode In doc.GetElementsByTagName("command")
+                Dim values(frm_Data.o_node_commands.Columns.Count - 1) As Object
+                For c As Integer = 0 To values.Length - 1
+                    Dim cell As Xml.XmlNode = node.SelectSingleNode("c" & c)
+                    values(c) = If(cell Is Nothing, "", cell.InnerText)
+                Next
+                frm_Data.o_node_commands.Rows.Add(values)
+            Next
+        Catch ex As Exception
+            soltazo_logger.log("", "read_node_commands_xml failed: " & ex.Message)
+        End Try
+    End Sub
+
 End Class

@@ -23,6 +23,7 @@ Public Class soltazo_philips
         httpres = httpreq.GetResponse
         Dim reader As StreamReader = New StreamReader(httpres.GetResponseStream)
         Dim line As String = reader.ReadToEnd()
+        httpres.Close()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer
         Dim jsonObj As Object() = serializer.DeserializeObject(line)
         Dim ILine As Dictionary(Of String, Object)
@@ -64,6 +65,7 @@ Public Class soltazo_philips
 
         Dim reader2 As StreamReader = New StreamReader(response.GetResponseStream)
         Dim line2 As String = reader2.ReadToEnd()
+        response.Close()
 
         ' The first and last characters (the array brackets) are removed so that the single object
         ' inside deserializes as philips_hue_user_data_container.
@@ -109,6 +111,7 @@ Public Class soltazo_philips
 
             Dim reader As StreamReader = New StreamReader(httpres.GetResponseStream)
             Dim line As String = reader.ReadToEnd()
+            httpres.Close()
 
             ' The raw reply is saved to a file before parsing, so it stays available even if the
             ' parse below fails.
@@ -268,6 +271,7 @@ Public Class soltazo_philips
 
             Dim reader As StreamReader = New StreamReader(httpres.GetResponseStream)
             Dim line As String = reader.ReadToEnd()
+            httpres.Close()
 
 
             soltazo_general1.save_json_file(line, "philips-hue-data.json")
@@ -423,6 +427,7 @@ Public Class soltazo_philips
 
             Dim reader As StreamReader = New StreamReader(httpres.GetResponseStream)
             Dim line As String = reader.ReadToEnd()
+            httpres.Close()
 
             Select Case subcategory.ToString.ToUpper
                 Case "LIGHT", "LIGHT_1", "LIGHT_2"
@@ -616,6 +621,7 @@ Public Class soltazo_philips
 
         Dim postReader As StreamReader = New StreamReader(objHttpWebResponse.GetResponseStream())
         Dim responseString As String = postReader.ReadToEnd()
+        objHttpWebResponse.Close()
         Return CStr(get_philips_hue_status(responseString))
 
     End Function

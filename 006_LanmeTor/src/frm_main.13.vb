@@ -111,6 +111,7 @@ Partial Public Class frm_main
         End Try
 
         generic.read_controller_xml()
+        generic.read_node_commands_xml()
         initialize_grid()
 
         o_startup.Checked = False

@@ -172,19 +172,22 @@ Partial Public Class frm_main
                         If frm_nodes.o_node_list(27, row_num).Value = "WEBSITE" Then
 
                             ' The URL is the second "~" field of column 4.
-                            Using web_response As HttpWebResponse = CType(WebRequest.Create(CStr(frm_nodes.o_node_list(4, row_num).Value).Split("~"c)(1)).GetResponse(), HttpWebResponse)
-                                ' GetResponse raises a WebException for error statuses instead of
-                                ' returning, so this branch sees only other non-200 replies, and a
-                                ' failing site ends the pass through the outer Catch.
-                                If CInt(web_response.StatusCode) = "200" Then
-                                    frm_nodes.o_node_list(7, row_num).Value = "online"
-                                    frm_nodes.o_node_list(8, row_num).Value = "online"
-                                Else
-                                    frm_nodes.o_node_list(7, row_num).Value = "offline"
-                                    frm_nodes.o_node_list(8, row_num).Value = "no_response"
-                                End If
-                            End Using
-                            ' The time is stamped only after a response came back.
+                            Dim status_code As Integer = 0
+                            Try
+                                Using web_response As HttpWebResponse = CType(WebRequest.Create(CStr(frm_nodes.o_node_list(4, row_num).Value).Split("~"c)(1)).GetResponse(), HttpWebResponse)
+                                    status_code = CInt(web_response.StatusCode)
+                                End Using
+                            Catch web_error As WebException
+                                ' A refused connection or an error status throws: the site is offline.
+                            End Try
+                            If status_code = "200" Then
+                                frm_nodes.o_node_list(7, row_num).Value = "online"
+                                frm_nodes.o_node_list(8, row_num).Value = "online"
+                            Else
+                                frm_nodes.o_node_list(7, row_num).Value = "offline"
+                                frm_nodes.o_node_list(8, row_num).Value = "no_response"
+                            End If
+                            ' The time of each check is stamped.
                             frm_nodes.o_node_list(15, row_num).Value = (Now)
 
                         End If

@@ -52,6 +52,7 @@ Partial Public Class frm_main
             Dim response As HttpWebResponse = DirectCast(req.GetResponse(), HttpWebResponse)
 
             Dim res As String = New StreamReader(response.GetResponseStream()).ReadToEnd
+            response.Close()
 
             ' The outputs are cleared only after a response arrives. If the request fails, the
             ' caller's old values stay. If no entry matches, both stay "" and the result is still

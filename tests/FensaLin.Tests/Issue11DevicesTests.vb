@@ -75,6 +75,7 @@ Public Class Issue11DevicesTests
                             ctx.Response.StatusCode = 405
                         Else
                             Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
+                            ctx.Response.ContentLength64 = bytes.Length ' as a device sends it
                             ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
                         End If
                         ctx.Response.Close()

@@ -154,7 +154,7 @@ Public Class Issue8Tests
 
         File.WriteAllText(update_path & "UPDATE_FILE_CATEGORY_1", "Garage~ALARM_ACTIVE")
         File.WriteAllText(update_path & "UPDATE_FILE_SYSTEM_1", "ALARM_INACTIVE")
-        File.WriteAllText(update_path & "UPDATE_FILE_CAMERA_1", "ALARM_ACTIVE")
+        File.WriteAllText(update_path & frm_main.UPDATE_FILE_CAMERA & "_1", "ALARM_ACTIVE")
         File.WriteAllText(update_path & "UPDATE_FILE_HEARTBEAT_ONLY", frm_main.text_11)
         File.WriteAllText(update_path & "UPDATE_FILE_LOG_1", "front door")
         File.WriteAllText(update_path & "UPDATE_FILE_ACTION_1", "door_open")
@@ -184,6 +184,14 @@ Public Class Issue8Tests
         run("ProcessUpdateFiles", New Object)
         Assert.Equal(log_rows, data.o_log_list.Rows.Count)
         Assert.Equal(frm_main.ARMED_STATUS_ALARMED, data.o_node_list(50, node).Value)
+
+        ' A device command file reaches its own branch (no other token is part of its name), and
+        ' the camera pass leaves the CAMERAS_ONLY file for the other programs.
+        add_row(data.o_event_list, 0, "Gate event", 13, "G1", 27, "gate_cmd", 30, "")
+        File.WriteAllText(update_path & frm_main.UPDATE_FILE_DEVICE_CMD & "_1", "gate_cmd")
+        run("ProcessUpdateFiles", New Object)
+        Assert.Contains("gate_cmd" & frm_main.text_22, form.o_action_list.Items.Cast(Of Object).Select(Function(o) CStr(o)))
+        Assert.True(File.Exists(update_path & "UPDATE_FILE_CAMERAS_ONLY"))
     End Sub
 
     ' Job 2: a $SOLTAZO- package updates its node and queues an admin message when
@@ -309,6 +317,8 @@ Public Class Issue8Tests
     Public Sub CameraCleanUpRestartsCamerasWithoutMonitor()
         soltazo_public_variables.CAMERAS_ENABLED = -1
         make_placeholder(app_path & "ip_cctv.exe", "ip_cctv")
+        ' As set_path leaves it: the program folder without a trailing separator.
+        soltazo_public_variables.APPLICATION_XML_FILE_PATH = app_path.TrimEnd(Path.DirectorySeparatorChar)
         add_row(data.o_node_list, 0, "Yard", 12, "cam1", 13, "IPCAM", 27, "-1")
         add_row(data.o_node_list, 0, "Gate", 12, "cam2", 13, "IPPCAM", 27, "-1")
         Dim stale As String = Path.Combine(update_path, "cameras", "cam1", "ocv", "ip_cctv.exe")

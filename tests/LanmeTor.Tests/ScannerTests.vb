@@ -111,6 +111,7 @@ Public Class ScannerTests
                                              Dim ctx As HttpListenerContext = listener.EndGetContext(pending)
                                              Dim sent As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
                                              Dim body() As Byte = Text.Encoding.UTF8.GetBytes(answer(ctx.Request.RawUrl, sent))
+                                             ctx.Response.ContentLength64 = body.Length ' as a device sends it
                                              ctx.Response.OutputStream.Write(body, 0, body.Length)
                                              ctx.Response.Close()
                                          Catch ex As Exception
@@ -141,7 +142,11 @@ Public Class ScannerTests
         Dim exe As String = GetType(frm_main).Assembly.Location
         Dim scanned As String = Path.Combine(folder, "scanned_data.xml")
         File.WriteAllText(Path.Combine(folder, "!!SCANNER_BACKUP.1"), "")
-        File.WriteAllText(scanned, "<scanned_data><node><c0>N1</c0><c4>R1</c4><c7>OPEN</c7></node></scanned_data>")
+        File.WriteAllText(scanned, "<scanned_data><node><c0>N1</c0><c3>SWITCH</c3><c4>R1</c4><c7>OPEN</c7><c47>MAKER</c47><c48>M1</c48><c51>T</c51></node></scanned_data>")
+        ' Load reads the node commands from the program folder; a pending "on" is then mapped by them.
+        Dim commands As String = Path.Combine(Path.GetDirectoryName(exe), "node_commands.xml")
+        File.WriteAllText(commands, "<node_commands><command><c0>X</c0><c2>MAKER</c2><c3>M1</c3><c4>SWITCH</c4><c13>On|ON~Off|OFF</c13></command></node_commands>")
+        run(New frm_main(), "save_cmd_status", "R1", "on", "On", update_path, "", "")
         service_running("SOLTAZO\Scanner")
         Dim watchdog As String = Path.Combine(folder, "SOLTAZO_Watchdog")
         File.Copy("/bin/sleep", watchdog)
@@ -168,7 +173,9 @@ Public Class ScannerTests
         Dim n1 As XmlNode = scanned_nodes(scanned)("N1")
         Assert.Equal("OPEN", n1("c16").InnerText)
         Assert.Equal("First Scan", n1("c36").InnerText)
+        Assert.Equal({"ON", "On"}, {n1("c7").InnerText, n1("c8").InnerText})
         scanner.Kill()
+        File.Delete(commands)
 
         ' Without the scanner service the program ends by itself.
         File.Delete(Path.Combine(folder, "services", "SOLTAZO", "SCANNER.state"))
@@ -277,9 +284,12 @@ Public Class ScannerTests
             Dim form As New frm_main()
             Dim status As Object = "", reachable As Object = ""
             Dim m As MethodInfo = GetType(frm_main).GetMethod("get_hue_data", BindingFlags.Instance Or BindingFlags.NonPublic)
-            Dim args() As Object = {"LIGHT", "TOKEN", "http://127.0.0.1:" & port & "/lights", "AA-1", "", status, reachable}
-            Assert.Equal("OK", m.Invoke(form, args))
-            Assert.Equal({"200", "TRUE"}, {args(5), args(6)})
+            Dim args() As Object = Nothing
+            For read As Integer = 1 To 4 ' each response is closed, so every read gets a connection
+                args = {"LIGHT", "TOKEN", "http://127.0.0.1:" & port & "/lights", "AA-1", "", status, reachable}
+                Assert.Equal("OK", m.Invoke(form, args))
+                Assert.Equal({"200", "TRUE"}, {args(5), args(6)})
+            Next
             args = {"TEMPERATURE", "TOKEN", "http://127.0.0.1:" & port & "/sensors", "bb-2", "ZLLTemperature", status, reachable}
             Assert.Equal("OK", m.Invoke(form, args))
             Assert.Equal({"2150", "FALSE"}, {args(5), args(6)})
@@ -388,13 +398,16 @@ Public Class ScannerTests
     End Sub
 
     <Fact>
-    Public Sub WebsiteNodeIsOnline()
+    Public Sub WebsiteNodesAreOnlineOrOffline()
         Dim port As Integer = free_port()
         data.o_node_list.Rows.Add(node("W1", 4, "W1~http://127.0.0.1:" & port & "/", 27, "WEBSITE"))
+        data.o_node_list.Rows.Add(node("W2", 4, "W2~http://127.0.0.1:" & free_port() & "/", 27, "WEBSITE"))
+        data.o_node_list.Rows.Add(node("W3", 4, "W3~http://127.0.0.1:" & port & "/", 27, "WEBSITE"))
         Using site As IDisposable = serve(port, Function(url, sent) "hello")
             run(New frm_main(), "delete_completed_keyboarding")
         End Using
-        Assert.Equal({"online", "online"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value})
+        ' A refused connection marks its node offline and the pass goes on.
+        Assert.Equal({"online", "online", "offline", "no_response", "online", "online"}, Enumerable.Range(0, 3).SelectMany(Function(r) {data.o_node_list(7, r).Value, data.o_node_list(8, r).Value}))
         Assert.IsType(Of Date)(data.o_node_list(15, 0).Value)
     End Sub
 

@@ -171,6 +171,16 @@ Public Class PellaNixTests
         Assert.True(File.Exists(unchanged))
         Assert.False(File.Exists(changed) OrElse File.Exists(request))
 
+        ' A download that fails is no picture: no marker is written and the capture time stays.
+        File.Delete(unchanged)
+        File.WriteAllText(request, "")
+        form.get_image_url = "http://127.0.0.1:" & free_port() & "/snap.jpg"
+        nodes(15, 0).Value = "2020-01-01 00:00:00"
+        GetType(frm_main).GetMethod("scan_camera", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {Nothing, EventArgs.Empty})
+        form.t_scan_camera.Enabled = False
+        Assert.False(File.Exists(unchanged))
+        Assert.Equal("2020-01-01 00:00:00", nodes(15, 0).Value)
+
         ' With the service stopped the program ends at its first scan.
         WriteSetup({CameraNode()}, camera & "/snap.jpg", "Stopped")
         Dim stopped As Process = StartProgram("cam1")
@@ -195,7 +205,9 @@ Public Class PellaNixTests
 
         Dim camera As String = StartCamera(AddressOf AnswerWithAuthentication).Replace("http://", "http://user:pw@")
         Dim basic As New frm_main With {.log_level = ""}
-        Assert.Equal("basic page", basic.get_url_content(camera & "/basic"))
+        For call_number As Integer = 1 To 3 ' each response is closed, so the third call still gets a connection
+            Assert.Equal("basic page", basic.get_url_content(camera & "/basic"))
+        Next
         Assert.Equal("Basic", basic.AUTH_METHOD)
         Dim digest As New frm_main With {.log_level = ""}
         Assert.Equal("digest page", digest.get_url_content(camera & "/digest"))
@@ -225,6 +237,7 @@ Public Class PellaNixTests
             ctx.Response.StatusCode = 401
         Else
             Dim bytes As Byte() = Encoding.UTF8.GetBytes(body)
+            ctx.Response.ContentLength64 = bytes.Length ' as a camera sends it
             ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
         End If
     End Sub
