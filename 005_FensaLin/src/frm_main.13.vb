@@ -105,8 +105,8 @@ check_all:
         Try
 
 
-            ' The address check is the setting IP_CHECK_URL, by default this machine.
-            Dim ReportString As String = If(Environment.GetEnvironmentVariable("IP_CHECK_URL"), "http://127.0.0.1/") & "?format=xml&ipv4=" & MyIPAddress & "&callback=parseData"
+            ' The setting IP_CHECK_URL points the address check elsewhere (runs and tests).
+            Dim ReportString As String = If(Environment.GetEnvironmentVariable("IP_CHECK_URL"), "https://api.ipify.org") & "?format=xml&ipv4=" & MyIPAddress & "&callback=parseData"
             Dim MyRequest As HttpWebRequest = DirectCast(WebRequest.Create(ReportString), HttpWebRequest)
             Dim MyResponse As HttpWebResponse = DirectCast(MyRequest.GetResponse(), HttpWebResponse)
             Dim ResponseStream As Stream = MyResponse.GetResponseStream()

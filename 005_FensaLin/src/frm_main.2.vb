@@ -162,7 +162,7 @@ Partial Public Class frm_main
                                     Call log_sync_event(result, NodeGrid.o_controller_list.Item(2, i).Value)
                                 End If
                             Case "FALSE"
-                                POST = System.Net.WebRequest.Create("http://" & If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost") & "/soltazo_private_variables.json")
+                                POST = System.Net.WebRequest.Create("http://" & LOCAL_HTTP_HOST & "/soltazo_private_variables.json")
                                 POST.Method = "GET"
                                 POST.Headers("requester_id") = "SOLTAZO Monitor v" & NodeGrid.o_controller_list.Item(6, i).Value
                                 POST.Timeout = 2000

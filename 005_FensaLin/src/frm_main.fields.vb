@@ -71,14 +71,6 @@ Partial Public Class frm_main
     Public Const text_60 As String = "text_60"
     Public Const text_99 As String = "text_99"
 
-    ' The cloud ping's host (host[:port]): the setting CLOUD_STATUS_HOST, read at each ping, by
-    ' default this machine.
-    Public Shared ReadOnly Property CLOUD_STATUS_HOST As String
-        Get
-            Return If(Environment.GetEnvironmentVariable("CLOUD_STATUS_HOST"), "127.0.0.1:8080")
-        End Get
-    End Property
-
     ' Account tables read at start-up: tz (account, enterprise, site), node_cnt (account, node, count).
     Public tz(999, 2) As String
     Public node_cnt(999, 2) As String

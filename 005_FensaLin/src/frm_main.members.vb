@@ -338,18 +338,17 @@ Partial Public Class frm_main
     End Sub
 
     ''' <summary>
-    ''' The current address of a Hue bridge: the local bridge list (the setting LOCAL_HTTP_HOST, by
-    ''' default this machine's port 80) at /api/nupnp answers [{"id", "internalipaddress"}], and the
-    ''' entry whose id is the controller's uuid (column 1 of the row whose column 0 is controller_id)
-    ''' gives ip. ip is "" when no entry matches or the list cannot be read (the caller then keeps
-    ''' the stored address).
+    ''' The current address of a Hue bridge: the local bridge list (LOCAL_HTTP_HOST) at /api/nupnp
+    ''' answers [{"id", "internalipaddress"}], and the entry whose id is the controller's uuid
+    ''' (column 1 of the row whose column 0 is controller_id) gives ip. ip is "" when no entry
+    ''' matches or the list cannot be read (the caller then keeps the stored address).
     ''' </summary>
     Public Sub update_bridge_ip_address(ByVal controller_id As Object, ByRef ip As Object)
         ip = ""
         For r As Integer = 0 To frm_Data.o_controller_list.Rows.Count - 1
             If "" & frm_Data.o_controller_list(0, r).Value = "" & controller_id Then
                 Dim uuid As String = ("" & frm_Data.o_controller_list(1, r).Value).Trim.ToUpper
-                Dim reply As String = get_url_content("http://" & If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost:80") & "/api/nupnp", "HUE", "", "")
+                Dim reply As String = get_url_content("http://" & LOCAL_HTTP_HOST & "/api/nupnp", "HUE", "", "")
                 If uuid = "" OrElse Not reply.TrimStart.StartsWith("[") Then Exit Sub
                 For Each bridge As Newtonsoft.Json.Linq.JToken In Newtonsoft.Json.Linq.JArray.Parse(reply)
                     If ("" & CStr(bridge("id"))).Trim.ToUpper = uuid AndAlso "" & CStr(bridge("internalipaddress")) <> "" Then ip = CStr(bridge("internalipaddress"))

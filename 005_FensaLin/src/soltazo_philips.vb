@@ -14,8 +14,7 @@ Public Class soltazo_philips
     ''' </summary>
     Public Shared Function get_access_token() ' phillips hue function
         Dim device_name As String() = New String(99) {}
-        ' The local endpoint is the setting LOCAL_HTTP_HOST (host[:port]), by default this machine's port 80.
-        Dim local_host As String = If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost:80")
+        Dim local_host As String = soltazo_public_variables.LOCAL_HTTP_HOST
         Dim httpreq As HttpWebRequest = WebRequest.Create("http://" & local_host & "/api/")
         httpreq.Method = "GET"
         httpreq.Timeout = 2000
@@ -99,7 +98,7 @@ Public Class soltazo_philips
             Dim SOLTAZO_ADMIN_DBO As New SqlConnection(common_database.SOLTAZO_ADMIN_CONNECTIONSTRING)
             SOLTAZO_ADMIN_DBO.Open()
 
-            Dim httpreq As HttpWebRequest = WebRequest.Create("http://" & If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost:80") & "/api/")
+            Dim httpreq As HttpWebRequest = WebRequest.Create("http://" & soltazo_public_variables.LOCAL_HTTP_HOST & "/api/")
             httpreq.Method = "GET"
 
             httpreq.Headers("Authorization") = "Bearer " & access_token

@@ -55,8 +55,7 @@ Partial Public Class soltazo_general1
         ' Check Cloud Status
         If Dns.GetHostName().ToUpper <> "DEVBOX-01" Then
 
-            ' The status host is the setting CLOUD_STATUS_HOST (host[:port]), by default this machine.
-            Dim status_url As String = "http://" & If(Environment.GetEnvironmentVariable("CLOUD_STATUS_HOST"), "127.0.0.1") & "/status"
+            Dim status_url As String = "http://" & soltazo_public_variables.CLOUD_STATUS_HOST & "/status"
             Dim status_data As String = get_http_status(status_url)
 
             If get_http_status(status_url) = "0" Then

@@ -65,6 +65,21 @@ Public Class soltazo_public_variables
     Public Shared LAST_PASSWORD As String
     Public Shared CONNECTION_COUNT As Integer
 
+    ' Settings (host[:port]) that point fixed addresses elsewhere, each read here with its one
+    ' default: the cloud host of 005's ping and of check_cloud_status, and the local HTTP endpoint
+    ' (the Hue /api/ lists, soltazo_private_variables.json).
+    Public Shared ReadOnly Property CLOUD_STATUS_HOST As String
+        Get
+            Return If(Environment.GetEnvironmentVariable("CLOUD_STATUS_HOST"), "127.0.0.1:8080")
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property LOCAL_HTTP_HOST As String
+        Get
+            Return If(Environment.GetEnvironmentVariable("LOCAL_HTTP_HOST"), "localhost")
+        End Get
+    End Property
+
     ''' <summary>
     ''' Sets APPLICATION_XML_FILE_PATH and the pair UPDATE_PATH and ENCRYPTED_UPDATE_PATH, then
     ''' creates the messages, FTP inbound and logs folders. Every path in the pair is derived in

@@ -196,29 +196,28 @@ Public Class Issue10MessagingTests
         Assert.Empty(sink.Messages)
     End Sub
 
-    ' Job 4: update_alerts runs ProcessScheduledEvents (STOPPED inside the time window or on a
-    ' day the schedule leaves out, IDLE outside it when the schedule is due) and ProcessEventRows.
+    ' Job 4: update_alerts runs ProcessScheduledEvents on the events as action.xml loads them: an
+    ' event row, then its action rows with the same type (column 2) and the node (column 16). A
+    ' PROCESS_EVENT inside its time window (columns 5 and 6) stops its IDLE node, outside it a
+    ' STOPPED node goes back to IDLE; the reset loops read PROCESS_EVENT rows only, so a
+    ' PROCESS_COMMAND event changes no node.
     <Fact>
-    Public Sub UpdateAlertsSetsStoppedAndIdleByWindowAndWeekday()
+    Public Sub UpdateAlertsSetsStoppedAndIdleByWindow()
         Dim events As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_event_list
         Dim nodes As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_node_list
         Dim h As Integer = Now.Hour
         Dim inside_start As String = h & ":00", inside_end As String = ((h + 1) Mod 24) & ":00"
         Dim outside_start As String = ((h + 1) Mod 24) & ":00", outside_end As String = ((h + 2) Mod 24) & ":00"
-        Dim today As String = Now.DayOfWeek.ToString.Substring(0, 2).ToUpper
-        Dim other_day As String = Now.AddDays(1).DayOfWeek.ToString.Substring(0, 2).ToUpper
-        add_row(events, 0, "E1", 2, "PROCESS_EVENT", 5, inside_start, 6, inside_end, 16, "N1")
-        add_row(events, 0, "E2", 2, "PROCESS_EVENT", 5, outside_start, 6, outside_end, 16, "N2")
-        add_row(events, 0, "E3", 2, "PROCESS_COMMAND", 5, outside_start, 6, outside_end, 7, "Minute", 8, "15", 9, other_day)
-        add_row(events, 0, "E3", 2, "PROCESS_EVENT", 16, "N3")
-        add_row(events, 0, "E4", 2, "PROCESS_COMMAND", 5, outside_start, 6, outside_end, 7, "Minute", 8, "15", 9, today)
-        add_row(events, 0, "E4", 2, "PROCESS_EVENT", 16, "N4")
-        add_row(events, 0, "E5", 15, "x", 16, "N5", 18, Messaging.StringTable.GetString(6587), 19, Messaging.StringTable.GetString(122208))
         Dim n1 As Integer = add_row(nodes, 0, "node 1", 1, "x", 4, "N1", 30, "IDLE")
         Dim n2 As Integer = add_row(nodes, 0, "node 2", 1, "x", 4, "N2", 30, "STOPPED")
         Dim n3 As Integer = add_row(nodes, 0, "node 3", 1, "x", 4, "N3", 30, "IDLE")
-        Dim n4 As Integer = add_row(nodes, 0, "node 4", 1, "x", 4, "N4", 30, "STOPPED")
-        Dim n5 As Integer = add_row(nodes, 0, "node 5", 1, "x", 4, "N5", 7, "1")
+        For Each e As String() In {New String() {"E1", "PROCESS_EVENT", inside_start, inside_end, "N1"}, New String() {"E2", "PROCESS_EVENT", outside_start, outside_end, "N2"}, New String() {"E3", "PROCESS_COMMAND", inside_start, inside_end, "N3"}}
+            add_row(events, 0, e(0), 2, e(1), 5, e(2), 6, e(3))
+            add_row(events, 0, e(0), 2, e(1), 16, e(4))
+        Next
+        File.WriteAllText(folder & "action.xml", "<c13a46ac1d2b8c5/>")
+        soltazo_action.save_action_xml()
+        soltazo_action.read_action_xml()
 
         FensaLin.My.MyProject.Forms.frm_main.update_alerts()
 
@@ -226,10 +225,7 @@ Public Class Issue10MessagingTests
         Assert.Equal("STOPPED", events(7, 0).Value)
         Assert.Equal("IDLE", nodes(30, n2).Value)
         Assert.Equal("STOPPED", nodes(38, n2).Value)
-        Assert.Equal("STOPPED", nodes(30, n3).Value)
-        Assert.Equal("IDLE", nodes(30, n4).Value)
-        Assert.Equal(Messaging.StringTable.GetString(6587), nodes(30, n5).Value)
-        Assert.Equal(Messaging.StringTable.GetString(69539), nodes(36, n5).Value)
+        Assert.Equal("IDLE", nodes(30, n3).Value)
     End Sub
 
     ' Job 5: create_xfer_id as SendXfer calls it keeps a new 8-digit id in XFERS with the

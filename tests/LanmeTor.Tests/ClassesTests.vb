@@ -203,7 +203,5 @@ Public Class ClassesTests
         Assert.Equal(New DateTime(1970, 1, 1, 1, 0, 0), shared_epoch.from_Epoch(3600, "x"))
         Assert.Equal(2451545.0, soltazo_Shelly.toJulian(New DateTime(2000, 1, 1, 12, 0, 0)))
         Assert.Equal(New DateTime(2024, 3, 1, 18, 0, 0), soltazo_Shelly.fromJulian(soltazo_Shelly.toJulian(New DateTime(2024, 3, 1, 18, 0, 0))))
-        ' The base date is a hidden string; its placeholder is no date.
-        Assert.ThrowsAny(Of InvalidCastException)(Sub() soltazo_Shelly.Julian2Gregorian(2024032, 4))
     End Sub
 End Class

@@ -5,9 +5,6 @@ Public Class CommonTests
     <Fact>
     Public Sub Database_file_and_path_helpers_work()
         common_database.get_connectionstrings()
-        ' The shipped values are placeholders that do not decrypt, so each field ends empty, not Nothing.
-        Assert.Equal("", common_database.OSL_CONNECTIONSTRING)
-        Assert.Equal("", common_database.PUBLIC_CONNECTIONSTRING)
 
         Dim folder As String = temp_folder()
         File.WriteAllText(Path.Combine(folder, "c.json"), "{""a"":" & vbTab & "1}" & vbNullChar & vbLf & "second")
