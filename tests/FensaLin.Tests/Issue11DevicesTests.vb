@@ -1,9 +1,7 @@
 Imports System.Collections.Concurrent
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
-Imports System.Threading
 Imports FensaLin
 Imports Messaging.Forms2.AlertGridHolder
 Imports Mono.Data.Sqlite
@@ -45,45 +43,21 @@ Public Class Issue11DevicesTests
     End Sub
 
     ' A server on 127.0.0.1:port; answer gets (method, unescaped path and query, body) and returns
-    ' the reply, Nothing for 405. Each request is kept as "METHOD path body requester_id". A device
-    ' port that the product fixes (8081, 8083) may be held by another part's test for a while.
+    ' the reply, Nothing for 405. Each request is kept as "METHOD path body requester_id".
     Private Sub serve(ByVal port As Integer, ByVal answer As Func(Of String, String, String, String))
-        Dim listener As HttpListener
-        Dim limit As DateTime = Now.AddSeconds(90)
-        Do
-            listener = New HttpListener
-            listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-            Try
-                listener.Start()
-                Exit Do
-            Catch ex As Exception When Now < limit
-                listener.Close()
-                Thread.Sleep(500)
-            End Try
-        Loop
-        listeners.Add(listener)
-        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
-        Dim serve As AsyncCallback = Nothing
-        serve = Sub(pending)
-                    Try
-                        Dim ctx = listener.EndGetContext(pending)
-                        Dim body As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
-                        Dim target As String = Uri.UnescapeDataString(ctx.Request.RawUrl)
-                        requests.Enqueue(ctx.Request.HttpMethod & " " & target & " " & body & " " & ctx.Request.Headers("requester_id"))
-                        Dim reply As String = answer(ctx.Request.HttpMethod, target, body)
-                        If reply Is Nothing Then
-                            ctx.Response.StatusCode = 405
-                        Else
-                            Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
-                            ctx.Response.ContentLength64 = bytes.Length ' as a device sends it
-                            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                        End If
-                        ctx.Response.Close()
-                        listener.BeginGetContext(serve, Nothing)
-                    Catch ex As Exception
-                    End Try
-                End Sub
-        listener.BeginGetContext(serve, Nothing)
+        listeners.Add(serve_http(port, Sub(ctx)
+                                           Dim body As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
+                                           Dim target As String = Uri.UnescapeDataString(ctx.Request.RawUrl)
+                                           requests.Enqueue(ctx.Request.HttpMethod & " " & target & " " & body & " " & ctx.Request.Headers("requester_id"))
+                                           Dim reply As String = answer(ctx.Request.HttpMethod, target, body)
+                                           If reply Is Nothing Then
+                                               ctx.Response.StatusCode = 405
+                                           Else
+                                               Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
+                                               ctx.Response.ContentLength64 = bytes.Length ' as a device sends it
+                                               ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                                           End If
+                                       End Sub))
     End Sub
 
     Private Function run(ByVal name As String, ParamArray args() As Object) As Object

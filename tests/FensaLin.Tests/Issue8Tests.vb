@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Threading
 Imports FensaLin
@@ -108,34 +107,19 @@ Public Class Issue8Tests
     ' and action (event grid) files; a cloud command file is sent on through bridge_sendit.
     <Fact>
     Public Sub UpdateFilePassAppliesEachFileOnceAndSendsCloudCommands()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
+        Dim port As Integer = free_port()
         Dim requests As New List(Of String)
-        Dim http As New HttpListener
-        http.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        http.Start()
         ' The device takes the value a command names and answers a status query (no value) with it.
-        ' Requests are answered one at a time in callbacks, so no thread stays blocked in the listener.
         Dim current As String = ""
-        Dim serve As AsyncCallback = Nothing
-        serve = Sub(pending)
-                    Try
-                        Dim ctx = http.EndGetContext(pending)
-                        SyncLock requests
-                            requests.Add(ctx.Request.Url.AbsolutePath)
-                        End SyncLock
-                        Dim parts() As String = ctx.Request.Url.AbsolutePath.TrimEnd("/"c).Split("/"c)
-                        If parts(parts.Length - 1) <> "command" Then current = parts(parts.Length - 1)
-                        Dim body = Text.Encoding.ASCII.GetBytes(current)
-                        ctx.Response.OutputStream.Write(body, 0, body.Length)
-                        ctx.Response.Close()
-                        http.BeginGetContext(serve, Nothing)
-                    Catch ex As Exception
-                    End Try
-                End Sub
-        http.BeginGetContext(serve, Nothing)
+        Dim http As HttpListener = serve_http(port, Sub(ctx)
+                                                        SyncLock requests
+                                                            requests.Add(ctx.Request.Url.AbsolutePath)
+                                                        End SyncLock
+                                                        Dim parts() As String = ctx.Request.Url.AbsolutePath.TrimEnd("/"c).Split("/"c)
+                                                        If parts(parts.Length - 1) <> "command" Then current = parts(parts.Length - 1)
+                                                        Dim body = Text.Encoding.ASCII.GetBytes(current)
+                                                        ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                                    End Sub)
 
         Dim node As Integer = add_row(data.o_node_list, 0, "Garage door", 4, "ref1", 23, "Garage")
         Dim category As Integer = add_row(data.o_category_list, 0, "Garage")

@@ -122,23 +122,11 @@ Public Class Issue9SettingsTests
     ' Temp_controllers.xml replaces the table once.
     <Fact>
     Public Sub ControllersLoadAndHueAddressSavedBack()
-        Dim listener As New System.Net.HttpListener
         Dim port As Integer = free_port()
-        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        listener.Start()
-        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
-        Dim serve As AsyncCallback = Nothing
-        serve = Sub(pending)
-                    Try
-                        Dim ctx = listener.EndGetContext(pending)
-                        Dim body = Text.Encoding.ASCII.GetBytes(If(ctx.Request.Url.AbsolutePath = "/api/nupnp", "[{""id"":""001788fffe0a"",""internalipaddress"":""127.0.0.1""}]", "[]"))
-                        ctx.Response.OutputStream.Write(body, 0, body.Length)
-                        ctx.Response.Close()
-                        listener.BeginGetContext(serve, Nothing)
-                    Catch ex As Exception
-                    End Try
-                End Sub
-        listener.BeginGetContext(serve, Nothing)
+        Dim listener As System.Net.HttpListener = serve_http(port, Sub(ctx)
+                                                                       Dim body = Text.Encoding.ASCII.GetBytes(If(ctx.Request.Url.AbsolutePath = "/api/nupnp", "[{""id"":""001788fffe0a"",""internalipaddress"":""127.0.0.1""}]", "[]"))
+                                                                       ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                                                   End Sub)
         Environment.SetEnvironmentVariable("LOCAL_HTTP_HOST", "127.0.0.1:" & port)
         Try
             File.WriteAllText(folder & "controllers.xml", "<controllers>" & article("HUE1", "001788FFFE0A", "127.0.0.9", "Hall bridge", "DEVICE_HUE", "Philips") & article("HUE2", "OTHER", "127.0.0.6", "Attic bridge", "DEVICE_HUE", "Philips") & article("ZW1", "u2", "127.0.0.8", "Z-Wave", "DEVICE_ZWAVE", "Maker") & "</controllers>")

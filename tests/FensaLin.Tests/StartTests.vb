@@ -34,23 +34,11 @@ Public Class StartTests
 
         Dim port As Integer = free_port()
         Dim pings As Integer = 0
-        Dim listener As New HttpListener
-        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        listener.Start()
-        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
-        Dim serve As AsyncCallback = Nothing
-        serve = Sub(pending)
-                    Try
-                        Dim ctx = listener.EndGetContext(pending)
-                        If ctx.Request.Url.AbsolutePath = "/ping" Then Interlocked.Increment(pings)
-                        Dim body = Text.Encoding.ASCII.GetBytes("IT WORKED")
-                        ctx.Response.OutputStream.Write(body, 0, body.Length)
-                        ctx.Response.Close()
-                        listener.BeginGetContext(serve, Nothing)
-                    Catch ex As Exception
-                    End Try
-                End Sub
-        listener.BeginGetContext(serve, Nothing)
+        Dim listener As HttpListener = serve_http(port, Sub(ctx)
+                                                            If ctx.Request.Url.AbsolutePath = "/ping" Then Interlocked.Increment(pings)
+                                                            Dim body = Text.Encoding.ASCII.GetBytes("IT WORKED")
+                                                            ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                                        End Sub)
 
         Dim start As New ProcessStartInfo("mono", """" & GetType(frm_main).Assembly.Location & """")
         start.UseShellExecute = False

@@ -102,27 +102,15 @@ Public Class ClassesTests
 
     ' A local Shelly cloud: answers each request with 200 and keeps what it was sent.
     Private Function serve(ByVal requests As List(Of String)) As String
-        Dim url As String = "http://127.0.0.1:" & free_port() & "/"
-        listener = New HttpListener()
-        listener.Prefixes.Add(url)
-        listener.Start()
-        ' Requests are answered in callbacks, so no thread stays blocked in the listener.
-        Dim handle As AsyncCallback = Nothing
-        handle = Sub(pending)
-                     Try
-                         Dim ctx = listener.EndGetContext(pending)
-                         SyncLock requests
-                             requests.Add(ctx.Request.HttpMethod & " " & ctx.Request.Url.AbsolutePath & " " & New StreamReader(ctx.Request.InputStream).ReadToEnd())
-                         End SyncLock
-                         Dim answer = Text.Encoding.UTF8.GetBytes("{}")
-                         ctx.Response.OutputStream.Write(answer, 0, answer.Length)
-                         ctx.Response.Close()
-                         listener.BeginGetContext(handle, Nothing)
-                     Catch ex As Exception
-                     End Try
-                 End Sub
-        listener.BeginGetContext(handle, Nothing)
-        Return url
+        Dim port As Integer = free_port()
+        listener = serve_http(port, Sub(ctx)
+                                        SyncLock requests
+                                            requests.Add(ctx.Request.HttpMethod & " " & ctx.Request.Url.AbsolutePath & " " & New StreamReader(ctx.Request.InputStream).ReadToEnd())
+                                        End SyncLock
+                                        Dim answer = Text.Encoding.UTF8.GetBytes("{}")
+                                        ctx.Response.OutputStream.Write(answer, 0, answer.Length)
+                                    End Sub)
+        Return "http://127.0.0.1:" & port & "/"
     End Function
 
     <Fact>

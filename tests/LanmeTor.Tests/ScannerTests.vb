@@ -38,12 +38,6 @@ Public Class ScannerTests
         End Try
     End Sub
 
-    Private Shared ReadOnly Property data As frm_Data
-        Get
-            Return LanmeTor.My.MyProject.Forms.frm_Data
-        End Get
-    End Property
-
     ' Marks a service of the service-manager stand-in running (name as the code gives it).
     Private Sub service_running(ByVal name As String)
         Dim file_name As String = Path.Combine(folder, "services", name.Replace("\", "/").ToUpperInvariant() & ".state")
@@ -64,19 +58,6 @@ Public Class ScannerTests
         Return RijndaelSimple.Encrypt(text, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize)
     End Function
 
-    ' A node row of 63 cells: column 0 the name, the given cells set, the others "".
-    Private Shared Function node(ByVal name As String, ParamArray cells() As Object) As Object()
-        Dim row(62) As Object
-        For c As Integer = 0 To 62
-            row(c) = ""
-        Next
-        row(0) = name
-        For i As Integer = 0 To cells.Length - 1 Step 2
-            row(CInt(cells(i))) = cells(i + 1)
-        Next
-        Return row
-    End Function
-
     ' A test's server. It stays open to the end of the run: Mono 6.8 can crash when the test domain
     ' unloads after an HttpListener was closed. (FensaLin's tests wait for the fixed port 8083.)
     Private Class server
@@ -88,44 +69,14 @@ Public Class ScannerTests
 
     ' A local HTTP server on 127.0.0.1:port that answers each request with answer(raw url, body).
     Private Shared Function serve(ByVal port As Integer, ByVal answer As Func(Of String, String, String)) As IDisposable
-        Dim listener As New HttpListener()
-        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        For attempt As Integer = 1 To 60 ' another test run may hold the port for a while
-            Try
-                listener.Start()
-                Exit For
-            Catch ex As Exception
-                listener = New HttpListener()
-                listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-                Thread.Sleep(1000)
-            End Try
-        Next
-        ' Polls, so the thread ends soon after the listener stops.
-        Dim worker As New Thread(Sub()
-                                     While listener.IsListening
-                                         Try
-                                             Dim pending As IAsyncResult = listener.BeginGetContext(Nothing, Nothing)
-                                             While Not pending.AsyncWaitHandle.WaitOne(100)
-                                                 If Not listener.IsListening Then Exit Sub
-                                             End While
-                                             Dim ctx As HttpListenerContext = listener.EndGetContext(pending)
-                                             Dim sent As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
-                                             Dim body() As Byte = Text.Encoding.UTF8.GetBytes(answer(ctx.Request.RawUrl, sent))
-                                             ctx.Response.ContentLength64 = body.Length ' as a device sends it
-                                             ctx.Response.OutputStream.Write(body, 0, body.Length)
-                                             ctx.Response.Close()
-                                         Catch ex As Exception
-                                         End Try
-                                     End While
-                                 End Sub)
-        worker.IsBackground = True
-        worker.Start()
+        Dim listener As HttpListener = serve_http(port, Sub(ctx)
+                                                            Dim sent As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
+                                                            Dim body() As Byte = Text.Encoding.UTF8.GetBytes(answer(ctx.Request.RawUrl, sent))
+                                                            ctx.Response.ContentLength64 = body.Length ' as a device sends it
+                                                            ctx.Response.OutputStream.Write(body, 0, body.Length)
+                                                        End Sub)
         Return New server With {.listener = listener}
     End Function
-
-    Private Shared Sub run(ByVal form As frm_main, ByVal method As String, ParamArray args() As Object)
-        GetType(frm_main).GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(form, args)
-    End Sub
 
     Private Shared Function scanned_nodes(ByVal file_name As String) As Dictionary(Of String, XmlNode)
         Dim doc As New XmlDocument()

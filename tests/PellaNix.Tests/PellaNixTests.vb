@@ -42,21 +42,7 @@ Public Class PellaNixTests
     ' The camera stand-in: answers every request through handler, on a free local port.
     Private Function StartCamera(ByVal handler As Action(Of HttpListenerContext)) As String
         Dim port As Integer = free_port()
-        listener = New HttpListener()
-        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        listener.Start()
-        ' Requests are answered in callbacks, so no thread stays blocked in the listener once it is closed.
-        Dim serve As AsyncCallback = Nothing
-        serve = Sub(pending)
-                    Try
-                        Dim ctx As HttpListenerContext = listener.EndGetContext(pending)
-                        handler(ctx)
-                        ctx.Response.Close()
-                        listener.BeginGetContext(serve, Nothing)
-                    Catch ex As Exception
-                    End Try
-                End Sub
-        listener.BeginGetContext(serve, Nothing)
+        listener = serve_http(port, handler)
         Return "http://127.0.0.1:" & port
     End Function
 

@@ -1,7 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
 
 <Assembly: TestFramework("TestSupport.XServerHold", "TalriVo.Tests")>
 
@@ -26,23 +24,8 @@ Module TestSupport
         End Try
     End Function
 
-    ' A local HTTP server on 127.0.0.1 that answers /status with 200 and anything else with 404,
-    ' in callbacks, so no thread stays blocked in the listener once it is closed.
+    ' A local HTTP server on 127.0.0.1 that answers /status with 200 and anything else with 404.
     Function start_status_server(ByVal port As Integer) As HttpListener
-        Dim listener As New HttpListener
-        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
-        listener.Start()
-        Dim serve As AsyncCallback = Nothing
-        serve = Sub(pending)
-                    Try
-                        Dim ctx As HttpListenerContext = listener.EndGetContext(pending)
-                        ctx.Response.StatusCode = If(ctx.Request.Url.AbsolutePath = "/status", 200, 404)
-                        ctx.Response.Close()
-                        listener.BeginGetContext(serve, Nothing)
-                    Catch ex As Exception
-                    End Try
-                End Sub
-        listener.BeginGetContext(serve, Nothing)
-        Return listener
+        Return serve_http(port, Sub(ctx) ctx.Response.StatusCode = If(ctx.Request.Url.AbsolutePath = "/status", 200, 404))
     End Function
 End Module
