@@ -180,7 +180,7 @@ Partial Public Class frm_main
                             Catch web_error As WebException
                                 ' A refused connection or an error status throws: the site is offline.
                             End Try
-                            If status_code = "200" Then
+                            If status_code = 200 Then
                                 frm_nodes.o_node_list(7, row_num).Value = "online"
                                 frm_nodes.o_node_list(8, row_num).Value = "online"
                             Else
