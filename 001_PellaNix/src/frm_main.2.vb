@@ -20,8 +20,8 @@ Partial Public Class frm_main
         Dim source_image As String
         Dim run_mode As String
         Dim file_name As String
-        ' Declared at method level and starts at 0. It changes only for SNAP/SUN and SNAP/FFT
-        ' rows, so any other row reuses the value left by the last such row.
+        ' Declared at method level and starts at 0. It is reset to 0 for each compared row and
+        ' changes only for SNAP/SUN and SNAP/FFT rows.
         Dim leway As Integer
 
         If log_level.ToString.ToUpper = "DEBUG" Then log(, "START monitor_ftp_folder")
@@ -229,12 +229,13 @@ Partial Public Class frm_main
                                                                         If source_image <> "" Then
                                                                             If log_level.ToString.ToUpper = "DEBUG" Then log(, "copy image: " & System.IO.Path.GetFileName(source_image))
                                                                             Try
-                                                                                ' A failed copy is logged only at DEBUG level, and
-                                                                                ' the checks below then work on whatever
+                                                                                ' A failed copy is passed on to the node's catch
+                                                                                ' block, so the checks below do not run on whatever
                                                                                 ' current_image.jpg already holds.
                                                                                 FileCopy(source_image, temp_filename)
                                                                             Catch ex As Exception
                                                                                 If log_level.ToString.ToUpper = "DEBUG" Then log(, "image copy failed")
+                                                                                Throw
                                                                             End Try
                                                                         End If
                                                                         Application.DoEvents()
@@ -269,6 +270,7 @@ Partial Public Class frm_main
                                                                                     this_file_time_diff = DateDiff(DateInterval.Second, System.IO.File.GetLastWriteTime(temp_filename), System.IO.File.GetLastWriteTime(final_file))
                                                                                     Application.DoEvents()
                                                                                     threshold = frm_nodes.o_node_list(27, i).Value.ToString.ToUpper & "      -      " & frm_nodes.o_node_list(13, i).Value.ToString.ToUpper
+                                                                                    leway = 0
                                                                                     If frm_nodes.o_node_list(27, i).Value.ToString.ToUpper = "SNAP" And frm_nodes.o_node_list(13, i).Value.ToString.ToUpper = "SUN" Then leway = -15
                                                                                     If frm_nodes.o_node_list(27, i).Value.ToString.ToUpper = "SNAP" And frm_nodes.o_node_list(13, i).Value.ToString.ToUpper = "FFT" Then leway = -9999
                                                                                     Application.DoEvents()
@@ -487,7 +489,7 @@ Partial Public Class frm_main
                                                                         Catch ex As Exception
                                                                         End Try
                                                                         Application.DoEvents()
-                                                                        update_folder = UPDATE_PATH & "\" & frm_nodes.o_node_list(12, i).Value.Replace("node", "0.0.0.0") & "_lock.tmp"
+                                                                        update_folder = UPDATE_PATH & "\" & frm_nodes.o_node_list(12, i).Value.Replace("node", "0.0.0.0") & "_lock.txt"
                                                                         file_name = "no image 1"
                                                                         If Dir(update_folder, FileAttribute.Normal) <> "" Then
                                                                             Kill(update_folder)
