@@ -82,10 +82,19 @@ Public Class soltazo_public_variables
                 ' Other programs on this host take the encrypted path saved by debug_console
                 ' or setup, so this file name must match the one written further down.
                 ENCRYPTED_UPDATE_PATH = read_file_contents(APPLICATION_XML_FILE_PATH & "\application_name.info")
-                UPDATE_PATH = RijndaelSimple.Decrypt(ENCRYPTED_UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue,
-                    encryption_variables.hashAlgorithm, encryption_variables.passwordIterations,
-                    encryption_variables.initVector, encryption_variables.keySize)
-                ENCRYPTED_UPDATE_PATH = ENCRYPTED_UPDATE_PATH.Replace(vbCr, "")
+                If String.IsNullOrEmpty(ENCRYPTED_UPDATE_PATH) Then
+                    ' No saved path yet, so work it out the same way debug_console does.
+                    UPDATE_PATH = Application.CommonAppDataPath & "\debug_console.xml"
+                    UPDATE_PATH = UPDATE_PATH.Replace(Path.GetFileNameWithoutExtension(Reflection.Assembly.GetExecutingAssembly.Location), "debug_console")
+                    ENCRYPTED_UPDATE_PATH = RijndaelSimple.Encrypt(UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue,
+                        encryption_variables.hashAlgorithm, encryption_variables.passwordIterations,
+                        encryption_variables.initVector, encryption_variables.keySize)
+                Else
+                    UPDATE_PATH = RijndaelSimple.Decrypt(ENCRYPTED_UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue,
+                        encryption_variables.hashAlgorithm, encryption_variables.passwordIterations,
+                        encryption_variables.initVector, encryption_variables.keySize)
+                    ENCRYPTED_UPDATE_PATH = ENCRYPTED_UPDATE_PATH.Replace(vbCr, "")
+                End If
             End If
         Else
             APPLICATION_XML_FILE_PATH = Application.StartupPath
@@ -147,6 +156,7 @@ Public Class soltazo_public_variables
     Public Shared Function read_file_contents(ByVal file_name)
         Dim file_contents As String = ""
         Dim line_count As Integer = 0
+        Dim retried As Boolean = False
         Try
             ' When the file does not exist, no Return is reached and the caller gets Nothing,
             ' not "".
@@ -172,7 +182,10 @@ Retry:
                         If Not sr Is Nothing Then sr.Dispose()
                     End Try
                 Catch ex As Exception
-                    GoTo Retry
+                    If Not retried Then
+                        retried = True
+                        GoTo Retry
+                    End If
                 End Try
 
                 file_contents = file_contents.Replace(vbCr, "")
