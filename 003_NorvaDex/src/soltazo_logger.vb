@@ -8,9 +8,9 @@ Public Class soltazo_logger
             If InStr(msg, ":${NL}") > 0 Then
                 Dim s As String
                 s = CStr(msg)
-                ' InStr counts from 1, so "abc:${NL}x" gives 4 and Substring(0, 2) keeps "ab",
-                ' also dropping the character before the marker.
-                msg = s.Substring(0, InStr(s, ":${NL}") - 2)
+                ' InStr counts from 1, so "abc:${NL}x" gives 4 and Substring(0, 3) keeps "abc",
+                ' everything before the marker.
+                msg = s.Substring(0, InStr(s, ":${NL}") - 1)
             End If
             log_path = LOG_FILE_PATH & "/SOLTAZO\\NorvaDex_" & My.Application.Info.AssemblyName & "_log.log"
             Dim FILE_NAME As String = log_path

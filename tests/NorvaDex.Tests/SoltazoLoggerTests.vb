@@ -9,9 +9,11 @@ Public Class SoltazoLoggerTests
         soltazo_public_variables.LOG_FILE_PATH = dir
         soltazo_logger.log("INFO", "first")
         soltazo_logger.log("WARN", "second")
+        soltazo_logger.log("ERROR", "third:${NL}detail")
         Dim lines As String() = File.ReadAllLines(Directory.GetFiles(Path.Combine(dir, "SOLTAZO"), "NorvaDex_*_log.log").Single())
-        Assert.Equal(2, lines.Length)
+        Assert.Equal(3, lines.Length)
         Assert.EndsWith("  INFO  first", lines(0))
         Assert.EndsWith("  WARN  second", lines(1))
+        Assert.EndsWith("  ERROR  third", lines(2))
     End Sub
 End Class
