@@ -111,7 +111,7 @@ Public Class RijndaelSimple
 
             Return plainText
         Catch ex As Exception
-            Return ""
+            Return Nothing
         End Try
     End Function
 End Class

@@ -20,7 +20,7 @@ Public Class SOLTAZORestartTests
         Dim cipher As String = RijndaelSimple.Encrypt("c:\data\debug_console.xml", "pass phrase", "salt value", "SHA1", 5, "0123456789abcdef", 256)
         Assert.NotEqual("c:\data\debug_console.xml", cipher)
         Assert.Equal("c:\data\debug_console.xml", RijndaelSimple.Decrypt(cipher, "pass phrase", "salt value", "SHA1", 5, "0123456789abcdef", 256))
-        Assert.Equal("", RijndaelSimple.Decrypt("not a cipher", "pass phrase", "salt value", "SHA1", 5, "0123456789abcdef", 256))
+        Assert.Null(RijndaelSimple.Decrypt("not a cipher", "pass phrase", "salt value", "SHA1", 5, "0123456789abcdef", 256))
     End Sub
 
     <Fact>
