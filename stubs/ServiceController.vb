@@ -16,6 +16,8 @@ Public Enum ServiceControllerStatus
 End Enum
 
 Public Class ServiceController
+    Implements IDisposable
+
     Public ReadOnly ServiceName As String
 
     Public Sub New(ByVal name As String)
@@ -44,6 +46,17 @@ Public Class ServiceController
 
     Public Sub [Stop]()
         SetState(ServiceControllerStatus.Stopped)
+    End Sub
+
+    ' Checks the state file every 100 ms until the service reaches the status.
+    Public Sub WaitForStatus(ByVal desired As ServiceControllerStatus)
+        While Status <> desired
+            Threading.Thread.Sleep(100)
+        End While
+    End Sub
+
+    ' Holds no handle: the state lives in its file.
+    Public Sub Dispose() Implements IDisposable.Dispose
     End Sub
 
     Private Sub SetState(ByVal state As ServiceControllerStatus)

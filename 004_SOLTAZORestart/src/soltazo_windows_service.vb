@@ -22,6 +22,7 @@ Public Class soltazo_windows_service
             End Select
             ManagedInstallerClass.InstallHelper(New String() {service_path})
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -52,35 +53,39 @@ Public Class soltazo_windows_service
             Exit Sub
         End If
         Try
-            Dim service As New ServiceController(service_name)
-            If service.Status.Equals(ServiceControllerStatus.Stopped) Or
-                service.Status.Equals(ServiceControllerStatus.StopPending) Then
-                service.Start()
+            Using service As New ServiceController(service_name)
+                If service.Status.Equals(ServiceControllerStatus.Stopped) Or
+                    service.Status.Equals(ServiceControllerStatus.StopPending) Then
+                    service.WaitForStatus(ServiceControllerStatus.Stopped)
+                    service.Start()
 
-            End If
+                End If
+            End Using
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
     Public Shared Sub stop_service(ByVal service_name As String)
         Try
-            Dim service As New ServiceController(service_name)
-            If service.Status.Equals(ServiceControllerStatus.Running) Then
-                Select Case 1
-                    Case 1
-                        service.[Stop]()
-                End Select
-            End If
+            Using service As New ServiceController(service_name)
+                If service.Status.Equals(ServiceControllerStatus.Running) Then
+                    Select Case 1
+                        Case 1
+                            service.[Stop]()
+                    End Select
+                End If
+            End Using
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
     Public Shared Function get_service_status(ByVal service_name As String)
         Try
-            Dim service_status_object As New ServiceController(service_name)
-            Return service_status_object.Status.ToString.ToUpper()
+            Using service_status_object As New ServiceController(service_name)
+                Return service_status_object.Status.ToString.ToUpper()
+            End Using
         Catch ex As Exception
             Return Global.SOLTAZO_Restart.My.Resources.resources.string17
         End Try
