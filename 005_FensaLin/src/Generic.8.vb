@@ -58,7 +58,7 @@ Partial Public Class generic
 
         ' initialize the datatable
         Messaging.Forms2.AlertGridHolder.NodeGrid.o_device_specification.Rows.Clear()
-        ' The table is cleared once, before the first attempt, not at the start of each retry. Up
+        ' The table is cleared before the first attempt and again at the start of each attempt. Up
         ' to five attempts are made. Any exception ends an attempt: a locked file, malformed XML,
         ' or a throw while decrypting or adding a row. The attempt's number is logged, then the
         ' thread sleeps 500 ms. The sleep also follows the fifth failure, so the method can block
@@ -66,6 +66,7 @@ Partial Public Class generic
         ' failure.
         For retry_count = 1 To 5
             Try
+                Messaging.Forms2.AlertGridHolder.NodeGrid.o_device_specification.Rows.Clear()
                 ' obtain the results from the device_specification.xml file.
                 Dim xml_document = New XmlDocument
                 xml_document.Load(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & specification_file_path)
