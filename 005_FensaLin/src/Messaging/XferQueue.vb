@@ -32,6 +32,7 @@ Namespace Global.Messaging
                 End If
                 If l_use_queue = -1 Then
                     l_sqlconnection = New SqlClient.SqlConnection(MSGW_CONNECTIONSTRING)
+                    Try
                     l_sqlconnection.Open()
                     l_string_text_sql = StringTable.Lookup(4707) & p_master_xfer_id & StringTable.Lookup(4828)
                     Dim l_sqlcommand As New SqlClient.SqlCommand(l_string_text_sql, l_sqlconnection)
@@ -98,7 +99,7 @@ Namespace Global.Messaging
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(6557)
-                        l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_log_nature & StringTable.Lookup(6550)
+                        l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_log_nature), "'", "''") & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(6568)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_ani_field1 & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_ani_field2 & StringTable.Lookup(6550)
@@ -256,7 +257,9 @@ Namespace Global.Messaging
                             soltazo_logger.log(LOG_TYPE, StringTable.Lookup(8881) & ex.ToString())
                         End Try
                     End If
-                    l_sqlconnection.Close()
+                    Finally
+                        l_sqlconnection.Close()
+                    End Try
                 End If
             Catch ex As Exception
 
