@@ -103,7 +103,7 @@ Partial Public Class frm_main
                                     Application.DoEvents()
                                     ' Name and extension are compared upper-cased, so
                                     ' upd_a.zip matches as well as UPD_A.ZIP.
-                                    If (Path.GetFileName(strFile).Substring(0, 4).ToUpper = "UPD_" And Path.GetExtension(strFile).ToUpper = ".ZIP") Then
+                                    If (Path.GetFileName(strFile).ToUpper.StartsWith("UPD_", StringComparison.Ordinal) And Path.GetExtension(strFile).ToUpper = ".ZIP") Then
                                         ' The package is handed on only while the video player
                                         ' is not running, unless a debugger is attached. Exit
                                         ' For hands on at most one package per pass.
@@ -389,7 +389,7 @@ Partial Public Class frm_main
                                 End If
 
                             Catch ex As Exception
-                                soltazo_logger.log("ERROR", "An error occurred in child-1 : " & vbTab & " ERROR: ")
+                                soltazo_logger.log("ERROR", "An error occurred in child-1 : " & vbTab & " ERROR: " & ex.ToString)
 
                             End Try
                             If LOG_LEVEL.ToUpper = "DEBUG" Then soltazo_logger.log("DEBUG", "---------------------------------------------------------------")
@@ -405,7 +405,7 @@ Partial Public Class frm_main
                             Application.DoEvents()
                         End If
                     Catch ex As Exception
-                        soltazo_logger.log("ERROR", "An error occurred in child-1 with service status: " & vbTab & " ERROR: ")
+                        soltazo_logger.log("ERROR", "An error occurred in child-1 with service status: " & vbTab & " ERROR: " & ex.ToString)
 
                     End Try
 
