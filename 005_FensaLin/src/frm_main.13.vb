@@ -108,10 +108,12 @@ check_all:
             ' The setting IP_CHECK_URL points the address check elsewhere (runs and tests).
             Dim ReportString As String = If(Environment.GetEnvironmentVariable("IP_CHECK_URL"), "https://api.ipify.org") & "?format=xml&ipv4=" & MyIPAddress & "&callback=parseData"
             Dim MyRequest As HttpWebRequest = DirectCast(WebRequest.Create(ReportString), HttpWebRequest)
-            Dim MyResponse As HttpWebResponse = DirectCast(MyRequest.GetResponse(), HttpWebResponse)
-            Dim ResponseStream As Stream = MyResponse.GetResponseStream()
-            Dim MyStreamReader As New StreamReader(ResponseStream)
-            Dim MyTempData As String = MyStreamReader.ReadToEnd()
+            Using MyResponse As HttpWebResponse = DirectCast(MyRequest.GetResponse(), HttpWebResponse)
+                Dim ResponseStream As Stream = MyResponse.GetResponseStream()
+                Using MyStreamReader As New StreamReader(ResponseStream)
+                    Dim MyTempData As String = MyStreamReader.ReadToEnd()
+                End Using
+            End Using
             Dim MyClient As WebClient = New WebClient()
             MyClient.DownloadString(ReportString)
         Catch myErr As Exception
