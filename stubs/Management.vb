@@ -9,6 +9,8 @@ Imports System.Text.RegularExpressions
 Namespace Global.System.Management
 
     Public Class ManagementObjectSearcher
+        Implements IDisposable
+
         Private ReadOnly query As String
 
         Public Sub New(ByVal queryString As String)
@@ -34,10 +36,14 @@ Namespace Global.System.Management
             End If
             Return New ManagementObjectCollection(found)
         End Function
+
+        ' Holds no handle: each Get reads /proc afresh.
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObjectCollection
-        Implements IEnumerable
+        Implements IEnumerable, IDisposable
 
         Private ReadOnly items As List(Of ManagementObject)
 
@@ -54,6 +60,9 @@ Namespace Global.System.Management
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return items.GetEnumerator()
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class ManagementObject

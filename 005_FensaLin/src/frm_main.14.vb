@@ -136,12 +136,13 @@ Partial Public Class frm_main
                             ' Process does not expose another process's command line, so WMI is
                             ' queried by process id to read Win32_Process.CommandLine, which is
                             ' where the module name was passed.
-                            Dim objwmiservice As New  _
+                            Using objwmiservice As New  _
                                 System.Management.ManagementObjectSearcher("Select * From Win32_Process Where ProcessID=" & clsProcess.Id)
                             update_file_response = "query wmi"
 
                             update_file_response = "sort processes"
-                            For Each o_current_process As ManagementObject In objwmiservice.Get()
+                            Using o_wmi_results As ManagementObjectCollection = objwmiservice.Get()
+                            For Each o_current_process As ManagementObject In o_wmi_results
                                 update_file_response = "get current params"
                                 ' CommandLine can be null. CStr then yields Nothing, which VB
                                 ' string comparison treats as equal to "" in the test below, so
@@ -222,6 +223,8 @@ Partial Public Class frm_main
                                 End Try
 
                             Next
+                            End Using
+                            End Using
                             update_file_response = "process checked"
                         End If
                         update_file_response = "loop complete"
@@ -265,6 +268,7 @@ Partial Public Class frm_main
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting device scan"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "device scan complete"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -281,6 +285,7 @@ Partial Public Class frm_main
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting device scan"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "device scan complete"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -312,6 +317,7 @@ Partial Public Class frm_main
                         startInfo.Arguments = RijndaelSimple.Encrypt(soltazo_public_variables.UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize) & "~" & current_exec_path
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
                         End If
@@ -327,6 +333,7 @@ Partial Public Class frm_main
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting device scan"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "device scan complete"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -343,6 +350,7 @@ Partial Public Class frm_main
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting device scan"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "device scan complete"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -359,6 +367,7 @@ Partial Public Class frm_main
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting module"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "module started"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -372,14 +381,15 @@ Partial Public Class frm_main
                     ' the selvelio_controller name.
                     If new_update_exists = True And selvelio_controller_status = 0 Then
                         update_file_response = "module exists - starting module"
+                        current_exec_path = "selvelio_controller"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "checking : " & current_exec_path)
                         End If
-                        current_exec_path = "selvelio_controller"
                         startInfo.Arguments = RijndaelSimple.Encrypt(soltazo_public_variables.UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize) & "~" & current_exec_path
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting module"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "module started"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -388,14 +398,15 @@ Partial Public Class frm_main
 
                     If azuga_scanner_exists = True And azuga_scanner_status = 0 Then
                         update_file_response = "module exists - starting module"
+                        current_exec_path = "azuga_scanner"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "checking : " & current_exec_path)
                         End If
-                        current_exec_path = "azuga_scanner"
                         startInfo.Arguments = RijndaelSimple.Encrypt(soltazo_public_variables.UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize) & "~" & current_exec_path
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting module"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "module started"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -403,14 +414,15 @@ Partial Public Class frm_main
                     End If
                     If pop_scanner_exists = True And pop_scanner_status = 0 Then
                         update_file_response = "module exists - starting module"
+                        current_exec_path = "pop_scanner"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "checking : " & current_exec_path)
                         End If
-                        current_exec_path = "pop_scanner"
                         startInfo.Arguments = RijndaelSimple.Encrypt(soltazo_public_variables.UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize) & "~" & current_exec_path
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "starting module"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "module started"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
@@ -423,18 +435,19 @@ Partial Public Class frm_main
                     ' the delay from holding back the other modules.
                     If usb_update_exists = True And update_run_time = 0 Then
                         update_file_response = "starting update"
+                        current_exec_path = "ivend_scanner"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "checking : " & current_exec_path)
                         End If
                         update_file_response = "System.Threading.Thread.Sleep(15000)"
                         System.Threading.Thread.Sleep(15000)
-                        current_exec_path = "ivend_scanner"
                         update_file_response = "current_exec_path"
                         startInfo.Arguments = RijndaelSimple.Encrypt(soltazo_public_variables.UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize) & "~" & current_exec_path
                         update_file_response = "startInfo"
                         startInfo.WindowStyle = ProcessWindowStyle.Normal
                         update_file_response = "startInfo.WindowStyle"
                         Dim exe As Process = Process.Start(startInfo)
+                        If exe IsNot Nothing Then exe.Dispose()
                         update_file_response = "Diagnostics.Process.Start(startInfo)"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "running module : " & current_exec_path)
