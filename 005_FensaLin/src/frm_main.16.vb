@@ -365,10 +365,14 @@ Partial Public Class frm_main
                                             ' This value is kept when the source has no entry in
                                             ' LAST_EMAIL_ALERT, so the gap is measured from it.
                                             Dim last_alert_time As Date = FormatDateTime(StringTable.GetString(86174), DateFormat.GeneralDate)
-                                            For c5 = 0 To LAST_EMAIL_ALERT.Length - 1
+                                            alert_index = -1
+                                            For c5 = 0 To LAST_EMAIL_ALERT.GetLength(0) - 1
                                                 ' Entries are filled from index 0, and the first
                                                 ' empty source slot marks the end of the used part.
-                                                If LAST_EMAIL_ALERT(c5, 0) = "" Then Exit For
+                                                If LAST_EMAIL_ALERT(c5, 0) = "" Then
+                                                    alert_index = c5
+                                                    Exit For
+                                                End If
                                                 If LAST_EMAIL_ALERT(c5, 0) = current_source Then
                                                     last_alert_time = FormatDateTime(LAST_EMAIL_ALERT(c5, 1), DateFormat.GeneralDate)
                                                     alert_index = c5
@@ -519,7 +523,10 @@ Partial Public Class frm_main
                                                 ' The throttle time is stamped after submission
                                                 ' whatever the result, so a failed send still starts
                                                 ' the wait.
-                                                LAST_EMAIL_ALERT(alert_index, 1) = Now
+                                                If alert_index > -1 Then
+                                                    LAST_EMAIL_ALERT(alert_index, 0) = current_source
+                                                    LAST_EMAIL_ALERT(alert_index, 1) = Now
+                                                End If
                                                 Try
                                                     ' Deleting the trigger moves the next reference
                                                     ' forward to Now, so later alerts count only images
@@ -529,7 +536,7 @@ Partial Public Class frm_main
                                                 Catch ex As Exception
                                                     log(email_status, StringTable.GetString(95766))
                                                 End Try
-                                                If LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(95851) & LAST_EMAIL_ALERT(alert_index, 1) & StringTable.GetString(14556) & LAST_EMAIL_ALERT(alert_index, 0) & StringTable.GetString(14559))
+                                                If alert_index > -1 AndAlso LOG_LEVEL.ToUpper = "FULL" Then log("", StringTable.GetString(95851) & LAST_EMAIL_ALERT(alert_index, 1) & StringTable.GetString(14556) & LAST_EMAIL_ALERT(alert_index, 0) & StringTable.GetString(14559))
                                                 ' Clearing column 7 only on the send path keeps
                                                 ' throttled and image-less rows in the queue.
                                                 NodeGrid.o_email_list(7, c1).Value = ""
