@@ -8,7 +8,7 @@ Partial Public Class frm_main
         '******************************************
         ' CHECK TO SEE IF THERE IS ANY UPDATES
 
-        Dim startTime As Date
+        Dim startTime As Date = Date.Now
         Dim FILE_NAME(99) As String
         If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "look_for_updates - 1")
         ' dbug holds the last step reached and is passed to log, so an error entry shows how
