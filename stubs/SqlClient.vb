@@ -143,6 +143,12 @@ Namespace Global.System.Data.SqlClient
             End Get
         End Property
 
+        Public ReadOnly Property IsClosed As Boolean
+            Get
+                Return inner.IsClosed
+            End Get
+        End Property
+
         Public Sub Close()
             inner.Close()
         End Sub

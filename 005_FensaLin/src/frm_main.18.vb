@@ -54,7 +54,7 @@ Partial Public Class frm_main
                         check_cloud_status()
                         If o_cloud_status.Checked Then
                             Try
-                                nodes_changed = 0
+                                If Not cmd.ToString.ToUpper = StringTable.GetString(76275) Then nodes_changed = 0
                                 node_live = 0
                                 config_changed = 0
                                 For location_controller = NodeGrid.o_node_list.Rows.Count - 1 To 0 Step -1
@@ -178,6 +178,7 @@ Partial Public Class frm_main
                                         End If
                                     End If
                                     If log_changed = True Then
+                                        Dim log_failed As Boolean = False
                                         For index1 = 0 To NodeGrid.o_log_list.Rows.Count - 1
                                             If Not NodeGrid.o_log_list(0, index1).Value = "" Then
                                                 If NodeGrid.o_log_list(2, index1).Value = StringTable.GetString(69539) Then
@@ -191,7 +192,9 @@ Partial Public Class frm_main
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_log_list(3, index1).Value & StringTable.GetString(4828)
                                                         Dim myCmd As New SqlClient.SqlCommand(myUpdate, cn3)
                                                         myCmd.ExecuteNonQuery()
+                                                        NodeGrid.o_log_list(2, index1).Value = ""
                                                     Catch ex As Exception
+                                                        log_failed = True
                                                         log("", "trace|UPDATE LOG Failed : " & NodeGrid.o_log_list(0, index1).Value)
                                                         log("", "trace|UPDATE LOG Failed : " & NodeGrid.o_log_list(1, index1).Value)
                                                         log("", "trace|UPDATE LOG Failed : " & NodeGrid.o_log_list(3, index1).Value)
@@ -204,7 +207,15 @@ Partial Public Class frm_main
                                                 End If
                                             End If
                                         Next
-                                        NodeGrid.o_log_list.Rows.Clear()
+                                        If log_failed Then
+                                            For index1 = NodeGrid.o_log_list.Rows.Count - 1 To 0 Step -1
+                                                If Not NodeGrid.o_log_list(0, index1).Value = "" AndAlso Not NodeGrid.o_log_list(2, index1).Value = StringTable.GetString(69539) Then
+                                                    NodeGrid.o_log_list.Rows.RemoveAt(index1)
+                                                End If
+                                            Next
+                                        Else
+                                            NodeGrid.o_log_list.Rows.Clear()
+                                        End If
                                         If LOG_LEVEL.ToUpper = "TRACE" Then
                                             log("", "trace|** DO LOGGGGG **|")
                                         End If
@@ -542,6 +553,10 @@ Partial Public Class frm_main
                                 log(update_step, StringTable.GetString(107099) & ex.ToString)
                                 try_catch_error(ACCOUNT_ID, o_setup_admin_email_address.Text, o_cloud_status.Checked, CRITICAL_ERROR_COUNT, ERROR_COUNT, ERROR_TIME, StringTable.GetString(101250), Err.Number, Err.Description, StringTable.GetString(101281), StringTable.GetString(107146) & RijndaelSimple.Encrypt(myUpdate, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
                                 try_catch_error(ACCOUNT_ID, o_setup_admin_email_address.Text, o_cloud_status.Checked, CRITICAL_ERROR_COUNT, ERROR_COUNT, ERROR_TIME, StringTable.GetString(101250), Err.Number, Err.Description, StringTable.GetString(101281), StringTable.GetString(107146) & RijndaelSimple.Encrypt(ex.ToString, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                            Finally
+                                If myReader IsNot Nothing AndAlso Not myReader.IsClosed Then myReader.Close()
+                                If cn3 IsNot Nothing Then cn3.Close()
+                                If cn4 IsNot Nothing Then cn4.Close()
                             End Try
                         End If
                     End If
