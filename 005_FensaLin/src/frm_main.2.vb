@@ -167,7 +167,11 @@ Partial Public Class frm_main
                                 POST.Headers("requester_id") = "SOLTAZO Monitor v" & NodeGrid.o_controller_list.Item(6, i).Value
                                 POST.Timeout = 2000
                                 POSTresponse = POST.GetResponse()
-                                result = New System.IO.StreamReader(POSTresponse.GetResponseStream()).ReadToEnd()
+                                Using POSTresponse
+                                    Using reader As New System.IO.StreamReader(POSTresponse.GetResponseStream())
+                                        result = reader.ReadToEnd()
+                                    End Using
+                                End Using
                                 Dim js As New System.Web.Script.Serialization.JavaScriptSerializer()
                                 Dim output() As Object = js.DeserializeObject(result)
                                 ' The reply must be a JSON array of objects. Any key named
