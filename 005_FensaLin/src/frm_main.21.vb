@@ -41,11 +41,12 @@ Partial Public Class frm_main
             If soltazo_public_variables.LOG_LEVEL.ToUpper = language.language_constant_9 Then soltazo_logger.log("", language.language_constant_170 + CType(x, String) + language.language_constant_57)
             ' This Try covers opening the file and writing the root, so a failure there counts
             ' as one used attempt.
+            Dim writer As XmlTextWriter = Nothing
             Try
                 'build xml cde
 
 
-                Dim writer As New XmlTextWriter(soltazo_public_variables.APPLICATION_XML_FILE_PATH + language.language_constant_58 + parent_tag, Nothing)
+                writer = New XmlTextWriter(soltazo_public_variables.APPLICATION_XML_FILE_PATH + language.language_constant_58 + parent_tag, Nothing)
                 ' Indentation only takes effect once Formatting is set to Indented on the next
                 ' line.
                 writer.Indentation = 2
@@ -118,7 +119,9 @@ Partial Public Class frm_main
                             ' Closes the record opened for this row; every record is a sibling
                             ' under the root.
                             writer.WriteEndElement() ' end device on own line
-                        Catch : End Try
+                        Catch
+                            writer.WriteEndElement()
+                        End Try
                     End If
                 Next
                 ' Closes the root, then the document; Close flushes the output and releases
@@ -132,6 +135,12 @@ Partial Public Class frm_main
             Catch ex As Exception
                 ' Only a fixed message is logged; the exception details are not recorded.
                 soltazo_logger.log("", language.language_constant_190)
+                If writer IsNot Nothing Then
+                    Try
+                        writer.Close()
+                    Catch
+                    End Try
+                End If
                 ' Waits 500 ms before the next attempt, on the calling thread; from the form's
                 ' UI thread the window stops responding during the wait.
                 System.Threading.Thread.Sleep(500)
