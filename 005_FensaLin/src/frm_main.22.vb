@@ -41,7 +41,12 @@ Partial Public Class frm_main
             Dim rdrs As SqlClient.SqlDataReader
 
             Dim conX4 As New SqlClient.SqlConnection(SOLTAZO_ADMIN_CONNECTIONSTRING)
-            conX4.Open()
+            Try
+                conX4.Open()
+            Catch
+                conX.Close()
+                Throw
+            End Try
 
             Try
 
@@ -79,12 +84,12 @@ Partial Public Class frm_main
                                                     Select Case AlertGridHolder.NodeGrid.o_event_list(19, column).Value
 
                                                         Case StringTable.GetString(121762)
+                                                            Dim event_str As String
                                                             Try
-                                                                Dim event_str As String
                                                                 event_str = AlertGridHolder.NodeGrid.o_event_list(20, column).Value
 
-                                                                ' The grid cell is set before either write, so a
-                                                                ' failed write still leaves the new value on screen.
+                                                                ' The grid cell is set before either write and is
+                                                                ' restored to event_str if a write fails.
                                                                 AlertGridHolder.NodeGrid.o_event_list(20, column).Value = rdrs(StringTable.GetString(121781))
 
                                                                 sel_string = StringTable.GetString(121800)
@@ -113,6 +118,7 @@ Partial Public Class frm_main
                                                                 Exit For
                                                             Catch ex As Exception
 
+                                                                AlertGridHolder.NodeGrid.o_event_list(20, column).Value = event_str
                                                                 Exit For
                                                             End Try
 
@@ -128,8 +134,8 @@ Partial Public Class frm_main
                                                     Select Case AlertGridHolder.NodeGrid.o_event_list(19, column).Value
 
                                                         Case StringTable.GetString(121762)
+                                                            Dim event_str As String
                                                             Try
-                                                                Dim event_str As String
                                                                 event_str = AlertGridHolder.NodeGrid.o_event_list(20, column).Value
 
                                                                 AlertGridHolder.NodeGrid.o_event_list(20, column).Value = rdrs(StringTable.GetString(121781))
@@ -155,6 +161,7 @@ Partial Public Class frm_main
                                                                 Exit For
                                                             Catch ex As Exception
 
+                                                                AlertGridHolder.NodeGrid.o_event_list(20, column).Value = event_str
                                                                 Exit For
                                                             End Try
 
