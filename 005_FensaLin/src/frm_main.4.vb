@@ -28,10 +28,12 @@ Partial Public Class frm_main
             requestStream.Write(data, 0, data.Length)
         End Using
         ' Get the response
-        Dim response As System.Net.HttpWebResponse = request.GetResponse()
-        Dim reader As New StreamReader(response.GetResponseStream())
-        Dim text As String = reader.ReadToEnd()
-        Return CStr(ExtractJsonValue(text))
+        Using response As System.Net.HttpWebResponse = request.GetResponse()
+            Using reader As New StreamReader(response.GetResponseStream())
+                Dim text As String = reader.ReadToEnd()
+                Return CStr(ExtractJsonValue(text))
+            End Using
+        End Using
     End Function
 
     Private Function ExtractJsonValue(ByRef _json_data As Object) As Object
@@ -72,9 +74,12 @@ Partial Public Class frm_main
             request.Headers("hue-application-key") = "" & _current_hue_user
             ' Waits at most 2000 ms for the hub.
             request.Timeout = 2000
-            Dim response As System.Net.HttpWebResponse = request.GetResponse()
-            Dim reader As New StreamReader(response.GetResponseStream())
-            Dim responseText As String = reader.ReadToEnd()
+            Dim responseText As String
+            Using response As System.Net.HttpWebResponse = request.GetResponse()
+                Using reader As New StreamReader(response.GetResponseStream())
+                    responseText = reader.ReadToEnd()
+                End Using
+            End Using
 
             ' The outputs are cleared only after a reply has arrived. A request that fails earlier
             ' leaves the caller's values unchanged. If no device matches, both stay "".
