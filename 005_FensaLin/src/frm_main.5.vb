@@ -104,7 +104,7 @@ Partial Public Class frm_main
                         ' The mode is the second comma-separated field of value, so "x,1" gives 1.
                         ' A value with no comma throws, and the inner handler logs it.
                         mode_value = CType(value.Split(","), String())(1)
-                        Do While (response_data <> mode_value)
+                        Do While (response_data <> CStr(mode_value))
                             Application.DoEvents()
                             tries = tries + 1
                             If (tries <= tries_max) Then
