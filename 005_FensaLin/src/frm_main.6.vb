@@ -86,7 +86,7 @@ Partial Public Class frm_main
                         End If
                         If strTempId = strSelectedReferenceID Then
                             'do code
-                            If subElement.GetAttribute("tagName").ToString = "input type=hidden value=" & strTempId Then
+                            If tagName.ToLower = "input" AndAlso subElement.GetAttribute("type").ToString.ToLower = "hidden" AndAlso attribute2 = strTempId Then
                                 subElement.SetAttribute("value", strSelectedSetpoint)
                             End If
                             ' Only the matched element whose markup contains "checked" is clicked.
@@ -181,10 +181,11 @@ Partial Public Class frm_main
         End Try
     End Sub
     Public Sub display_message_box(ByVal msg, ByVal btn, ByVal title)
-        ' The scanner is switched off while the modal box is open. It is switched back on
-        ' afterwards, whatever its earlier state.
+        ' The scanner is switched off while the modal box is open. Its earlier state is
+        ' restored afterwards.
+        Dim scannerWasChecked As Boolean = o_timer_scanner.Checked
         o_timer_scanner.Checked = False
         MsgBox(msg, btn, title)
-        o_timer_scanner.Checked = True
+        o_timer_scanner.Checked = scannerWasChecked
     End Sub
 End Class
