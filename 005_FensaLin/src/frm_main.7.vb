@@ -94,10 +94,9 @@ Partial Public Class frm_main
                                         node_id = StringTable.GetString(14611)
                                         command_class_name = StringTable.GetString(14611)
                                         alarm_on = frm_Data.o_node_list.Item(9, j).Value
-                                        ' scale is not cleared per slot. Once a branch sets it to
-                                        ' REG_DEVICE_ID, rows from later slots of the same scan
-                                        ' carry the device ID in column 12. This includes the
-                                        ' branches that never set it themselves.
+                                        ' scale is restored to this value at the start of every
+                                        ' slot, so a branch that sets it to REG_DEVICE_ID affects
+                                        ' only the rows of that slot.
                                         scale = frm_Data.o_node_list.Item(12, j).Value
                                         device_class = StringTable.GetString(14611)
                                         node_value_24 = frm_Data.o_node_list.Item(24, j).Value
@@ -118,7 +117,8 @@ Partial Public Class frm_main
 
                                             ' Every per-row field is cleared at the start of each
                                             ' slot, so a value fetched for one class never lands
-                                            ' in a row for the next. sensor_type, alarm_on, scale,
+                                            ' in a row for the next. scale is restored to the
+                                            ' registered row's value. sensor_type, alarm_on,
                                             ' the node_value fields, operand_source and
                                             ' command_source are not cleared. Every row added in
                                             ' the scan shares those values.
@@ -159,6 +159,7 @@ Partial Public Class frm_main
                                             field_51 = ""
                                             command_parameter = ""
                                             command_class_name = ""
+                                            scale = frm_Data.o_node_list.Item(12, j).Value
 
                                             ' The slot number cc goes into the URL, and the reply
                                             ' is the command class held at that slot. For example,
