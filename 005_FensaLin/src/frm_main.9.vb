@@ -228,6 +228,8 @@ Partial Public Class frm_main
                         Dim point_address_ As String
 
                         For Each node In List
+                            find_flag = 0
+                            mfg_match_found = 0
                             If node.NodeType <> XmlNodeType.XmlDeclaration Then
                                 For count As Integer = 0 To node.ChildNodes.Count - 1
 
@@ -404,7 +406,7 @@ Partial Public Class frm_main
                     Next
 
                     ' Files are cleared only after the process loop. A missing UPDATE_PATH throws
-                    ' here and ends the command without a report.
+                    ' here and ends the command; the error is reported below.
                     Dim update_directory As New DirectoryInfo(UPDATE_PATH)
                     For Each update_file As FileInfo In update_directory.GetFiles()
                         Try
@@ -421,6 +423,7 @@ Partial Public Class frm_main
             End Select
 
         Catch ex As Exception
+            soltazo_trycatch.try_catch_error(ACCOUNT_ID, o_setup_admin_email_address.Text, o_cloud_status.Checked, CRITICAL_ERROR_COUNT, ERROR_COUNT, ERROR_TIME, "", Err.Number, Err.Description, "ExecuteUpdateCommand", ex.ToString)
         End Try
 
         ' Every error above is caught, so the wait cursor is always restored.
