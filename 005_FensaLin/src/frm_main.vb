@@ -282,6 +282,7 @@ Partial Public Class frm_main
                                 If NodeGrid.o_finger(2, 0).Value = "*" Then
                                     connection_count += 1
                                     SQL_connection = New System.Data.SqlClient.SqlConnection(SOLTAZO_USER_CONNECTIONSTRING)
+                                    Try
                                     SQL_connection.Open()
 
                                     sql_statement = "SELECT Enterprise, [Site], [Location] FROM Account WHERE ID_index=@account_id"
@@ -373,6 +374,10 @@ Partial Public Class frm_main
 
 
                                     SQL_connection.Close()
+                                    Finally
+                                        If myReader IsNot Nothing Then myReader.Close()
+                                        SQL_connection.Close()
+                                    End Try
 
                                 End If
 
