@@ -11,6 +11,7 @@ Partial Public Class generic
             ' The table is cleared once, before the retries. Rows added by a failed attempt stay,
             ' and the reference check below skips them on the next attempt.
             NodeGrid.o_controller_list.Rows.Clear()
+            Dim file_loaded As Boolean = False
             ' Up to three attempts, 500 ms apart. A successful pass leaves the loop at Exit For.
             For xyz As Integer = 1 To 3
                 If LOG_LEVEL.ToUpper = "DEBUG" Then
@@ -85,6 +86,7 @@ Partial Public Class generic
 
                     ' A successful pass exits here, so the "end 2" debug line below is written
                     ' only after a failed attempt.
+                    file_loaded = True
                     Exit For
                 Catch ex As Exception
                     log("", "EXCEPTION ERROR read_controller_xml(" & xyz & ")")
@@ -95,13 +97,15 @@ Partial Public Class generic
                 End If
             Next
 
-            ' The file is deleted even if all three attempts failed. If the delete fails it is
+            ' The file is deleted only after a successful attempt. If the delete fails it is
             ' ignored, and the next call reads the file again.
-            Try ' delete the xml file we read from
-                Kill(APPLICATION_XML_FILE_PATH & "\" & temp_file_name)
-            Catch ex As Exception
-                'do nothing...
-            End Try
+            If file_loaded Then
+                Try ' delete the xml file we read from
+                    Kill(APPLICATION_XML_FILE_PATH & "\" & temp_file_name)
+                Catch ex As Exception
+                    'do nothing...
+                End Try
+            End If
         End If
     End Sub
 
