@@ -11,8 +11,8 @@ Partial Public Class generic
     ''' </summary>
     Public Shared Sub read_device_xml()
         ' Unlike the per-device variables further down, this and field_09 are declared outside the
-        ' node loop. A CONFIG element lacking this child therefore keeps the value read for the
-        ' previous device, and field_17 picks that value up too.
+        ' node loop. Both are reset for every CONFIG element, so a missing child leaves the field
+        ' empty, and field_17 picks that empty value up too.
         Dim field_08 As String
         Dim field_09 As String
         Dim dummy As String
@@ -108,6 +108,8 @@ Partial Public Class generic
                             Dim email_alert_address As String = ""
                             Dim field_55 As String = ""
                             field_33 = ""
+                            field_08 = ""
+                            field_09 = ""
                             Dim field_56 As String = ""
                             Dim field_57 As String = ""
                             Dim field_58 As String = ""
@@ -353,8 +355,8 @@ Partial Public Class generic
                             ' Devices whose alert key is empty or whitespace are neither added to
                             ' the grid nor given an alert slot.
                             If alert_key.Trim <> "" Then
-                                ' field_17 never comes from the file. It always mirrors field_08,
-                                ' including a value inherited from the previous device.
+                                ' field_17 never comes from the file. It always mirrors field_08
+                                ' as read for this device.
                                 field_17 = field_08
                                 ' Arguments are positional and must stay in the parameter order of
                                 ' add_node_list_record. The literal "" fills the slot between
