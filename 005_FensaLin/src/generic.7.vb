@@ -152,9 +152,10 @@ Partial Public Class generic
             ' Same five-attempt, 500ms retry as the read. A failed attempt rewrites the whole file
             ' from the start.
             For errcnt = 1 To 5
+                Dim xmldoc As XmlTextWriter = Nothing
                 Try
                     'Create a new xml file.
-                    Dim xmldoc As New XmlTextWriter(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & acct_xmlfile, Nothing)
+                    xmldoc = New XmlTextWriter(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & acct_xmlfile, Nothing)
 
                     xmldoc.Indentation = 2
                     xmldoc.Formatting = System.Xml.Formatting.Indented
@@ -201,6 +202,12 @@ Partial Public Class generic
                     xmldoc.Close()
 
                 Catch ex As Exception
+                    If xmldoc IsNot Nothing Then
+                        Try
+                            xmldoc.Close()
+                        Catch
+                        End Try
+                    End If
                     soltazo_logger.log("", "Is category.xml being created by web services? Retrying 500ms.")
                     'Pause for .5 sec if the XML is locked by web service
                     Thread.Sleep(500)
