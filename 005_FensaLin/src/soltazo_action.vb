@@ -84,7 +84,7 @@ Public Class soltazo_action
             ' updated is -1 once anything in the grid has changed, and 0 otherwise.
             updated = 0
             xml_file_name = "action.xml"
-            ' The grid is cleared once, before the retries, and not before each attempt.
+            ' The grid is cleared here and again at the start of each attempt.
             o_event_list.Rows.Clear()
 
             'Read the xml file
@@ -93,6 +93,7 @@ Public Class soltazo_action
                     log("", "process: reading action.xml, attempt " & retry & ".")
                 End If
                 Try
+                    o_event_list.Rows.Clear()
                     Dim xml_file As String = APPLICATION_XML_FILE_PATH & "" & xml_file_name
 
                     Dim Xml_Doc As New Xml.XmlDocument
@@ -242,6 +243,7 @@ Public Class soltazo_action
 
                                             field15 = ""
                                             field16 = ""
+                                            field17 = ""
                                             field18 = ""
                                             field19 = ""
                                             field22 = ""
@@ -286,19 +288,19 @@ Public Class soltazo_action
                                             Dim Trigger_Field_Values As String()
                                             If trigger_row = -1 Then
                                                 ' When a trigger comes before any action, the event
-                                                ' row holds only fields 0 to 12. Columns 13 and 14
-                                                ' stay empty.
-                                                Dim Temp_Field_Values As String() = {field0, field1, field2, field3, field4, field5, field6, field7, field8, field9, field10, field11, field12,
+                                                ' row holds fields 0 to 14.
+                                                Dim Temp_Field_Values As String() = {field0, field1, field2, field3, field4, field5, field6, field7, field8, field9, field10, field11, field12, field13, field14,
                                                     "", "", "", "", "", "", "", "", "", "",
                                                     "", "", "", "", "", "", "", "", "", "",
                                                     "", "", "", "", "", "", "", "", "", "",
                                                     "", "", "", "", "", "", "", "", "", "",
-                                                    "", "", "", "", ""}
+                                                    "", "", ""}
                                                 o_event_list.Rows.Add(Temp_Field_Values)
                                                 trigger_row = 0
                                             End If
                                             field25 = ""
                                             field26 = ""
+                                            field27 = ""
                                             field28 = ""
                                             field29 = ""
                                             field30 = ""
@@ -325,6 +327,10 @@ Public Class soltazo_action
                                             field51 = ""
                                             field52 = ""
                                             field53 = ""
+                                            field54 = ""
+                                            field55 = ""
+                                            field56 = ""
+                                            field57 = ""
 
 
                                             For m = 0 To Node.ChildNodes.Item(i).ChildNodes.Item(X).ChildNodes.Count - 1
@@ -486,12 +492,13 @@ Public Class soltazo_action
                             For k As Integer = o_event_list.Rows.Count - 1 To 0 Step -1
                                 ' When an action id is missing from o_node_list, column 4 is
                                 ' cleared on every row that shares this event id. Column 4 is
-                                ' saved as "started". The action row itself is kept.
+                                ' saved as "started". The action row itself is then marked for removal.
                                 If o_event_list.Item(0, i).Value = o_event_list.Item(0, k).Value Then
                                     o_event_list.Item(4, k).Value = ""
                                     updated = -1
                                 End If
                             Next
+                            o_event_list.Item(0, i).Value = ""
                             updated = -1
                         End If
                     End If
@@ -777,9 +784,12 @@ Public Class soltazo_action
 
                     Catch ex As Exception
                         ' A failure while writing one event is logged, followed by a 1 s pause,
-                        ' and writing continues with the next event.
+                        ' then the writer is closed and the save is abandoned, so action.xml is
+                        ' left as it was.
                         log("", "error while writing action to xml")
                         Threading.Thread.Sleep(1000)
+                        .Close()
+                        Throw
                     End Try
                 Next
 
@@ -795,9 +805,13 @@ Public Class soltazo_action
                 ' The old file is renamed aside before the new one takes its name, and it is
                 ' deleted only after both renames succeed. Rename fails if the target name already
                 ' exists, so action_save.xml must be gone before this step runs.
-                Rename(APPLICATION_XML_FILE_PATH & "action.xml", APPLICATION_XML_FILE_PATH & "action_save.xml")
+                If Dir(APPLICATION_XML_FILE_PATH & "action.xml", FileAttribute.Normal) <> "" Then
+                    Rename(APPLICATION_XML_FILE_PATH & "action.xml", APPLICATION_XML_FILE_PATH & "action_save.xml")
+                End If
                 Rename(New_action_file, APPLICATION_XML_FILE_PATH & "action.xml")
-                Kill(APPLICATION_XML_FILE_PATH & "action_save.xml")
+                If Dir(APPLICATION_XML_FILE_PATH & "action_save.xml", FileAttribute.Normal) <> "" Then
+                    Kill(APPLICATION_XML_FILE_PATH & "action_save.xml")
+                End If
             Catch ex As Exception
                 ' Any failure in the three steps above lands here and tries to put the old file
                 ' back. If this rename also throws, the outer Catch swallows the error and the
@@ -867,15 +881,15 @@ Public Class soltazo_action
 
             For i As Integer = 0 To invalid_ActionList.Items.Count - 1
                 row_found = -1
-                ' The search runs from the bottom and stops at the first match. Each call
-                ' therefore removes only the last row that carries each invalid event id, and the
-                ' event's other rows remain.
+                ' The search runs from the bottom so that RemoveAt does not shift the rows still
+                ' to be checked. Every row with this event id whose own action or trigger id
+                ' matches no node is removed, and the event's other rows remain.
                 For j As Integer = o_event_list.Rows.Count - 1 To 0 Step -1
 
                     Dim test As String = (o_event_list.Item(0, j).Value & ",EQ," & invalid_ActionList.Items.Item(i))
-                    If o_event_list.Item(0, j).Value = invalid_ActionList.Items.Item(i) Then
-                        row_found = j
-                        Exit For
+                    If o_event_list.Item(0, j).Value = invalid_ActionList.Items.Item(i) AndAlso is_invalid_row(j) Then
+                        o_event_list.Rows.RemoveAt(j)
+                        updated = -1
                     End If
                 Next
                 ' -1 means no row with this id was found, since row indexes start at 0.
@@ -893,4 +907,14 @@ Public Class soltazo_action
         End Try
 
     End Sub
+
+    Private Shared Function is_invalid_row(ByVal r As Integer) As Boolean
+        For j As Integer = 0 To o_node_list.Rows.Count - 1
+            If o_node_list.Item(0, j).Value <> "" Then
+                If o_event_list.Item(16, r).Value = o_node_list.Item(4, j).Value Then Return False
+                If o_event_list.Item(26, r).Value <> "" AndAlso o_event_list.Item(26, r).Value = o_node_list.Item(4, j).Value Then Return False
+            End If
+        Next
+        Return o_event_list.Item(16, r).Value <> "" Or o_event_list.Item(26, r).Value <> ""
+    End Function
 End Class

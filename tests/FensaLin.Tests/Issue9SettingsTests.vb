@@ -229,9 +229,10 @@ Public Class Issue9SettingsTests
         Return all.ToArray()
     End Function
 
-    ' Job 6: action.xml (events, actions, schedules) flattens into o_event_list; a schedule linked to
-    ' a device that is gone is dropped, an action's is marked; the save reads back the same rows.
-    ' remove_invalid_actions drops the event's invalid action and saves.
+    ' Job 6: action.xml (events, actions, schedules) flattens into o_event_list; a schedule or an
+    ' action linked to a device that is gone is dropped and its event's started mark cleared; the
+    ' save reads back the same rows. remove_invalid_actions drops only the row whose device is gone
+    ' and saves.
     <Fact>
     Public Sub ActionsReadSaveReadBackAndInvalidRemoved()
         For Each ref As String In {"DEV1", "DEV2"}
@@ -249,22 +250,24 @@ Public Class Issue9SettingsTests
         soltazo_action.read_action_xml()
         Dim events As DataGridView = NodeGrid.o_event_list
         Dim loaded() As String = grid_text(events)
-        Assert.Equal(5, loaded.Length)
+        Assert.Equal(4, loaded.Length)
         Assert.Equal({"E1", "Morning", "S", "GRP", "pc1"}, cells(events, 0, 0, 1, 4, 12, 14))
         Assert.Equal({"E1", "A1", "DEV1", "A2", "5"}, cells(events, 1, 0, 15, 16, 17, 19))
         Assert.Equal({"E1", "T1", "DEV2", "07:00", "1,2", "0"}, cells(events, 2, 0, 25, 26, 37, 42, 44))
-        Assert.Equal({"E2", "", "E2", "GONE", ""}, cells(events, 3, 0, 4).Concat(cells(events, 4, 0, 16, 4)).ToArray())
+        Assert.Equal({"E2", ""}, cells(events, 3, 0, 4))
 
         soltazo_action.save_action_xml()
         Assert.False(File.Exists(folder & "action_temp.xml") OrElse File.Exists(folder & "action_save.xml"))
         Assert.DoesNotContain(">DEV1<", File.ReadAllText(folder & "action.xml"))
         soltazo_action.read_action_xml()
-        Assert.Equal(loaded, grid_text(events))
-
-        soltazo_action.remove_invalid_actions()
-        Assert.Equal(4, rows(events))
-        soltazo_action.read_action_xml()
+        ' E2 is left with no action or schedule, and an event without children reads back as no row.
         Assert.Equal(loaded.Take(3).ToArray(), grid_text(events))
+
+        NodeGrid.o_node_list.Rows.RemoveAt(0) ' DEV1 is gone
+        soltazo_action.remove_invalid_actions()
+        Assert.Equal({loaded(0), loaded(2)}, grid_text(events))
+        soltazo_action.read_action_xml()
+        Assert.Equal({loaded(0), loaded(2)}, grid_text(events))
     End Sub
 
     ' Job 7: the routine file fills o_routine_data for routines whose device exists (names from the
