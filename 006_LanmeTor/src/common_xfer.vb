@@ -3,7 +3,7 @@ Imports System.Data.SqlClient
 Public Class common_xfer
     Public Shared Function create_xfer_id(ByRef list_id, ByRef description, ByRef account_id, ByRef id_type, ByRef delivery_method)
         Dim SQL_Str As String
-        Dim XFER_DBConnection As SqlConnection
+        Dim XFER_DBConnection As SqlConnection = Nothing
         Dim xfer_id As String
         Try
             XFER_DBConnection = New SqlConnection(common_database.XFER_CONNECTIONSTRING)
@@ -58,6 +58,11 @@ Public Class common_xfer
             XFER_DBConnection.Close()
         Catch ex As Exception
             soltazo_logger.log(soltazo_public_variables.LOG_TYPE, "Error occured while creating an XFER_ID.")
+            Throw
+        Finally
+            If XFER_DBConnection IsNot Nothing Then
+                XFER_DBConnection.Close()
+            End If
         End Try
         Return xfer_id
     End Function
