@@ -106,13 +106,13 @@ Partial Public Class frm_main
                         buildup_reference_id_with_passed_values(reference_id, value, value_passed)
 
                     Case Is = 67 'thermostat_setpoint
-                        Dim htmlcode_p As Integer
+                        Dim htmlcode_p As Double
                         ' Seeds the read-back with a number unlikely to be a real setpoint, so the
                         ' loop runs at least once.
                         str_current_value = "999999"
 
                         ' The value is expected as "x:setpoint", and the part after the colon
-                        ' becomes the integer target. For example, "1:21" gives 21. A value
+                        ' becomes the numeric target. For example, "1:21.5" gives 21.5. A value
                         ' without a colon or with a non-numeric setpoint throws, and the handler
                         ' below logs it.
                         htmlcode_p = CType(value.Split(":"), String())(1)
@@ -235,6 +235,8 @@ Partial Public Class frm_main
 
                 ' Only the reference is logged here, not the exception text.
                 soltazo_logger.log(SCAN_GROUP, "frm_main.vb:razberry_sendit: Condition 1: " & reference_id)
+
+                value = "False"
 
             End Try
 

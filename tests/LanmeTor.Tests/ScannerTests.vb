@@ -185,6 +185,8 @@ Public Class ScannerTests
                                                          Return "null"
                                                      End If
                                                      If url.EndsWith(".commandClasses[38].data.level.value") Then Return level
+                                                     If url.Contains(".commandClasses[67].Set(1,") Then Return "21.5"
+                                                     If url.Contains(".commandClasses[67].Set(") Then Return "null"
                                                      Return "?"
                                                  End Function)
             Dim form As New frm_main()
@@ -200,6 +202,11 @@ Public Class ScannerTests
             form.razberry_sendit("ZW1", "3", "0", 38, value, "ZW1~3~0~38")
             Assert.Equal("False", value)
             Assert.Equal("70", data.o_node_list(39, 0).Value) ' kept for the next pass
+
+            ' A thermostat setpoint with a half degree is confirmed by the thermostat's reply.
+            value = "1:21.5"
+            form.razberry_sendit("ZW1", "3", "0", 67, value, "ZW1~3~0~67~1")
+            Assert.Equal("1:21.5", value)
         End Using
     End Sub
 
