@@ -22,6 +22,8 @@ Partial Public Class frm_main
 
                 If FI.ToUpper.IndexOf(sr(23540)) > -1 Then
 
+                    Try
+
                     If LOG_LEVEL.ToUpper = sr(16432) Then
 
                         soltazo_logger.log(SCAN_GROUP, sr(78578))
@@ -78,13 +80,19 @@ Partial Public Class frm_main
 
                     End If
 
+                    Catch ex As Exception
+
+                        soltazo_logger.log(SCAN_GROUP, sr(78731) & ex.Message)
+
+                    End Try
+
                 End If
 
             Next
 
         Catch ex As Exception
 
-            soltazo_logger.log(SCAN_GROUP, sr(78731))
+            soltazo_logger.log(SCAN_GROUP, sr(78731) & ex.Message)
 
         End Try
 
@@ -177,6 +185,8 @@ Partial Public Class frm_main
                                     If frm_console.o_node_list(50, x).Value.ToString.ToUpper <> sr(12872) Then
 
                                         Application.DoEvents()
+
+                                        data3 = frm_console.o_node_list(7, x).Value
 
                                         Select Case frm_console.o_node_list(48, x).Value.ToString.ToUpper
 
