@@ -199,6 +199,7 @@ Partial Public Class frm_main
                                                                             ' in upper case, and only column 8 comes from the
                                                                             ' table. A pair without "|" makes temp_arr(1) throw,
                                                                             ' and both columns become UNKNOWN.
+                                                                            _action_verbose = "UNKNOWN"
                                                                             For j_ As Integer = 0 To ((analog_addresses.Length) - 1)
                                                                                 Application.DoEvents()
                                                                                 temp_arr = analog_addresses(j_).Split(New Char() {"|"c})
