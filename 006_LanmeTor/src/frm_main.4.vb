@@ -14,7 +14,7 @@ Partial Public Class frm_main
     ''' web interface. Each node that is read gets column 7 (the upper-cased raw reply), column 8
     ''' (the display text) and column 15 (the time of the attempt). It is then compared with column
     ''' 16 and passed to save_scanned_data_xml. Any exception that reaches the outer Catch ends the
-    ''' rest of the pass without a log entry, so later controllers and nodes keep the values of the
+    ''' rest of the pass after a log entry, so later controllers and nodes keep the values of the
     ''' previous pass.
     ''' </summary>
     Private Sub schedule_loop()
@@ -292,14 +292,13 @@ Partial Public Class frm_main
                                                                                                                         If LOG_LEVEL.ToUpper = "DEBUG" Then log(SCAN_GROUP, "l_result_node: " & l_result_node)
                                                                                                                         If LOG_LEVEL.ToUpper = "DEBUG" Then log(SCAN_GROUP, "Node response: " & l_result_node)
 
-                                                                                                                        ' This map lookup is shared by most cases. The first
+                                                                                                                        ' A similar map lookup is used by most cases. The first
                                                                                                                         ' entry whose reply part equals the reply, ignoring
                                                                                                                         ' case, gives the display text. An entry without "|"
-                                                                                                                        ' throws at index 1, and the empty Catch ends the
-                                                                                                                        ' search there, so later entries are never tried.
-                                                                                                                        ' With "Open|1~bad~Closed|0", a reply of "0" finds
-                                                                                                                        ' nothing. An empty map gives one empty entry and
-                                                                                                                        ' also finds nothing.
+                                                                                                                        ' is skipped, so later entries are still tried.
+                                                                                                                        ' With "Open|1~bad~Closed|0", a reply of "0" gives
+                                                                                                                        ' "Closed". An empty map gives one empty entry and
+                                                                                                                        ' finds nothing.
                                                                                                                         l_rel_level_points = Add_parameter.Split("~")
 
                                                                                                                         Try
@@ -308,7 +307,7 @@ Partial Public Class frm_main
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
                                                                                                                                 ' Exit For keeps the first match when several
                                                                                                                                 ' entries share the same reply part.
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -410,10 +409,10 @@ Partial Public Class frm_main
                                                                                                                             ' The setting is compared without regard to case.
                                                                                                                             ' With "fahrenheit" and a unit of exactly "°C", the
                                                                                                                             ' value goes to Fahrenheit: 21.5 with "°C" gives
-                                                                                                                            ' "70.7°F". Any other unit, "%" included, is taken
-                                                                                                                            ' as Fahrenheit and converted to Celsius: 68 with
-                                                                                                                            ' "°F" gives "20°C". The result is not rounded.
-                                                                                                                            If l_unit_setting.ToLower = "fahrenheit" Then
+                                                                                                                            ' "70.7°F". A unit of exactly "°F" is converted to
+                                                                                                                            ' Celsius: 68 with "°F" gives "20°C". Other units are
+                                                                                                                            ' handled as below. The result is not rounded.
+                                                                                                                            If l_unit_setting.ToLower = "fahrenheit" AndAlso (l_unit = "°C" OrElse l_unit = "°F") Then
                                                                                                                                 If l_unit = "°C" Then
                                                                                                                                     ' CDbl and CStr use the current culture, so the
                                                                                                                                     ' reply's decimal separator must match the machine's
@@ -938,15 +937,13 @@ Partial Public Class frm_main
 
                                 ' The controller is in a data task, so no node is read. This
                                 ' branch runs before the type and PAUSED checks, so it applies to
-                                ' every controller row that has a key. A node is matched when its
-                                ' column 4 contains the key anywhere, case-sensitively. This is a
-                                ' substring test: key "ctl1" also matches nodes of "ctl10" and
-                                ' "ctl12".
+                                ' every controller row that has a key. A node is matched when field
+                                ' 0 of its column 4 equals the key, case-sensitively.
                                 For Row_node_check = 0 To frm_Data.o_node_list.Rows.Count - 1
                                     If frm_Data.o_node_list(0, Row_node_check).Value <> "" Then
                                         Application.DoEvents()
 
-                                        If frm_Data.o_node_list(4, Row_node_check).Value.ToString.IndexOf(frm_Data.o_controller_list(0, Row_controller).Value) > -1 Then
+                                        If frm_Data.o_node_list(4, Row_node_check).Value.ToString.Split("~")(0) = frm_Data.o_controller_list(0, Row_controller).Value Then
                                             ' Only nodes whose reading differs from column 16 are
                                             ' marked. Column 16 is then set to SCAN_ERROR as well,
                                             ' so while the task lasts a node is marked and saved
@@ -978,6 +975,7 @@ Partial Public Class frm_main
 
 
             Catch ex As Exception
+                log(SCAN_GROUP, "schedule_loop: " & ex.Message)
 
             End Try
 
