@@ -84,14 +84,14 @@ Partial Public Class frm_main
                                                         ' Entries are separated by "~", each as
                                                         ' "display|status": BB(0) is the display text and
                                                         ' BB(1) the status to match. An entry without "|"
-                                                        ' throws on BB(1) and ends the whole pass.
+                                                        ' is skipped.
                                                         payload = payload_seperator.Split("~")
                                                         For index2 = 0 To payload.Length - 1
                                                             BB = payload(index2).Split("|")
                                                             ' Case-insensitive match; the first matching entry
                                                             ' wins and the rest are ignored.
-                                                            If BB(1).ToUpper = status.ToUpper() Then
-                                                                If status.ToUpper() <> frm_console.o_node_list(7, index).Value Then
+                                                            If BB.Length > 1 AndAlso BB(1).ToUpper = status.ToUpper() Then
+                                                                If BB(1) <> frm_console.o_node_list(7, index).Value Then
                                                                     frm_console.o_node_list(7, index).Value = BB(1)
                                                                     If status = NULL_STRING Then
                                                                         frm_console.o_node_list(8, index).Value = BB(0)
@@ -111,8 +111,8 @@ Partial Public Class frm_main
                                                         payload = payload_seperator.Split("~")
                                                         For index2 = 0 To payload.Length - 1
                                                             BB = payload(index2).Split("|")
-                                                            If BB(1).ToUpper = status.ToUpper() Then
-                                                                If status.ToUpper() <> frm_console.o_node_list(7, index).Value Then
+                                                            If BB.Length > 1 AndAlso BB(1).ToUpper = status.ToUpper() Then
+                                                                If BB(1) <> frm_console.o_node_list(7, index).Value Then
                                                                     frm_console.o_node_list(7, index).Value = BB(1)
                                                                     If status = TCP_TEST_FAILED Then
                                                                         frm_console.o_node_list(8, index).Value = BB(0)
