@@ -49,10 +49,12 @@ Partial Public Class frm_main
             req.Timeout = 2000
 
             ' A non-success HTTP status also throws here, so bridge errors end in "FAIL" too.
-            Dim response As HttpWebResponse = DirectCast(req.GetResponse(), HttpWebResponse)
-
-            Dim res As String = New StreamReader(response.GetResponseStream()).ReadToEnd
-            response.Close()
+            Dim res As String
+            Using response As HttpWebResponse = DirectCast(req.GetResponse(), HttpWebResponse)
+                Using reader As New StreamReader(response.GetResponseStream())
+                    res = reader.ReadToEnd
+                End Using
+            End Using
 
             ' The outputs are cleared only after a response arrives. If the request fails, the
             ' caller's old values stay. If no entry matches, both stay "" and the result is still
