@@ -8,9 +8,9 @@ Public Class shared_logger
     ''' </summary>
     Public Shared Sub log(log_type As String, msg As String)
         Try
-            ' InStr is 1-based: a marker at position 10 keeps the first 8 characters.
+            ' InStr is 1-based: a marker at position 10 keeps the first 9 characters.
             If InStr(msg, ". InnerException:") > 0 Then
-                msg = msg.Substring(0, InStr(msg, ". InnerException:") - 2)
+                msg = msg.Substring(0, InStr(msg, ". InnerException:") - 1)
             End If
 
             ' Nothing also equals "" here; the fallback folder stays cached for later calls.
@@ -41,7 +41,7 @@ Public Class shared_logger
     Public Shared Sub exact_log(log_type As String, msg As String, pth As String)
         Try
             If InStr(msg, ". InnerException:") > 0 Then
-                msg = msg.Substring(0, InStr(msg, ". InnerException:") - 2)
+                msg = msg.Substring(0, InStr(msg, ". InnerException:") - 1)
             End If
 
             Dim filename As String = pth

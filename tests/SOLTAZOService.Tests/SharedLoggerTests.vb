@@ -9,11 +9,13 @@ Public Class SharedLoggerTests
         soltazo_public_variables.LOG_FILE_PATH = dir
         shared_logger.log("INFO", "first")
         shared_logger.log("WARN", "second")
+        shared_logger.log("ERROR", "third. InnerException: detail")
         Assert.Equal(dir, shared_public_variables.LOG_FILE_PATH)
         Dim lines As String() = File.ReadAllLines(Directory.GetFiles(dir, "*.soltazo.log").Single())
-        Assert.Equal(2, lines.Length)
+        Assert.Equal(3, lines.Length)
         Assert.EndsWith(" | INFO | first", lines(0))
         Assert.EndsWith(" | WARN | second", lines(1))
+        Assert.EndsWith(" | ERROR | third", lines(2))
     End Sub
 
     <Fact>
