@@ -29,8 +29,8 @@ Public Class common_database
             ' The host name is upper-cased before comparing, so letter case does not matter. Only
             ' this exact host reads the local files; every other host uses the built-in values.
             If Dns.GetHostName.ToUpper = "DEVSERVER.EXAMPLE" Then
-                ' A missing file or an empty first line leaves the field Nothing. Its Replace call
-                ' below then throws and ends the whole routine.
+                ' A missing file or an empty first line leaves the field Nothing. Replace below
+                ' keeps Nothing, and Decrypt turns it into "", so the other fields are still read.
                 OSL_CONNECTIONSTRING = read_file_first_line("c:\soltazo_connect\OSL_CONNECTIONSTRING.txt")
                 WCR_CONNECTIONSTRING = read_file_first_line("c:\soltazo_connect\WCR_CONNECTIONSTRING.txt")
                 MP_CONNECTIONSTRING = read_file_first_line("c:\soltazo_connect\MP_CONNECTIONSTRING.txt")
@@ -56,16 +56,16 @@ Public Class common_database
             End If
             ' Tabs must be removed before the Decrypt calls below, because Decrypt gets the whole
             ' string.
-            OSL_CONNECTIONSTRING = OSL_CONNECTIONSTRING.Replace(vbTab, "")
-            SOLTAZO_ADMIN_CONNECTIONSTRING = SOLTAZO_ADMIN_CONNECTIONSTRING.Replace(vbTab, "")
-            SOLTAZO_USER_CONNECTIONSTRING = SOLTAZO_USER_CONNECTIONSTRING.Replace(vbTab, "")
-            MSGW_CONNECTIONSTRING = MSGW_CONNECTIONSTRING.Replace(vbTab, "")
-            MP_CONNECTIONSTRING = MP_CONNECTIONSTRING.Replace(vbTab, "")
-            TPO_CONNECTIONSTRING = TPO_CONNECTIONSTRING.Replace(vbTab, "")
-            WYA_CONNECTIONSTRING = WYA_CONNECTIONSTRING.Replace(vbTab, "")
-            WCR_CONNECTIONSTRING = WCR_CONNECTIONSTRING.Replace(vbTab, "")
-            XFER_CONNECTIONSTRING = XFER_CONNECTIONSTRING.Replace(vbTab, "")
-            PUBLIC_CONNECTIONSTRING = PUBLIC_CONNECTIONSTRING.Replace(vbTab, "")
+            OSL_CONNECTIONSTRING = Replace(OSL_CONNECTIONSTRING, vbTab, "")
+            SOLTAZO_ADMIN_CONNECTIONSTRING = Replace(SOLTAZO_ADMIN_CONNECTIONSTRING, vbTab, "")
+            SOLTAZO_USER_CONNECTIONSTRING = Replace(SOLTAZO_USER_CONNECTIONSTRING, vbTab, "")
+            MSGW_CONNECTIONSTRING = Replace(MSGW_CONNECTIONSTRING, vbTab, "")
+            MP_CONNECTIONSTRING = Replace(MP_CONNECTIONSTRING, vbTab, "")
+            TPO_CONNECTIONSTRING = Replace(TPO_CONNECTIONSTRING, vbTab, "")
+            WYA_CONNECTIONSTRING = Replace(WYA_CONNECTIONSTRING, vbTab, "")
+            WCR_CONNECTIONSTRING = Replace(WCR_CONNECTIONSTRING, vbTab, "")
+            XFER_CONNECTIONSTRING = Replace(XFER_CONNECTIONSTRING, vbTab, "")
+            PUBLIC_CONNECTIONSTRING = Replace(PUBLIC_CONNECTIONSTRING, vbTab, "")
             ' Every field uses the same pass phrase, salt, hash, iteration count, init vector and
             ' key size. Each stored value must have been encrypted with exactly these settings.
             OSL_CONNECTIONSTRING = RijndaelSimple.Decrypt(OSL_CONNECTIONSTRING, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize)
@@ -91,8 +91,8 @@ Public Class common_database
             Dim var_filename As String
             ' Dir returns "" when nothing matches, so a missing file is never opened.
             If Dir(file_name) <> "" Then
-                ' If opening the file throws, the error is caught inside the loop and the open is
-                ' tried again. The loop ends only after an open succeeds.
+                ' If opening the file throws, the error is caught inside the loop and the loop ends
+                ' with no value read.
                 Do
                     Try
                         var_filename = file_name
@@ -107,6 +107,7 @@ Public Class common_database
                         Exit Do
                     Catch ex As Exception
                         'path error
+                        Exit Do
                     End Try
                 Loop
             End If
