@@ -181,10 +181,10 @@ Public Class soltazo_logger
         Try
             Dim log_file As String
             Dim objWriter As System.IO.StreamWriter
-            ' InStr is 1-based, so the -2 also drops the character before the marker. For
-            ' "abc</\">x", InStr is 4 and "ab" is kept.
+            ' InStr is 1-based, so the -1 keeps everything before the marker. For
+            ' "abc</\">x", InStr is 4 and "abc" is kept.
             If InStr(CStr(msg), "</"">") > 0 Then
-                msg = CStr(msg).Substring(0, InStr(CStr(msg), "</"">") - 2)
+                msg = CStr(msg).Substring(0, InStr(CStr(msg), "</"">") - 1)
             End If
 
 
