@@ -60,7 +60,8 @@ Partial Public Class soltazo_general1
             Dim i_rows As Integer = cmd_soltazo.ExecuteNonQuery
             cn_soltazo.Close()
         Catch ex As Exception
-            cn_soltazo.Close()
+            If cn_soltazo IsNot Nothing Then cn_soltazo.Close()
+            Throw
         End Try
 
     End Sub
