@@ -60,7 +60,7 @@ Partial Public Class soltazo_general1
                         If ProjectInfo.Database.NodeTables.o_node_list.Rows.Count > 1 Then
                             ' A Nothing encoding makes the writer use UTF-8. An existing file of
                             ' the same name is overwritten.
-                            Dim writer As XmlTextWriter = New XmlTextWriter(soltazo_public_variables.UPDATE_PATH & soltazo_constants.c_dqfzJHe7SGAzJEU1iHNP & fname, Nothing)
+                            Dim writer As XmlTextWriter = New XmlTextWriter(update_path & soltazo_constants.c_dqfzJHe7SGAzJEU1iHNP & fname, Nothing)
                             writer.Indentation = 2
                             writer.Formatting = Formatting.Indented
 
@@ -168,10 +168,14 @@ Partial Public Class soltazo_general1
                                             ' Column 10 is operands, 11 options, 12 the default
                                             ' status and 13 the status list. All four are set
                                             ' together, only on a full match.
-                                            operand_list = ProjectInfo.Database.NodeTables.o_node_commands.Item(10, i).Value
-                                            option_list = ProjectInfo.Database.NodeTables.o_node_commands.Item(11, i).Value
-                                            default_status = ProjectInfo.Database.NodeTables.o_node_commands.Item(12, i).Value
-                                            status_list = ProjectInfo.Database.NodeTables.o_node_commands.Item(13, i).Value
+                                            Dim new_operand_list As String = ProjectInfo.Database.NodeTables.o_node_commands.Item(10, i).Value
+                                            Dim new_option_list As String = ProjectInfo.Database.NodeTables.o_node_commands.Item(11, i).Value
+                                            Dim new_default_status As String = ProjectInfo.Database.NodeTables.o_node_commands.Item(12, i).Value
+                                            Dim new_status_list As String = ProjectInfo.Database.NodeTables.o_node_commands.Item(13, i).Value
+                                            operand_list = new_operand_list
+                                            option_list = new_option_list
+                                            default_status = new_default_status
+                                            status_list = new_status_list
                                             Exit For
                                         End If
 

@@ -27,14 +27,14 @@ Public Class GeneralTests
         Dim grid As DataGridView = ProjectInfo.Database.NodeTables.o_node_list
         Assert.Equal("v62", grid(62, 0).Value)
 
-        soltazo_general1.save_console_node_status_xml("site/7", "", "g1")
+        soltazo_general1.save_console_node_status_xml("site/7", soltazo_public_variables.UPDATE_PATH, "g1")
         Assert.Empty(Directory.GetFiles(folder))
 
         Dim helper As String = Path.Combine(folder, soltazo_constants.c_ss6OVFZiILqRWRaotfPgkI)
         File.Copy("/bin/sleep", helper)
         Dim p As Process = Process.Start(helper, "30")
         Try
-            soltazo_general1.save_console_node_status_xml("site/7", "", "g1")
+            soltazo_general1.save_console_node_status_xml("site/7", soltazo_public_variables.UPDATE_PATH, "g1")
         Finally
             p.Kill()
         End Try
