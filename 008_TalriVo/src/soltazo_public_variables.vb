@@ -197,8 +197,7 @@ Public Class soltazo_public_variables
         Try
 
             If (Dir(file_name, FileAttribute.Normal) <> "") Then
-                ' If opening the file throws, this loop tries again with no limit, so a file that
-                ' cannot be opened holds the caller here.
+                ' If opening the file throws, Nothing is returned, as for a missing file.
                 Do
                     Try
                         fName = file_name
@@ -220,6 +219,7 @@ Public Class soltazo_public_variables
                         End Using
                         Exit Do
                     Catch ex As Exception
+                        Return Nothing
 
                     End Try
                 Loop
