@@ -76,14 +76,18 @@ Public Class soltazo_windows_service
         ' Starting is skipped while a debugger is attached.
         If (Debugger.IsAttached = False) Then
             Try
-                Dim my_service As New ServiceController(service_name)
+                Using my_service As New ServiceController(service_name)
 
 
                 ' A service that is already running or starting is left alone. Start returns
                 ' without waiting for the Running state.
                 If ((my_service.Status.Equals(ServiceControllerStatus.Stopped)) Or (my_service.Status.Equals(ServiceControllerStatus.StopPending))) Then
+                    If (my_service.Status.Equals(ServiceControllerStatus.StopPending)) Then
+                        my_service.WaitForStatus(ServiceControllerStatus.Stopped)
+                    End If
                     my_service.Start()
                 End If
+                End Using
             Catch ex As Exception
 
             End Try
@@ -93,13 +97,14 @@ Public Class soltazo_windows_service
     Public Shared Sub stop_service(ByVal service_name As String)
 
         Try
-            Dim my_service As New ServiceController(service_name)
+            Using my_service As New ServiceController(service_name)
 
 
             ' Only a running service is stopped, and Stop does not wait for the Stopped state.
             If (my_service.Status.Equals(ServiceControllerStatus.Running)) Then
                 my_service.Stop()
             End If
+            End Using
         Catch ex As Exception
 
         End Try
@@ -107,11 +112,12 @@ Public Class soltazo_windows_service
 
     Public Shared Function get_service_status(ByVal service_name As String)
         Try
-            Dim my_service As New ServiceController(service_name)
+            Using my_service As New ServiceController(service_name)
 
             ' Gives the status name in upper case, such as RUNNING or STARTPENDING. A service that
             ' is not installed also reads as STOPPED.
             Return my_service.Status.ToString.ToUpper
+            End Using
         Catch ex As Exception
             Return "STOPPED"
         End Try
