@@ -16,9 +16,9 @@ Partial Public Class frm_main
             If (InStr(msg, GetLanguageText(4165)) > 0) Then
                 Dim s_tmp_msg As String
                 s_tmp_msg = msg
-                ' InStr is 1-based, so subtracting 2 also drops the character just before the
-                ' suffix. For example, a suffix found at position 10 keeps the first 8 characters.
-                msg = s_tmp_msg.Substring(0, InStr(s_tmp_msg, GetLanguageText(4165)) - 2)
+                ' InStr is 1-based, so subtracting 1 keeps everything before the suffix. For
+                ' example, a suffix found at position 10 keeps the first 9 characters.
+                msg = s_tmp_msg.Substring(0, InStr(s_tmp_msg, GetLanguageText(4165)) - 1)
             End If
 
 

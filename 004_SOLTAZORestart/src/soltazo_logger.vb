@@ -7,7 +7,7 @@ Public Class soltazo_logger
                 Select Case 1
                     Case 1
                         Dim msg_string = CStr(msg)
-                        msg = msg_string.Substring(0, InStr(msg_string, Global.SOLTAZO_Restart.My.Resources.resources.string44) - 2)
+                        msg = msg_string.Substring(0, InStr(msg_string, Global.SOLTAZO_Restart.My.Resources.resources.string44) - 1)
                 End Select
             End If
             Dim log_file_path = soltazo_public_variables.LOG_FILE_PATH & Global.SOLTAZO_Restart.My.Resources.resources.string45 & My.Application.Info.AssemblyName & Global.SOLTAZO_Restart.My.Resources.resources.string46
