@@ -23,7 +23,7 @@ Public Class StartTests
         End Try
     End Sub
 
-    ' Job 1: the program started as a user starts it passes the service, cloud and administrator
+    ' The program started as a user starts it passes the service, cloud and administrator
     ' gates, finds no licence record, stops its services and ends at the licence check.
     <Fact>
     Public Sub StartWithoutLicenceStopsTheServicesAndEnds()
@@ -67,7 +67,7 @@ Public Class StartTests
         End While
     End Sub
 
-    ' Job 2: with the watchers started, a file created in UPDATE_PATH runs the update-file pass
+    ' With the watchers started, a file created in UPDATE_PATH runs the update-file pass
     ' on the form's thread, and a newer *_new.xml in the FensaLin.xml folder is copied over its
     ' target.
     <Fact>

@@ -169,7 +169,7 @@ Public Class ScannerTests
     End Sub
 
 
-    ' ---- issue 6: the scanner jobs ----
+    ' ---- the scanner jobs ----
 
     <Fact>
     Public Sub RazberryWriteIsReadBackAndFiveFailuresGiveFalse()

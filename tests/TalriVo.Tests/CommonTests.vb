@@ -1,7 +1,7 @@
 Imports System.IO
 
 Public Class CommonTests
-    ' Job 4: connection strings, first line of a file, write/append, and the update path round trip.
+    ' Connection strings, first line of a file, write/append, and the update path round trip.
     <Fact>
     Public Sub Database_file_and_path_helpers_work()
         common_database.get_connectionstrings()

@@ -15,7 +15,7 @@ Public Class GeneralTests
         Return RijndaelSimple.Decrypt(s, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize)
     End Function
 
-    ' Job 3: add_node_list_record fills o_node_list; save_console_node_status_xml writes the row of
+    ' Add_node_list_record fills o_node_list; save_console_node_status_xml writes the row of
     ' refid only while the named process runs.
     <Fact>
     Public Sub Node_status_xml_is_written_while_the_process_runs()
@@ -47,7 +47,7 @@ Public Class GeneralTests
         Assert.Equal("v15", decrypt(node(soltazo_constants.c_W1ohY1pkFO2i5Pksrt0T).InnerText))
     End Sub
 
-    ' Job 3: the command row of a maker, model and class; no match leaves the values alone.
+    ' The command row of a maker, model and class; no match leaves the values alone.
     <Fact>
     Public Sub Operand_and_commands_come_from_the_matching_row()
         Dim grid As DataGridView = ProjectInfo.Database.NodeTables.o_node_commands
@@ -60,7 +60,7 @@ Public Class GeneralTests
         Assert.Equal("-", operand)
     End Sub
 
-    ' Job 3: get_http_status and check_cloud_status against a local server.
+    ' Get_http_status and check_cloud_status against a local server.
     <Fact>
     Public Sub Http_and_cloud_status_read_a_local_server()
         Dim port As Integer = free_port()
@@ -80,7 +80,7 @@ Public Class GeneralTests
         End Try
     End Sub
 
-    ' Job 3: create_folders, save_json_file and save_controller_xml write under the application folder.
+    ' Create_folders, save_json_file and save_controller_xml write under the application folder.
     <Fact>
     Public Sub Folders_json_and_controllers_are_written()
         Dim folder As String = temp_folder()

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Net
 
 Public Class ServerTests
-    ' Job 2: files under the root folder with their content types, 404 for a missing file, and a
+    ' Files under the root folder with their content types, 404 for a missing file, and a
     ' busy port gives False.
     <Fact>
     Public Sub Server_serves_the_root_folder()

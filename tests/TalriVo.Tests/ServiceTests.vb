@@ -1,7 +1,7 @@
 Imports System.IO
 
 Public Class ServiceTests
-    ' Job 5: a service installs, starts, stops and uninstalls on the service manager.
+    ' A service installs, starts, stops and uninstalls on the service manager.
     <Fact>
     Public Sub Services_install_and_uninstall()
         Dim state As String = temp_folder()

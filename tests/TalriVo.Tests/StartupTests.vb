@@ -10,7 +10,7 @@ Public Class StartupTests
         Return Process.Start(info)
     End Function
 
-    ' Job 1: the program runs only while the service runs.
+    ' The program runs only while the service runs.
     <Fact>
     Public Sub Program_starts_serves_and_ends_with_the_service()
         Dim folder As String = temp_folder()

@@ -3,9 +3,9 @@ Imports System.Xml
 Imports FensaLin
 Imports Messaging.Forms2.AlertGridHolder
 
-' Issue 9: the settings and inventory files under APPLICATION_XML_FILE_PATH and their grids. Each
+' The settings and inventory files under APPLICATION_XML_FILE_PATH and their grids. Each
 ' test writes its files in its own folder; tags that come from hidden strings are placeholders.
-Public Class Issue9SettingsTests
+Public Class SettingsFilesTests
     Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "fensalin_i9_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
 
@@ -48,7 +48,7 @@ Public Class Issue9SettingsTests
         Return grid.Rows.Count - If(grid.AllowUserToAddRows, 1, 0)
     End Function
 
-    ' Job 1: the settings row saved to user_config.settings (secrets encrypted) reads back into row
+    ' The settings row saved to user_config.settings (secrets encrypted) reads back into row
     ' 0; empty fields get their defaults.
     <Fact>
     Public Sub UserConfigSavesAndReadsBackRowZero()
@@ -81,7 +81,7 @@ Public Class Issue9SettingsTests
         NodeGrid.o_user_config.Rows.Clear()
     End Sub
 
-    ' Job 1: set_configuration_variables fills the setup controls and globals from the file;
+    ' Set_configuration_variables fills the setup controls and globals from the file;
     ' set_config6 counts today's sends and starts again at 1 on a later day.
     <Fact>
     Public Sub SetupControlsFilledAndDailyCounterBumped()
@@ -117,7 +117,7 @@ Public Class Issue9SettingsTests
             "</controller_bridge_name><controller_last_firmware_update_body>" & enc("fw") & "</controller_last_firmware_update_body></article>"
     End Function
 
-    ' Job 2: controllers.xml fills o_controller_list; the Hue bridge's new address from the local
+    ' Controllers.xml fills o_controller_list; the Hue bridge's new address from the local
     ' bridge list is saved back and reads back the same (a bridge the list lacks keeps its own);
     ' Temp_controllers.xml replaces the table once.
     <Fact>
@@ -154,7 +154,7 @@ Public Class Issue9SettingsTests
         Return "<CONFIG><s134830>" & enc(name) & "</s134830><s20567>" & enc(ref) & "</s20567><s30919>" & value & "</s30919><s135358>" & enc(feature) & "</s135358><s99089>cam</s99089></CONFIG>"
     End Function
 
-    ' Job 3: devices.xml fills o_node_list and LAST_EMAIL_ALERT; update_OT_code.generic rewrites
+    ' Devices.xml fills o_node_list and LAST_EMAIL_ALERT; update_OT_code.generic rewrites
     ' the matching row and saves SOLTAZO_Device_List.xml (its first save too), which holds the rows.
     <Fact>
     Public Sub DevicesLoadUpdateAndSave()
@@ -181,7 +181,7 @@ Public Class Issue9SettingsTests
         Assert.False(File.Exists(folder & "SOLTAZO_Device_List.xml~"))
     End Sub
 
-    ' Job 4: device_specification.xml fills o_device_specification (secrets decrypted); the save
+    ' Device_specification.xml fills o_device_specification (secrets decrypted); the save
     ' writes each row under the hidden names' placeholders, secrets encrypted.
     <Fact>
     Public Sub DeviceSpecificationReadAndSave()
@@ -201,7 +201,7 @@ Public Class Issue9SettingsTests
                                                          record(language.language_constant_108).InnerText, record(language.language_constant_189).InnerText})
     End Sub
 
-    ' Job 5: category.xml goes through update_category_list into o_category_list and is saved back;
+    ' Category.xml goes through update_category_list into o_category_list and is saved back;
     ' the folder is given without a closing separator, as the program's start folder is.
     <Fact>
     Public Sub CategoriesReadSaveAndReadBack()
@@ -229,7 +229,7 @@ Public Class Issue9SettingsTests
         Return all.ToArray()
     End Function
 
-    ' Job 6: action.xml (events, actions, schedules) flattens into o_event_list; a schedule or an
+    ' Action.xml (events, actions, schedules) flattens into o_event_list; a schedule or an
     ' action linked to a device that is gone is dropped and its event's started mark cleared; the
     ' save reads back the same rows. remove_invalid_actions drops only the row whose device is gone
     ' and saves.
@@ -270,7 +270,7 @@ Public Class Issue9SettingsTests
         Assert.Equal({loaded(0), loaded(2)}, grid_text(events))
     End Sub
 
-    ' Job 7: the routine file fills o_routine_data for routines whose device exists (names from the
+    ' The routine file fills o_routine_data for routines whose device exists (names from the
     ' device row) and is saved back; the saved file reads back into the same rows.
     <Fact>
     Public Sub RoutinesReadSaveAndReadBack()

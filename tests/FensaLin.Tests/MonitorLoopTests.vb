@@ -4,9 +4,9 @@ Imports System.Reflection
 Imports System.Threading
 Imports FensaLin
 
-' Issue 8: the monitor loop's jobs, called on the program's own form behind the licence check
+' The monitor loop's jobs, called on the program's own form behind the licence check
 ' (StartTests shows the start ending there), with folders, grids and settings made by each test.
-Public Class Issue8Tests
+Public Class MonitorLoopTests
     Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "fensalin_i8_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly update_path As String = Path.Combine(folder, "bin") & Path.DirectorySeparatorChar
@@ -102,7 +102,7 @@ Public Class Issue8Tests
         Return File.ReadAllText("/proc/" & p.Id & "/cmdline").Replace(ChrW(0), " ").Trim()
     End Function
 
-    ' Job 1: the update-file pass applies each token file once: category (armed state), system
+    ' The update-file pass applies each token file once: category (armed state), system
     ' (alerts, config row, ALERTS_ONLY file), camera (cameras, CAMERAS_ONLY file), heartbeat, log
     ' and action (event grid) files; a cloud command file is sent on through bridge_sendit.
     <Fact>
@@ -178,7 +178,7 @@ Public Class Issue8Tests
         Assert.True(File.Exists(update_path & "UPDATE_FILE_CAMERAS_ONLY"))
     End Sub
 
-    ' Job 2: a $SOLTAZO- package updates its node and queues an admin message when
+    ' A $SOLTAZO- package updates its node and queues an admin message when
     ' MSI\CUR_VER.TXT exists; with the system disabled a package is only deleted.
     <Fact>
     Public Sub UpdatePackageUpdatesItsNodeOrIsDeletedWhenDisabled()
@@ -206,7 +206,7 @@ Public Class Issue8Tests
         Assert.Equal("v1.zip", data.o_node_list(7, node).Value)
     End Sub
 
-    ' Job 3: ApplyUpdates keeps one marker of each pair (a/b by columns 8 and 40, c/d by a
+    ' ApplyUpdates keeps one marker of each pair (a/b by columns 8 and 40, c/d by a
     ' CLEARED column 50); ProcessNodeList alarms a node whose column 7 left column 16 once.
     <Fact>
     Public Sub ApplyUpdatesKeepsOneMarkerPerPairAndNodeListMarksChangedNodes()
@@ -229,7 +229,7 @@ Public Class Issue8Tests
         Assert.Equal("", data.o_node_list(36, node).Value)
     End Sub
 
-    ' Job 4: a newer admin_*_config_new.xml replaces its target, a missing target is created, an
+    ' A newer admin_*_config_new.xml replaces its target, a missing target is created, an
     ' older one leaves the target.
     <Fact>
     Public Sub PartnerXmlSyncCopiesNewerAndMissingFiles()
@@ -248,7 +248,7 @@ Public Class Issue8Tests
         Assert.Equal({"new", "created", "kept"}, {"admin_cooper_config.xml", "admin_zalravan_config.xml", "admin_uta_config.xml"}.Select(Function(f) File.ReadAllText(Path.Combine(partner, f))).ToArray())
     End Sub
 
-    ' Job 5: the options and the saved system state are read, shown in the four state rows and
+    ' The options and the saved system state are read, shown in the four state rows and
     ' saved again when they change.
     <Fact>
     Public Sub SystemStateIsReadShownAndSaved()
@@ -270,7 +270,7 @@ Public Class Issue8Tests
         Assert.Contains("SYSTEM_ENABLED=0", File.ReadAllLines(app_path & "system_state.txt"))
     End Sub
 
-    ' Job 6: the monitor program starts once per module named in the node grid, not again while
+    ' The monitor program starts once per module named in the node grid, not again while
     ' it runs (found through the WMI stand-in); restart_scanner ends and starts them anew.
     <Fact>
     Public Sub DeviceScannersStartOncePerModuleAndRestart()
@@ -295,7 +295,7 @@ Public Class Issue8Tests
         Assert.Empty(second.Select(Function(p) p.Id).Intersect(first.Select(Function(p) p.Id)))
     End Sub
 
-    ' Job 7: with cameras enabled, a camera without a running monitor gets its ip_cctv copy
+    ' With cameras enabled, a camera without a running monitor gets its ip_cctv copy
     ' replaced and started with its name; a second check finds both running and starts nothing.
     <Fact>
     Public Sub CameraCleanUpRestartsCamerasWithoutMonitor()
@@ -318,7 +318,7 @@ Public Class Issue8Tests
         Assert.Equal(2, placeholders("ip_cctv").Count)
     End Sub
 
-    ' Job 8: a watched process that is not running writes its NorvaDex message and stops the
+    ' A watched process that is not running writes its NorvaDex message and stops the
     ' service on the service manager.
     <Fact>
     Public Sub MonitorProcessStopsTheServiceForAStoppedProcess()
@@ -330,7 +330,7 @@ Public Class Issue8Tests
         Assert.Equal("Stopped", File.ReadAllText(Path.Combine(folder, "services", "FENSALIN.state")).Trim())
     End Sub
 
-    ' Job 9: a work-order file moves into _works_orders\<order>\<date>\; the two update commands
+    ' A work-order file moves into _works_orders\<order>\<date>\; the two update commands
     ' run their group events (the second also writes its update file).
     <Fact>
     Public Sub ArchiveMovesTheFileAndUpdateCommandsRunTheirGroups()

@@ -5,10 +5,10 @@ Imports System.Threading
 Imports FensaLin
 Imports Mono.Data.Sqlite
 
-' Issue 10: SubmitXfer and XferSender, error reports, the e-mail queue, the event rules and
+' SubmitXfer and XferSender, error reports, the e-mail queue, the event rules and
 ' create_xfer_id. Mail goes to a small SMTP listener on 127.0.0.1; the MSGW account check is hidden
 ' SQL, so SubmitXfer is refused on the SQL Server stand-in.
-Public Class Issue10MessagingTests
+Public Class MessagingTests
     Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "fensalin_i10_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
     Private ReadOnly sink As New SmtpSink
@@ -120,7 +120,7 @@ Public Class Issue10MessagingTests
         Return r
     End Function
 
-    ' Job 1: the account check cannot pass, so SubmitXfer sends nothing and returns not-sent;
+    ' The account check cannot pass, so SubmitXfer sends nothing and returns not-sent;
     ' XferSender.Send, called as SubmitXfer calls it, delivers subject, body and two attachments.
     <Fact>
     Public Sub SubmitXferIsRefusedAndXferSenderDeliversTheMail()
@@ -145,7 +145,7 @@ Public Class Issue10MessagingTests
         Assert.Contains(Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("second attachment")), mail)
     End Sub
 
-    ' Job 2: five errors inside 60 s, each in a pass after which the monitor loop resets the
+    ' Five errors inside 60 s, each in a pass after which the monitor loop resets the
     ' critical count, give three error reports and then the limit notice; each goes to SubmitXfer
     ' (refused here). Once the window is over a report goes out again; without the reset, none.
     <Fact>
@@ -171,7 +171,7 @@ Public Class Issue10MessagingTests
         Assert.Empty(sink.Messages)
     End Sub
 
-    ' Job 3: the e-mail timer runs ProcessEmailAlertRows; with the support field unset it sends
+    ' The e-mail timer runs ProcessEmailAlertRows; with the support field unset it sends
     ' nothing and keeps the due row as it was.
     <Fact>
     Public Sub EmailQueueIsKeptWhileSupportIsUnset()
@@ -196,7 +196,7 @@ Public Class Issue10MessagingTests
         Assert.Empty(sink.Messages)
     End Sub
 
-    ' Job 4: update_alerts runs ProcessScheduledEvents on the events as action.xml loads them: an
+    ' Update_alerts runs ProcessScheduledEvents on the events as action.xml loads them: an
     ' event row, then its action rows with the same type (column 2) and the node (column 16). A
     ' PROCESS_EVENT inside its time window (columns 5 and 6) stops its IDLE node, outside it a
     ' STOPPED node goes back to IDLE; the reset loops read PROCESS_EVENT rows only, so a
@@ -228,7 +228,7 @@ Public Class Issue10MessagingTests
         Assert.Equal("IDLE", nodes(30, n3).Value)
     End Sub
 
-    ' Job 5: create_xfer_id as SendXfer calls it keeps a new 8-digit id in XFERS with the
+    ' Create_xfer_id as SendXfer calls it keeps a new 8-digit id in XFERS with the
     ' encrypted account~list and the description.
     <Fact>
     Public Sub CreateXferIdKeepsNewIdsInXfers()

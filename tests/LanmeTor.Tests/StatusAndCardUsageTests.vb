@@ -3,8 +3,8 @@ Imports System.Net
 Imports System.Reflection
 Imports LanmeTor
 
-' Issue 6, the scanner jobs taken from the last one back (13 down to 9).
-Public Class Issue6FromEndTests
+' Scanner jobs: the corrected status record and the network-card usage.
+Public Class StatusAndCardUsageTests
     Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "lanmetor_jobs_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly started As New List(Of Process)
@@ -40,7 +40,7 @@ Public Class Issue6FromEndTests
         started.Add(Process.Start(exe, "60"))
     End Sub
 
-    ' Job 13: the status is mapped and recorded; the ied_data history SQL sits behind the licence
+    ' The status is mapped and recorded; the ied_data history SQL sits behind the licence
     ' grid's field 1 (support expiration), which stays in force: with a date there no SQL runs.
     <Fact>
     Public Sub CorrectStatusIsMappedAndRecordedAndHistorySqlStaysBehindTheFingerField()
@@ -65,7 +65,7 @@ Public Class Issue6FromEndTests
         form.connMisc.Close()
     End Sub
 
-    ' Job 12: the network-card counters come through the WMI stand-in (from /proc/net/dev) into the
+    ' The network-card counters come through the WMI stand-in (from /proc/net/dev) into the
     ' rows whose column 4 names the card and the counter; the first scan sets the baseline, a later
     ' difference flags the row.
     <Fact>

@@ -6,9 +6,9 @@ Imports FensaLin
 Imports Messaging.Forms2.AlertGridHolder
 Imports Mono.Data.Sqlite
 
-' Issue 11: the Hue bridge, the bridge commands, Z-Wave, the cloud ping and the cloud sync. Devices
+' The Hue bridge, the bridge commands, Z-Wave, the cloud ping and the cloud sync. Devices
 ' and clouds are HttpListener servers on 127.0.0.1 that answer from the request.
-Public Class Issue11DevicesTests
+Public Class DevicesTests
     Implements IDisposable
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "fensalin_i11_" & Guid.NewGuid().ToString("N")) & Path.DirectorySeparatorChar
     Private ReadOnly listeners As New List(Of HttpListener)
@@ -72,7 +72,7 @@ Public Class Issue11DevicesTests
         Return r
     End Function
 
-    ' Job 1: lights and sensors read from the bridge, a light's state sent, the local endpoint's
+    ' Lights and sensors read from the bridge, a light's state sent, the local endpoint's
     ' user and controller (grid row, AM_CONTROLLERS row, controllers.xml).
     <Fact>
     Public Sub HueBridgeReadsLightsAndSensorsSendsStateAndAddsTheController()
@@ -121,7 +121,7 @@ Public Class Issue11DevicesTests
         Assert.Contains("rel-1", File.ReadAllText(folder & "controllers.xml"))
     End Sub
 
-    ' Job 2: a "Sub" gate whose hub answers no sensor state gets the gate macro posted; an OSMIOT
+    ' A "Sub" gate whose hub answers no sensor state gets the gate macro posted; an OSMIOT
     ' dimmer is set and read back; both write the reference back. check_bridge_status reads the
     ' pump log (ON) and the local running state (FALSE).
     <Fact>
@@ -163,7 +163,7 @@ Public Class Issue11DevicesTests
         Assert.Equal("UNKNOWN", form.check_bridge_status("B3"))
     End Sub
 
-    ' Job 3: a ping answered with the expected text checks o_cloud_status; three failed pings clear it.
+    ' A ping answered with the expected text checks o_cloud_status; three failed pings clear it.
     <Fact>
     Public Sub CloudPingSetsAndClearsTheCloudStatus()
         Dim port As Integer = free_port()
@@ -178,7 +178,7 @@ Public Class Issue11DevicesTests
         Assert.Equal(4, requests.Count)
     End Sub
 
-    ' Job 4: a Z-Wave Set through the controller's port 8083, read back and written to the node;
+    ' A Z-Wave Set through the controller's port 8083, read back and written to the node;
     ' the status pass marks each zwave group online when one of its rows is, and saves the device
     ' list; a scan record names the device.
     <Fact>
@@ -215,7 +215,7 @@ Public Class Issue11DevicesTests
         Assert.Equal("Front door", args(1))
     End Sub
 
-    ' Job 5: without a licence update_cloud neither pings the cloud nor opens the database, and the
+    ' Without a licence update_cloud neither pings the cloud nor opens the database, and the
     ' pending log row stays; ProcessUpdateFile with its marker runs on the SQL stand-in (the hidden
     ' query is refused), saves action.xml and removes the marker.
     <Fact>
