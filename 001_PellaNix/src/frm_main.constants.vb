@@ -2,7 +2,7 @@
 ' decrypt(n) and GetLanguageText(n) stand in for the program's hidden-string lookups: they return
 ' the placeholder "s" & n, never a decoded text.
 ' The cNNN_ constants are readable names. Those that do work take the value their callers and
-' the matching literals of frm_main.2.vb imply (image and marker file names, the service state,
+' the matching literals of frm_main.ftp_folder_monitor.vb imply (image and marker file names, the service state,
 ' the window keys); the rest are log and step texts and take their own name.
 Partial Public Class frm_main
 
