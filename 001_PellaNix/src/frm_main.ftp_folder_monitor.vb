@@ -333,7 +333,6 @@ Partial Public Class frm_main
                                                                         If Dir(update_folder, FileAttribute.Normal) <> "" Then
                                                                             If log_level.ToString.ToUpper = "DEBUG" Then log(, "lock file found")
                                                                             'remove lock file if too old
-                                                                            Dim remove_lock As String = DateDiff(DateInterval.Second, Now, System.IO.File.GetLastWriteTime(update_folder))
                                                                             ' DateDiff from Now to a past write time is
                                                                             ' negative. A lock written 45 s ago gives -45 and is
                                                                             ' removed. One written 20 s ago gives -20 and is
@@ -469,7 +468,6 @@ Partial Public Class frm_main
                                                                         ' the no-snapshot ElseIf keep their old time and
                                                                         ' stay due on every pass.
                                                                         frm_nodes.o_node_list(15, i).Value = Now
-                                                                        Dim last_run As String = frm_nodes.o_node_list(15, i).Value
                                                                         file_name = "done"
                                                                     Else
                                                                         Try

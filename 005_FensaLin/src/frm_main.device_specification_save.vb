@@ -58,7 +58,6 @@ Partial Public Class frm_main
                 writer.WriteStartAttribute(language.language_constant_34) ' write attributes
                 writer.WriteString(CType(soltazo_public_variables.XML_VERSION, String))
                 writer.WriteEndAttribute()
-                Dim row_count As String = CType(NodeGrid.o_device_specification.Rows.Count, String)
                 For rows As Integer = 0 To NodeGrid.o_device_specification.Rows.Count - 1
                     ' A late-bound comparison treats an unset cell like an empty string, so
                     ' rows with a blank or missing key produce no record at all.

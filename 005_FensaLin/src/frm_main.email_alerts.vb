@@ -137,7 +137,6 @@ Partial Public Class frm_main
                                                     email_status = StringTable.GetString(66430)
                                                     email_status = StringTable.GetString(66497)
                                                     alert_node_name = NodeGrid.o_node_list(0, c2).Value
-                                                    Dim node_alert_setting As String = NodeGrid.o_node_list(27, c2).Value
                                                     Exit For
                                                 End If
                                             Next
@@ -153,8 +152,6 @@ Partial Public Class frm_main
                                                     camera_lookup_account = NodeGrid.o_node_list(47, c3).Value
                                                     camera_lookup_name = NodeGrid.o_node_list(48, c3).Value
                                                     node_folder = NodeGrid.o_node_list(12, c3).Value
-                                                    Dim node_extra1 As String = NodeGrid.o_node_list(28, c3).Value
-                                                    Dim node_extra2 As String = NodeGrid.o_node_list(29, c3).Value
                                                     Exit For
                                                 End If
                                             Next

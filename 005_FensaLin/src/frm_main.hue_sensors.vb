@@ -51,7 +51,6 @@ Partial Public Class frm_main
                 Application.DoEvents()
                 For Each item_dat As Object In item.Item(kvp.Key)
                     Application.DoEvents()
-                    Dim item_key As String = item_dat.key
                     result_key = item_dat.value
                 Next
             Next

@@ -111,7 +111,7 @@ check_all:
             Using MyResponse As HttpWebResponse = DirectCast(MyRequest.GetResponse(), HttpWebResponse)
                 Dim ResponseStream As Stream = MyResponse.GetResponseStream()
                 Using MyStreamReader As New StreamReader(ResponseStream)
-                    Dim MyTempData As String = MyStreamReader.ReadToEnd()
+                    MyStreamReader.ReadToEnd()
                 End Using
             End Using
             Dim MyClient As WebClient = New WebClient()

@@ -231,7 +231,6 @@ Partial Public Class frm_main
 
                                                 start_scanner()
 
-                                                Dim synch_scan_time_end As TimeSpan = Now - scan_time_start
                                                 If LOG_LEVEL.ToUpper = "DEBUG" Then soltazo_logger.log("DEBUG", "Name Scan: " & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab)
 
                                                 Application.DoEvents()
@@ -259,7 +258,7 @@ Partial Public Class frm_main
                                                 If DateDiff(DateInterval.Second, last_zwave_controller_check, Now) > 300 Then
 
                                                     For iCtr = 0 To NodeGrid.o_controller_list.Rows.Count - 1
-                                                        Dim v_update As String = check_bridge_status(NodeGrid.o_controller_list.Item(0, iCtr).Value)
+                                                        check_bridge_status(NodeGrid.o_controller_list.Item(0, iCtr).Value)
 
                                                     Next
 

@@ -88,7 +88,7 @@ Partial Public Class frm_main
                     processinfo.FileName = path
                     processinfo.Arguments = ENCRYPTED_UPDATE_PATH
                     processinfo.WindowStyle = ProcessWindowStyle.Normal
-                    Dim myProc As Process = Process.Start(processinfo)
+                    Process.Start(processinfo)
                     If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "DEBUG STATEMENT IN FILE [MAIN] METHOD [restart_CamMon] - restarted ")
                 End If
             Catch ex As Exception

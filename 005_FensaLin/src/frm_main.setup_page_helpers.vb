@@ -91,7 +91,7 @@ Partial Public Class frm_main
                             End If
                             ' Only the matched element whose markup contains "checked" is clicked.
                             If subElement.OuterHtml.Contains("checked") Then
-                                Dim jnk = subElement.InvokeMember("Click")
+                                subElement.InvokeMember("Click")
                             End If
                         End If
                     Next

@@ -683,7 +683,6 @@ Partial Public Class frm_main
                     End If
                 Next
 
-                Dim type_size As String = o_event_list.Rows.Count
 
                 If action_file_updated = -1 Then
                     save_action_xml()

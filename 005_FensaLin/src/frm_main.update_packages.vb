@@ -143,7 +143,6 @@ Partial Public Class frm_main
                                                                 ' key. Rows with an empty column 0 are skipped.
                                                                 If NodeGrid.o_node_list(4, iy).Value = ENCRYPTED_VALUE_string Then
                                                                     If NodeGrid.o_node_list(27, iy).Value = "PROCESS-UPDATE" Then
-                                                                        Dim p_status As String = NodeGrid.o_node_list(13, iy).Value
                                                                         Select Case NodeGrid.o_node_list(13, iy).Value
                                                                             Case "DISCONTINUED", "WINDOW", "MAINTENANCE"
                                                                                 Select Case CAMERAS_ENABLED
@@ -151,15 +150,12 @@ Partial Public Class frm_main
                                                                                 End Select
                                                                         End Select
                                                                     End If
-                                                                    Dim p_update_notice As Boolean = NodeGrid.o_node_list(50, iy).Value = "ADMIN"
-                                                                    Dim p_unifi_alarm_node As Boolean = NodeGrid.o_node_list(51, iy).Value = "ADMIN"
                                                                     If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "Node found - " & NodeGrid.o_node_list(0, iy).Value)
                                                                     If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "Update for - " & NodeGrid.o_node_list(12, iy).Value)
                                                                     If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "Found update")
                                                                     If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "Current Version - " & NodeGrid.o_node_list(7, iy).Value & " - " & orig_file_name_string)
                                                                     If LOG_LEVEL.ToUpper = "DEBUG" Then log("", "New Version - " & NodeGrid.o_node_list(14, iy).Value & " - " & DateDiff(DateInterval.Second, startTime, Date.Now))
 
-                                                                    Dim save_current_version As String = orig_file_name_string & " - " & NodeGrid.o_node_list(7, iy).Value
                                                                     Dim balarm As Integer = 0
 
                                                                     ' balarm becomes -1 when the package's file name

@@ -34,7 +34,6 @@ Partial Public Class frm_main
 
         XML_VERSION = 101
 
-        Dim start_time As DateTime = Now
 
         ' Same one-day offset as last_RMSDelta_date.
         last_bridge_check = DateAdd(DateInterval.Day, -1, Now)
@@ -335,7 +334,7 @@ Partial Public Class frm_main
 
                                     Dim myCommand_3 As New System.Data.SqlClient.SqlCommand(sql_statement, SQL_connection)
                                     myCommand_3.Parameters.AddWithValue("@account_id", If(ACCOUNT_ID, ""))
-                                    Dim iNumRows As Integer = myCommand_3.ExecuteNonQuery
+                                    myCommand_3.ExecuteNonQuery()
 
                                     sql_statement = "SELECT Node_ID FROM Node_cnt WHERE account_id=@account_id"
                                     Dim myCommand_4 As New System.Data.SqlClient.SqlCommand(sql_statement, SQL_connection)
@@ -368,7 +367,7 @@ Partial Public Class frm_main
                                         myCommand_5.Parameters.AddWithValue("@account_id", If(ACCOUNT_ID, ""))
 
 
-                                        Dim iNumRows_2 As Integer = myCommand_5.ExecuteNonQuery
+                                        myCommand_5.ExecuteNonQuery()
 
                                     End If
 
@@ -397,7 +396,6 @@ Partial Public Class frm_main
 
                                 read_category_xml()
 
-                                Dim read_category_time As TimeSpan = (Now - processing_start_time)
                                 If LOG_LEVEL.ToUpper = "VERBOSE" Then soltazo_logger.log("", "     Read category xml")
 
 
@@ -411,7 +409,6 @@ Partial Public Class frm_main
                                 processing_start_time = Now()
                                 step_name = "Read device xml"
                                 read_device_xml()
-                                Dim read_device_time As TimeSpan = (Now - processing_start_time)
 
                                 update_cloud("")
 
@@ -447,7 +444,6 @@ Partial Public Class frm_main
                                 End If
                                 xml_info = NodeGrid.o_event_list.Rows.Count
 
-                                Dim read_schedule_time As TimeSpan = (Now - processing_start_time)
 
                                 If LOG_LEVEL.ToUpper = "VERBOSE" Then soltazo_logger.log("", "        Download/read image.xml")
 
@@ -578,7 +574,6 @@ Partial Public Class frm_main
 
                                             SQL_connection.Close()
 
-                                            Dim elapsed_time_1 As TimeSpan = (Now - processing_start_time)
 
                                         Catch ex As Exception
                                             ' A database failure here sets db_sw to 0 and
@@ -733,7 +728,6 @@ Partial Public Class frm_main
             group_upload = -1
             processing_start_time = Now()
             step_name = "Start Master Timer"
-            Dim master_timer_time As TimeSpan = (Now - processing_start_time)
 
             Dim description As String
             ' Checks every controller row. A failing row is skipped, and

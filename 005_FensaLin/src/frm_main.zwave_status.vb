@@ -109,7 +109,7 @@ Partial Public Class frm_main
                     If url_response = "false" Then
                         ' this will prevent duplicate calls overloading and causing issues
                         device_url = "http://" & in_controller_ip & ":8083/JS/Writer?CONTENT_TYPE=text%2Fxml&XPATH=%2Fdevices%2Fitem%5B" & in_node_id & "%5D%2Finstances%2Fitem%5B" & in_instance_id & "%2F0%5D%2FcommandClasses%2Fitem%5B" & in_command_class & StringTable.GetString(77262)
-                        Dim retry_response As String = get_url_content(device_url, "zwave", in_controller_ip, "False")
+                        get_url_content(device_url, "zwave", in_controller_ip, "False")
                         wait(5)
                     End If
                     Application.DoEvents()

@@ -62,10 +62,8 @@ Partial Public Class generic
         Dim this_xmldoc As XmlDocument
         Dim nodeList As XmlNodeList
         Dim XMLnode As XmlNode
-        Dim nodes As XmlNodeList
         Dim node As XmlNode
 
-        Dim root As String
         Dim category_name As String
         Dim subcategory_name As String
         Dim category_display As String

@@ -143,7 +143,6 @@ Partial Public Class generic
                         Dim o_controller_brand As String = ""
                         Dim o_last_firmware_update_body As String = ""
                         For y = 0 To xScan.ChildNodes.Count - 1
-                            Dim t = xScan.ChildNodes.Item(y).Name.ToString()
                             If xScan.ChildNodes.Item(y).Name.ToString() = "controller_reference" Then
                                 o_controller_reference = xScan.ChildNodes.Item(y).InnerText
                             End If

@@ -114,7 +114,6 @@ Partial Public Class generic
                         last_heartbeat = ""
                         modified_device_label = ""
                         modified_uuid = ""
-                        Dim specification_private_request_id As String = CStr(0)
                         ' Only direct children are inspected, matched by exact, case-sensitive
                         ' name. Unknown names are ignored. If a name appears twice in one element,
                         ' the later value is kept.

@@ -48,7 +48,6 @@ Partial Public Class generic
                         ' Tags that are absent leave their field as "". If a tag repeats, the last
                         ' one wins, and unknown tags are ignored.
                         For index As Integer = 0 To data_element.ChildNodes.Count - 1
-                            Dim _node_name As String = data_element.ChildNodes.Item(index).Name.ToString
                             If data_element.ChildNodes.Item(index).Name.ToString = "DATA_TYPE" Then
                                 _DATA_TYPE = data_element.ChildNodes.Item(index).InnerText
                             End If
@@ -68,19 +67,14 @@ Partial Public Class generic
                                 _LONG_DESCRIPTION = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "ELEMENT_VALUE" Then
-                                Dim _ELEMENT_VALUE As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "XML_UPDATE_FEATURE_VALUE" Then
-                                Dim _XML_UPDATE_FEATURE_VALUE_OLD As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "LANGUAGE" Then
-                                Dim _LANGUAGE As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "XML_UPDATE_FEATURE_VALUE_ENCRYPT_FLAG" Then
-                                Dim _XML_UPDATE_FEATURE_VALUE_ENCRYPT_FLG_OLD As String = RijndaelSimple.Decrypt(data_element.ChildNodes.Item(index).InnerText, CStr(encryption_variables.passPhrase), CStr(encryption_variables.saltValue), CStr(encryption_variables.hashAlgorithm), CInt(encryption_variables.passwordIterations), CStr(encryption_variables.initVector), CInt(encryption_variables.keySize))
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "XML_UPDATE_DISABLE" Then
-                                Dim _XML_UPDATE_DISABLE_OLD As String = RijndaelSimple.Decrypt(data_element.ChildNodes.Item(index).InnerText, CStr(encryption_variables.passPhrase), CStr(encryption_variables.saltValue), CStr(encryption_variables.hashAlgorithm), CInt(encryption_variables.passwordIterations), CStr(encryption_variables.initVector), CInt(encryption_variables.keySize))
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "SHORT_DESCRIPTION" Then
                                 _SHORT_DESCRIPTION = ""
@@ -89,28 +83,20 @@ Partial Public Class generic
                                 _ATTRIBUTE_TYPE = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "DISPLAY_IN_FEATURES_MANAGEMENT" Then
-                                Dim ZZZZ As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "DISPLAY_IN_SYSTEM_MANAGEMENT" Then
-                                Dim ZZZQ As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "LOGIN_REQUIRED_TO_ACCESS" Then
-                                Dim ZZZR As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "URL" Then
-                                Dim ZZZZa As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "DESCRIPTION_LANGUAGE" Then
-                                Dim _DESCRIPTION_LANGUAGE As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "PARAMETER_DESCRIPTION" Then
-                                Dim _PARAMETER_DESCRIPTION As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "PARAMETER_UNITS" Then
-                                Dim _PARAMETER_UNITS As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "PARAMETER_VALUE_TYPE" Then
-                                Dim _PARAMETER_VALUE_TYPE As String = data_element.ChildNodes.Item(index).InnerText
                             End If
                             If data_element.ChildNodes.Item(index).Name.ToString = "FEATURE_VALUE" Then
                                 _FEATURE_VALUE = data_element.ChildNodes.Item(index).InnerText
@@ -138,7 +124,6 @@ Partial Public Class generic
                             ' applied.
                             Try
                                 For ZX = 0 To NodeGrid.o_node_list.Rows.Count - 1
-                                    Dim _DATA_TYPE_OLD As String = CStr(NodeGrid.o_node_list(0, ZX).Value)
                                     If NodeGrid.o_node_list(4, ZX).Value = _ENCRYPTED_ELEMENT_VALUE Then
                                         ' Both the key and the feature value must match. An entry
                                         ' can therefore rewrite a row that already holds its

@@ -384,7 +384,6 @@ Partial Public Class generic
                         End Try
 
                     End If
-                    Dim test As String = Forms2.AlertGridHolder.NodeGrid.o_node_list.Rows.Count
                 Next
                 ' Leaves the retry loop after a pass that got through the whole node list, so the
                 ' per-attempt message below is logged only for failed attempts.

@@ -18,7 +18,6 @@ Partial Public Class generic
     Public Shared Sub save_device_xml(ByVal src_call)
         ' LOG_LEVEL is compared in upper case, so debug, Debug and DEBUG all turn on these lines.
         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then soltazo_logger.log("", "save_device_xml():start")
-        Dim ln_node_list_count As String = AlertGridHolder.NodeGrid.o_node_list.Rows.Count
         ' A grid with one row is treated the same as an empty one and nothing is written.
         If AlertGridHolder.NodeGrid.o_node_list.Rows.Count > 1 Then
             ' Saving is skipped while the first-scan box is checked.
@@ -39,7 +38,6 @@ Partial Public Class generic
                     Try
 
                         If AlertGridHolder.NodeGrid.o_node_list.Rows.Count > 0 Then
-                            Dim ls_account_id As String = soltazo_public_variables.ACCOUNT_ID
                             ' Opening the writer creates or truncates the temp file. If the file
                             ' is locked, the error goes to the outer handler, which waits one
                             ' second and tries again.
@@ -63,7 +61,6 @@ Partial Public Class generic
                                         ' moves on. The -1 flag still blocks the swap for the
                                         ' whole attempt, so a partial file is never promoted.
                                         Try
-                                            Dim ls_xml_field_test As String = AlertGridHolder.NodeGrid.o_node_list(36, a).Value
                                             ' Rows marked REMOVED in column 36 are left out of the
                                             ' file entirely.
                                             If AlertGridHolder.NodeGrid.o_node_list(36, a).Value <> "REMOVED" Then
@@ -115,7 +112,6 @@ Partial Public Class generic
                                                     ' Inserting or reordering grid columns changes which
                                                     ' value lands in each element.
                                                     .WriteElementString("Device_Type", AlertGridHolder.NodeGrid.o_node_list(6, a).Value)
-                                                    Dim ln_hostname As String = AlertGridHolder.NodeGrid.o_node_list(7, a).Value & "   " & AlertGridHolder.NodeGrid.o_node_list(8, a).Value
                                                     .WriteElementString("Hostname", AlertGridHolder.NodeGrid.o_node_list(7, a).Value)
                                                     .WriteElementString("NodeDesc", AlertGridHolder.NodeGrid.o_node_list(8, a).Value)
                                                     .WriteElementString("Ping", AlertGridHolder.NodeGrid.o_node_list(9, a).Value)
@@ -153,7 +149,6 @@ Partial Public Class generic
                                                     .WriteElementString("Device_Status", AlertGridHolder.NodeGrid.o_node_list(30, a).Value)
 
                                                     .WriteElementString("TestSum", AlertGridHolder.NodeGrid.o_node_list(31, a).Value)
-                                                    Dim return_anchor_link_obj As String = AlertGridHolder.NodeGrid.o_node_list(32, a).Value
                                                     If AlertGridHolder.NodeGrid.o_node_list(32, a).Value <> "" Then
                                                         .WriteElementString("Return_Anchor_Link", RijndaelSimple.Encrypt(AlertGridHolder.NodeGrid.o_node_list(32, a).Value, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize))
                                                     Else

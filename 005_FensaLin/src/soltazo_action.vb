@@ -94,7 +94,6 @@ Public Class soltazo_action
                 End If
                 Try
                     o_event_list.Rows.Clear()
-                    Dim xml_file As String = APPLICATION_XML_FILE_PATH & "" & xml_file_name
 
                     Dim Xml_Doc As New Xml.XmlDocument
                     Xml_Doc.Load(APPLICATION_XML_FILE_PATH & "" & xml_file_name)
@@ -168,7 +167,6 @@ Public Class soltazo_action
                                 ' -1 means the event row for this child has not been added yet.
                                 trigger_row = -1
                                 For X = 0 To Node.ChildNodes.Item(i).ChildNodes.Count - 1
-                                    Dim node_name As String = Node.ChildNodes.Item(i).Name.ToString
                                     ' Event-level fields are read only when the child element is
                                     ' named "event". The action and trigger handling below depends
                                     ' only on the grandchild's name.
@@ -213,7 +211,6 @@ Public Class soltazo_action
                                             End Select
                                     End Select
 
-                                    Dim child_name As String = Node.ChildNodes.Item(i).ChildNodes.Item(X).Name.ToString
                                     Select Case Node.ChildNodes.Item(i).ChildNodes.Item(X).Name.ToString
                                         Case "action"
                                             Dim Action_Field_Values As String()
@@ -237,7 +234,7 @@ Public Class soltazo_action
                                                     "", "", "", "", "", "", "", "", "", "",
                                                     "", "", "", "", "", "", "", "", "", "",
                                                     "", "", ""}
-                                                Dim newRow1 As Integer = o_event_list.Rows.Add(Temp_Field_Values)
+                                                o_event_list.Rows.Add(Temp_Field_Values)
                                                 trigger_row = 0
                                             End If
 
@@ -283,7 +280,7 @@ Public Class soltazo_action
                                                 "", "", "", "", "", "", "", "", "", "",
                                                 "", "", "", "", "", "", "", "", "", "",
                                                 "", "", "", "", ""}
-                                            Dim newRow2 As Integer = o_event_list.Rows.Add(Action_Field_Values)
+                                            o_event_list.Rows.Add(Action_Field_Values)
                                         Case "date_time_trigger"
                                             Dim Trigger_Field_Values As String()
                                             If trigger_row = -1 Then
@@ -438,7 +435,7 @@ Public Class soltazo_action
                                                 field25, field26, field27, field28, field29, field30, field31, field32, field33, field34, field35,
                                                 field36, field37, field38, field39, field40, field41, field42, field43, field44, field45, field46, field47, field48, field49, field50, field51,
                                                 field52, field53, field54, field55, field56, field57}
-                                            Dim newRow3 As Integer = o_event_list.Rows.Add(Trigger_Field_Values)
+                                            o_event_list.Rows.Add(Trigger_Field_Values)
                                     End Select
                                 Next
 
@@ -504,8 +501,6 @@ Public Class soltazo_action
                     End If
 
                     'Check function
-                    Dim var As String = o_event_list.Item(16, i).Value
-                    Dim var2 As String = o_event_list.Item(26, i).Value
 
                     ' Trigger rows are checked by matching column 26 against column 4 of
                     ' o_node_list.
@@ -575,7 +570,6 @@ Public Class soltazo_action
         If LOG_LEVEL = "debug" Then log("", "saving the action.xml file")
 
         Try
-            Dim file_event_count As String = o_event_list.Rows.Count
             Dim New_action_file As String
 
             'If the save file exists then delete it
@@ -606,8 +600,7 @@ Public Class soltazo_action
                         End If
                     Next
                     If i_reset = 0 Then
-                        Dim tempstring As String = o_event_list.Item(0, i).Value
-                        Dim temptest As Integer = event_save_list.Items.Add(o_event_list.Item(0, i).Value)
+                        event_save_list.Items.Add(o_event_list.Item(0, i).Value)
                     End If
                 End If
             Next
@@ -641,15 +634,12 @@ Public Class soltazo_action
 
                 'Write the Xml file
                 For i As Integer = 0 To event_save_list.Items.Count - 1
-                    Dim current_Event As String = event_save_list.Items.Item(i)
 
                     Try
 
                         'Start writing field values to file
                         For X As Integer = 0 To o_event_list.Rows.Count - 1
-                            Dim Temp_Event_ID As String = o_event_list.Item(0, X).Value
                             If o_event_list.Item(0, X).Value <> "" Then
-                                Dim event_check As String = CStr(o_event_list.Item(0, X).Value & "." & event_save_list.Items.Item(i))
                                 ' Only the first row with this event id supplies the event-level
                                 ' elements, and Exit For then stops the scan. After a load, that
                                 ' first row is the event row, because it is added before any of
@@ -678,7 +668,6 @@ Public Class soltazo_action
                                     .WriteElementString("randomize", CStr(o_event_list.Item(13, X).Value))
 
 
-                                    Dim tempvalue As String = CStr(o_event_list.Item(14, X).Value)
                                     .WriteElementString("remote_pc", CStr(o_event_list.Item(14, X).Value))
 
                                     ' All action elements of the event are written before any
@@ -687,12 +676,10 @@ Public Class soltazo_action
                                     For I2 As Integer = 0 To o_event_list.Rows.Count - 1
                                         Dim Temp_Event_ID2 As String = o_event_list.Item(0, I2).Value
                                         If o_event_list.Item(0, I2).Value <> "" Then
-                                            Dim tempstring2 As String = CStr(o_event_list.Item(0, I2).Value & "." & event_save_list.Items.Item(i))
                                             If o_event_list.Item(0, I2).Value = event_save_list.Items.Item(i) Then
                                                 ' Action elements are chosen by column 16
                                                 ' (action_id) being set, so event rows and trigger
                                                 ' rows are skipped.
-                                                Dim Temp_Action_ID As String = CStr(o_event_list.Item(16, I2).Value)
 
                                                 'Start writing Child feild values to file
                                                 If o_event_list.Item(16, I2).Value <> "" Then
@@ -715,25 +702,19 @@ Public Class soltazo_action
 
                                         If o_event_list.Item(0, I2).Value <> "" Then
 
-                                            Dim new_variable As String = CStr(o_event_list.Item(0, I2).Value & "." & event_save_list.Items.Item(i))
                                             If o_event_list.Item(0, I2).Value = event_save_list.Items.Item(i) Then
                                                 ' Trigger elements are chosen by column 25 (Temp_ID)
                                                 ' being set. Event and action rows leave column 25
                                                 ' empty, so they are never written here.
                                                 If o_event_list.Item(25, I2).Value <> "" Then
-                                                    Dim New_Temp_ID As String = CStr(o_event_list.Item(25, I2).Value)
                                                     .WriteStartElement("date_time_trigger")
 
                                                     'Start writing Child feild values to file
                                                     .WriteElementString("Temp_ID", RijndaelSimple.Encrypt(CStr(o_event_list.Item(25, I2).Value), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
                                                     .WriteElementString("date_time_trigger_id", RijndaelSimple.Encrypt(CStr(o_event_list.Item(26, I2).Value), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                                    Dim TempA27 As String = CStr(o_event_list.Item(27, I2).Value)
                                                     .WriteElementString("Alert", CStr(o_event_list.Item(27, I2).Value))
-                                                    Dim TempA28 As String = CStr(o_event_list.Item(28, I2).Value)
                                                     .WriteElementString("Suspend", CStr(o_event_list.Item(28, I2).Value))
-                                                    Dim TempB29 As String = CStr(o_event_list.Item(29, I2).Value)
                                                     .WriteElementString("varA", RijndaelSimple.Encrypt(CStr(o_event_list.Item(29, I2).Value), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                                    Dim TempB30 As String = CStr(o_event_list.Item(30, I2).Value)
                                                     .WriteElementString("varB", CStr(o_event_list.Item(30, I2).Value))
                                                     .WriteElementString("varC", CStr(o_event_list.Item(31, I2).Value))
                                                     .WriteElementString("varD", RijndaelSimple.Encrypt(CStr(o_event_list.Item(32, I2).Value), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
@@ -758,9 +739,7 @@ Public Class soltazo_action
                                                     .WriteElementString("repeatTimes", CStr(o_event_list.Item(49, I2).Value))
                                                     .WriteElementString("start_in_day", CStr(o_event_list.Item(50, I2).Value))
                                                     .WriteElementString("date_value", CStr(o_event_list.Item(51, I2).Value))
-                                                    Dim TempB52 As String = CStr(o_event_list.Item(52, I2).Value)
                                                     .WriteElementString("time_value", RijndaelSimple.Encrypt(CStr(o_event_list.Item(52, I2).Value), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                                    Dim TempB53 As String = CStr(o_event_list.Item(53, X).Value)
                                                     .WriteElementString("Repeat_Details", RijndaelSimple.Encrypt(CStr(o_event_list.Item(53, I2).Value), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
                                                     .WriteElementString("recurring_trigger_id", CStr(o_event_list.Item(54, I2).Value))
                                                     .WriteElementString("No_End_DateTime", CStr(o_event_list.Item(55, I2).Value))
@@ -886,7 +865,6 @@ Public Class soltazo_action
                 ' matches no node is removed, and the event's other rows remain.
                 For j As Integer = o_event_list.Rows.Count - 1 To 0 Step -1
 
-                    Dim test As String = (o_event_list.Item(0, j).Value & ",EQ," & invalid_ActionList.Items.Item(i))
                     If o_event_list.Item(0, j).Value = invalid_ActionList.Items.Item(i) AndAlso is_invalid_row(j) Then
                         o_event_list.Rows.RemoveAt(j)
                         updated = -1

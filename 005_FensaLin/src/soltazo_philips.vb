@@ -37,8 +37,6 @@ Public Class soltazo_philips
                     username = ILItem.Value
                 End If
                 If ILItem.Key.ToUpper = "RELATIONSHIP" Then
-                    Dim ttt2 As String = ILItem.Value
-                    Dim xxxtt As Object = ILItem.Value
                 End If
             Next
         Next
@@ -244,7 +242,6 @@ Public Class soltazo_philips
         Dim url As String
         Dim lastinstall As String
 
-        Dim device_name2 As String() = New String(99) {}
 
         Try
 
@@ -496,7 +493,6 @@ Public Class soltazo_philips
         Dim hue_device_mfg As String = ""
         Dim hue_device_model As String = ""
 
-        Dim desired_value As String = value
 
         System.Windows.Forms.Application.DoEvents()
 
@@ -642,7 +638,6 @@ Public Class soltazo_philips
                 ' The members are read by late binding, so this depends on Option Strict being
                 ' off. Each entry is a name/value pair: the name is the state path, the value its result.
                 For Each instance_data As Object In ILine(ILItem.Key)
-                    Dim response_type As String = instance_data.key
                     value = instance_data.value
 
                 Next

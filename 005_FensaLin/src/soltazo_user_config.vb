@@ -68,7 +68,6 @@ Public Class soltazo_user_config
                         If node.NodeType <> XmlNodeType.XmlDeclaration Then
                             Dim i As Integer
                             For i = 0 To node.ChildNodes.Count - 1
-                                Dim xyz As String = node.ChildNodes.Item(i).Name.ToString
                                 If node.ChildNodes.Item(i).Name.ToString = "description" Then
                                     app_name = node.ChildNodes.Item(i).InnerText
                                 End If
@@ -244,7 +243,6 @@ Public Class soltazo_user_config
                             cell_phone, twilio_account_id, social_login_id, twilio_token, twilio_phone_number, moodle_password, social_login_password, img_url,
                             msgwheel_acct_id, msgwheel_user, msgwheel_pass, my_version}
                             Dim ctr As Integer = o_user_config.Rows.Add(elem)
-                            Dim ctr_var1 As String = o_user_config.Rows.Count
                             ' These defaults always go to row 0, whichever node just added a row.
                             ' Column 6 (appWebLogonURL) doubles as the daily run counter, in the
                             ' form "<timestamp>~<count>". It starts as the current time plus "~0",
@@ -307,13 +305,11 @@ Public Class soltazo_user_config
 
             xtw.WriteStartElement("soltazo_user_config")
             xtw.WriteElementString("description", o_user_config(0, 0).Value)
-            Dim my_app_web_username As String = o_user_config(1, 0).Value
 
             xtw.WriteElementString("appWebUsername", RijndaelSimple.Encrypt(o_user_config(1, 0).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
             ' Any failure reading or encrypting column 2 still writes the element, holding an
             ' encrypted empty string.
             Try
-                Dim my_app_web As String = o_user_config(2, 0).Value
                 xtw.WriteElementString("appWebPassphrase", RijndaelSimple.Encrypt(o_user_config(2, 0).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
             Catch ex As Exception
                 xtw.WriteElementString("appWebPassphrase", RijndaelSimple.Encrypt("", passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
@@ -333,7 +329,6 @@ Public Class soltazo_user_config
             xtw.WriteElementString("appEmailSMTPPassphrase", RijndaelSimple.Encrypt(o_user_config(14, 0).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
             xtw.WriteElementString("appFileDataDirectory", o_user_config(15, 0).Value)
             xtw.WriteElementString("appFileWorkingDirectory", o_user_config(16, 0).Value)
-            Dim log_dir_tmp As String = o_user_config(17, 0).Value
             xtw.WriteElementString("report_smtp_server", o_user_config(17, 0).Value)
             xtw.WriteElementString("report_smtp_port", o_user_config(18, 0).Value)
             xtw.WriteElementString("appFileLogsDirectory", o_user_config(19, 0).Value)
@@ -346,7 +341,6 @@ Public Class soltazo_user_config
             xtw.WriteElementString("appMySQLDatabasePassphrase", o_user_config(28, 0).Value)
             xtw.WriteElementString("machine_name", o_user_config(29, 0).Value)
             xtw.WriteElementString("user_agent", o_user_config(30, 0).Value)
-            Dim my_dbx As String = o_user_config(31, 0).Value
             xtw.WriteElementString("admin_cell_phone", RijndaelSimple.Encrypt(o_user_config(31, 0).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
             xtw.WriteElementString("twilio_account_id", RijndaelSimple.Encrypt(o_user_config(32, 0).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
             xtw.WriteElementString("social_login_id", RijndaelSimple.Encrypt(o_user_config(33, 0).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
@@ -419,7 +413,6 @@ Public Class soltazo_user_config
             ' on the same culture.
             now_date = FormatDateTime(sav_dt(0))
             sav_date = Now()
-            Dim diff_days As Integer = DateDiff(DateInterval.Day, now_date, sav_date)
             ' DateDiff by day counts calendar-day boundaries, not 24-hour spans. Saved 23:59 with
             ' now at 00:01 the next day gives 1 and resets the count to 1. Saved 08:00 with "~2"
             ' and now later the same day gives 0 and stores "~3". A saved date in the future also

@@ -12,13 +12,12 @@ Public Class common_xfer
             'Get a random and not used yet xfer_id from the XFERS database
             Dim is_used_in_DB = True
             While is_used_in_DB
-                Dim rndID_Gen As New System.Random
                 xfer_id = CStr(common_osl.RND.Next(1111, 9999)) & CStr(common_osl.RND.Next(1111, 9999))
                 SQL_Str = "SELECT COUNT(xfer_id) AS id_count FROM XFERS WHERE xfer_id = @xfer_id"
                 Dim SQL_Cmd As New SqlCommand(SQL_Str, XFER_DBConnection)
                 SQL_Cmd.Parameters.AddWithValue("@xfer_id", xfer_id)
                 Dim dbReader As SqlDataReader = SQL_Cmd.ExecuteReader()
-                Dim theData As Boolean = dbReader.Read()
+                dbReader.Read()
                 Dim id_count As String = CStr(dbReader("id_count"))
                 dbReader.Close()
                 is_used_in_DB = IIf(CInt(id_count) = 0, False, True)
@@ -54,7 +53,7 @@ Public Class common_xfer
             SQL_Cmd2.Parameters.AddWithValue("@account_id", some_text)
             SQL_Cmd2.Parameters.AddWithValue("@last_action_time", CStr(Now()))
             SQL_Cmd2.Parameters.AddWithValue("@description", If(CStr(description), ""))
-            Dim rows_affected As Integer = SQL_Cmd2.ExecuteNonQuery
+            SQL_Cmd2.ExecuteNonQuery()
             XFER_DBConnection.Close()
         Catch ex As Exception
             soltazo_logger.log(soltazo_public_variables.LOG_TYPE, "Error occured while creating an XFER_ID.")

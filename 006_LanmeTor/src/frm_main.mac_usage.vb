@@ -65,7 +65,6 @@ Partial Public Class frm_main
                                             End Try
 
                                             Try
-                                                Dim s_adapter_name As String = .Name
 
                                                 ' Divides by 10^9, e.g. 2,500,000,000 becomes "2.50
                                                 ' GB".

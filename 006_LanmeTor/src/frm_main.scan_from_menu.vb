@@ -46,7 +46,6 @@ Partial Public Class frm_main
                 If frm_console.o_node_list(0, index).Value <> "" Then
                     If frm_console.o_node_list(0, index).Value <> "" Then
                         Try
-                            Dim last_scan As String = frm_console.o_node_list(15, index).Value & sDB_TZ & frm_console.o_node_list(54, index).Value
                             ' Reset per row; -1 marks the node as due. Example: last check
                             ' 10:00:00, interval 300, now 10:05:01 gives 301 > 300, so it is due;
                             ' at exactly 300 it is not.
@@ -76,7 +75,6 @@ Partial Public Class frm_main
                                         ' refreshes the check time below.
                                         Select Case frm_console.o_node_list(47, index).Value.ToString.ToUpper()
                                             Case ENABLED
-                                                Dim node_info As String = frm_console.o_node_list(0, index).Value & sDB_TZ & frm_console.o_node_list(13, index).Value & sDB_TZ & frm_console.o_node_list(5, index).Value
                                                 Select Case frm_console.o_node_list(13, index).Value
                                                     Case NODE_CLASS_PING
                                                         status = get_ping(frm_console.o_node_list(5, index).Value)

@@ -49,7 +49,6 @@ Partial Public Class frm_main
 
                         Try
 
-                            Dim tdate As String = frm_nodes.o_node_list(15, row_num).Value & "~" & frm_nodes.o_node_list(54, row_num).Value
 
                             lastscantime = False
 

@@ -193,7 +193,6 @@ Partial Public Class frm_main
                                                                                             If frm_Data.o_node_list(50, Row_node).Value.ToString.ToUpper <> "T" Then
 
                                                                                                 If LOG_LEVEL.ToUpper = "DEBUG" Then log(SCAN_GROUP, "Node in data collection: " & frm_Data.o_node_list(0, Row_node).Value)
-                                                                                                Dim l_node_name As String = frm_Data.o_node_list(0, Row_node).Value
                                                                                                 ' Column 4 is a "~" list. Field 0 is the controller
                                                                                                 ' key, fields 1 and 2 go into the request path, and
                                                                                                 ' field 3 is the operand; cases 38, 39 and 19 also

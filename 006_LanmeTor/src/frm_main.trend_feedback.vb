@@ -22,8 +22,6 @@ Partial Public Class frm_main
     ''' </summary>
     Private Sub opc_scan_update_controller_trend_feedback_status()
         Dim sql As String, node_value As String, controller_value As String, command As String, action As String, content As String
-        Dim _feedback_ip As String = ""
-        Dim _feedback_port As String = ""
 
         Dim translator_data() As String = New String(5) {}
 
@@ -36,13 +34,10 @@ Partial Public Class frm_main
         Dim _controller_id As String, _node_id As Integer
         Dim _m As Integer
         Dim data1() As String = New String(10) {}
-        Dim _last_scan As String
-        Dim _controller_voltage_rate As Integer
         Dim _controller_temperature_command, _j, _e, _operand, _node_operand, _translator_value, _controller_ip, _serial_port, _controller_temperature_unit, _controller_status, _find_table, _k, _mm, _ai_translator_data, _controller_fault_tolerance, _remove_controller_temperature_command, _new_value, _node_list_value, _bi_translator_data, _controller_temperature, _default_value, _controller_fault_time, _node_value_data, _error_at_previous_check, _controller_destination, _controller_status_last_checked, _usb_status, _node_value_fault_delay As String
 
         Dim _ip_and_port, _ip, _port, _data, _node_name, _translator As String
         Dim _location, _command, _action, _action_verbose, _status, _previous_value, translator_value, _content, _raw_action As String
-        Dim record As String()
         Dim analog_addresses() As String = New String(99) {}
         Dim temp_arr() As String = New String(2) {}
 
@@ -67,7 +62,6 @@ Partial Public Class frm_main
                     If frm_Data.o_controller_list.Item(1, _i).Value.ToString.ToUpper = "ACTIVE" Then
 
                         node_value = "3"
-                        Dim _last_reboot As Long
 
                         ' Column 2 supplies the controller id and column 6 the location. Both go
                         ' into every request string built below.
@@ -94,11 +88,8 @@ Partial Public Class frm_main
                                                 node_value = "7"
 
                                                 Application.DoEvents()
-                                                Dim i_ As Integer = 0
                                                 Dim _node1 As String = frm_Data.o_node_list.Item(4, _m).Value
-                                                Dim _node_name1 As String = frm_Data.o_node_list.Item(27, _m).Value
                                                 Dim _type1 As String = frm_Data.o_node_list.Item(13, _m).Value
-                                                Dim _node_id1 As String = frm_Data.o_node_list.Item(0, _m).Value
                                                 Dim _translator1 As String = frm_Data.o_node_list.Item(12, _m).Value
                                                 ' Column 4 holds "~"-separated fields: the
                                                 ' controller key, the translator, the address and

@@ -192,11 +192,10 @@ Partial Public Class frm_main
 
                                             Case sr(78864)
 
-                                                Dim iNewRow As Integer = scanned_list.Items.Add(frm_console.o_node_list(12, x).Value)
+                                                scanned_list.Items.Add(frm_console.o_node_list(12, x).Value)
 
                                                 For tx As Integer = 0 To frm_console.o_controller_list.Rows.Count - 1
 
-                                                    Dim aa As String = frm_console.o_controller_list(0, tx).Value
 
                                                     If frm_console.o_controller_list(0, tx).Value <> "" Then
 
@@ -206,8 +205,6 @@ Partial Public Class frm_main
                                                         ' used.
                                                         If frm_console.o_controller_list(0, tx).Value = frm_console.o_node_list(33, x).Value Then
 
-                                                            Dim false_value As String = frm_console.o_controller_list(6, tx).Value
-                                                            Dim true_value As String = frm_console.o_controller_list(2, tx).Value
 
                                                             data3 = soltazo_philips.get_philips_hue_bulb_status(frm_console.o_node_list(13, x).Value, frm_console.o_controller_list(6, tx).Value, frm_console.o_controller_list(2, tx).Value, frm_console.o_node_list(5, x).Value, data_file_buffer, data6, data7, data8, data9)
                                                             Exit For

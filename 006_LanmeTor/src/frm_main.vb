@@ -26,8 +26,6 @@ Partial Public Class frm_main
     Public Shared Sub save_other_data_xml(refid As String, current_mah As Integer, voltage_mv As Integer, power_wh As Integer, total_wh As Integer)
         Dim xml_form_stream_bytes(99) As String
         Dim data_destination_settings(2) As String
-        Dim destination_folder As String
-        Dim data_record_xml_file As String
         Dim manual_renamed_file_path As String
         If My.Forms.frm_main.o_setup_log_level.Text.ToUpper = "DEBUG" Then
             soltazo_logger.log(My.Forms.frm_main.SCAN_GROUP, "save_other_data_xml() => Entering ")
@@ -123,10 +121,7 @@ Partial Public Class frm_main
         Dim temp_server_action_operand As String = ""
         Dim temp_server_action_command As String = ""
         Dim temp_grid_cur_status As String = ""
-        Dim temp_grid_right_operand As String = ""
-        Dim temp_grid_right_command As String = ""
         Dim splitted_action_commands(9) As String
-        Dim splitted_cur_pair As String
         Dim splitted_single_pair(2) As String
         Dim name_of_status As String
 
@@ -198,7 +193,6 @@ Partial Public Class frm_main
     End Sub
     Private Sub reset_internet(ByRef working_data As Object)
         Dim node_user As String = ""
-        Dim node_password As String = ""
         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
             soltazo_logger.log(SCAN_GROUP, "reset_internet() => Entering ")
         End If
@@ -206,7 +200,6 @@ Partial Public Class frm_main
             Try
                 node_user = "SOLTAZO SETUP"
                 If o_first_scan.Checked = False Then
-                    Dim working_text As String = working_data
                     node_user = "SOLTAZO RESET_INTERNET"
                     Dim f As String
                     Dim files() As String = Directory.GetFiles(UPDATE_PATH)

@@ -46,7 +46,6 @@ Repeat_normal_Scan_:
                     soltazo_logger.log(SCAN_GROUP, "Begin Server_Scan")
                 End If
 
-                Dim scan_start As DateTime = Now
                 start_time = ""
 
                 scanned_list.Items.Clear()

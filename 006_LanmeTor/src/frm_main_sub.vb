@@ -169,7 +169,6 @@ Partial Public Class frm_main
                 Call save_message_xml("i_scan", "I", "" & o_node_list(8, node_index).Value & " - " & o_node_list(0, node_index).Value & " now is in " & o_node_list(2, node_index).Value & " - ", "", "i_scan")
                 If LOG_LEVEL.ToUpper = "DEBUG" Then log(SCAN_GROUP, "message saved")
 
-                Dim file_name As String = o_node_list(59, node_index).Value
                 If o_node_list(59, node_index).Value = "CB.TXT" Then
                     Call save_cmd_status(o_node_list(4, node_index).Value, o_node_list(7, node_index).Value, o_node_list(8, node_index).Value, UPDATE_PATH, "", data_value)
                     If o_finger(1, 0).Value = "0" Then

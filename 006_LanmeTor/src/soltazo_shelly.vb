@@ -17,7 +17,6 @@ Public Class soltazo_Shelly
     ''' </summary>
     Public Shared Function shelly_get_device_status(device_type As String, url As String, auth_key As String, device_id As String, ByRef device_data As String(,))
         Try
-            Dim s As String
 
             ' The reset has to come before the request starts. A leftover reply would otherwise
             ' end the wait below at once and be parsed as this device's data.

@@ -66,7 +66,6 @@ Public Class common_file
     ''' </summary>
     Public Shared Sub save_generic_file(ByVal value As String, ByVal file_name As String, ByVal fle_pth As String, Optional ByVal cmd As String = "")
         Dim objStreamWriter As StreamWriter
-        Dim var_path As String = soltazo_public_variables.UPDATE_PATH
         Try
             Try
                 Select Case cmd

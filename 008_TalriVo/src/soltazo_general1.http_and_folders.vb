@@ -56,7 +56,7 @@ Partial Public Class soltazo_general1
         If Dns.GetHostName().ToUpper <> "DEVBOX-01" Then
 
             Dim status_url As String = "http://" & soltazo_public_variables.CLOUD_STATUS_HOST & "/status"
-            Dim status_data As String = get_http_status(status_url)
+            get_http_status(status_url)
 
             If get_http_status(status_url) = "0" Then
                 soltazo_public_variables.CLOUD_STATUS = -1

@@ -22,12 +22,10 @@ Partial Public Class soltazo_general1
                 ' passed, and column 59 of NOTIFICATION or PARAMETERS in any case switches the
                 ' flag and ends the search.
                 For rec As Integer = 0 To NodeTables.o_node_list.Rows.Count - 1
-                    Dim o_node As String = NodeTables.o_node_list(0, rec).Value
 
                     If (NodeTables.o_node_list(0, rec).Value <> "") Then
                         If (NodeTables.o_node_list(11, rec).Value = customer_account_id) Then
                             If (NodeTables.o_node_list(5, rec).Value = device_id) Then
-                                Dim cc_x As String = NodeTables.o_node_list(3, rec).Value
                                 If (NodeTables.o_node_list(3, rec).Value <> command_class) Then
                                     If (NodeTables.o_node_list(59, rec).Value.ToString.ToUpper = "NOTIFICATION") Then
                                         flag = "AUX_DATA_FLAG"
@@ -57,7 +55,7 @@ Partial Public Class soltazo_general1
             cmd_soltazo.Parameters.AddWithValue("@account_id", If(account_id, ""))
             cmd_soltazo.Parameters.AddWithValue("@msg_account_id", If(customer_account_id, ""))
             cmd_soltazo.Parameters.AddWithValue("@device_id", If(device_id, ""))
-            Dim i_rows As Integer = cmd_soltazo.ExecuteNonQuery
+            cmd_soltazo.ExecuteNonQuery()
             cn_soltazo.Close()
         Catch ex As Exception
             If cn_soltazo IsNot Nothing Then cn_soltazo.Close()

@@ -120,7 +120,6 @@ Public Class soltazo_public_variables
             If (pth = "") Then
                 UPDATE_PATH = Application.CommonAppDataPath & "\bin\"
 
-                Dim exe_location As String = Assembly.GetExecutingAssembly.Location
                 Dim n As String = IO.Path.GetFileNameWithoutExtension(System.Reflection.Assembly.GetExecutingAssembly.Location)
                 UPDATE_PATH = UPDATE_PATH.Replace(IO.Path.GetFileNameWithoutExtension(System.Reflection.Assembly.GetExecutingAssembly.Location), "soltazo_global")
 
