@@ -674,7 +674,6 @@ Public Class soltazo_action
                                     ' date_time_trigger element, whatever their order in the grid.
                                     ' A reload therefore groups them the same way.
                                     For I2 As Integer = 0 To o_event_list.Rows.Count - 1
-                                        Dim Temp_Event_ID2 As String = o_event_list.Item(0, I2).Value
                                         If o_event_list.Item(0, I2).Value <> "" Then
                                             If o_event_list.Item(0, I2).Value = event_save_list.Items.Item(i) Then
                                                 ' Action elements are chosen by column 16
@@ -809,70 +808,15 @@ Public Class soltazo_action
     ''' </summary>
     Public Shared Sub remove_invalid_actions()
 
-        Dim row_found As Integer
-        ' The ListBox serves only as a list of distinct invalid event ids and is never shown.
-        Dim invalid_ActionList As New ListBox
-
         Try
 
-            invalid_ActionList.Items.Clear()
-
-            'Start updating table entries from the listbox
             Dim updated As Integer = 0
-            For i As Integer = 0 To o_event_list.Rows.Count - 1
-                If o_event_list.Item(16, i).Value <> "" Or o_event_list.Item(26, i).Value <> "" Then
-                    row_found = 0
-
-                    For j As Integer = 0 To o_node_list.Rows.Count - 1
-                        If o_node_list.Item(0, j).Value <> "" Then
-                            Dim check_func As String = (o_event_list.Item(16, i).Value & "." & o_event_list.Item(26, i).Value & "." & o_node_list.Item(49, j).Value)
-                            If o_event_list.Item(16, i).Value = o_node_list.Item(4, j).Value Then
-                                row_found = -1
-                            End If
-                            If o_event_list.Item(26, i).Value <> "" Then
-
-                                If o_event_list.Item(26, i).Value = o_node_list.Item(4, j).Value Then
-
-                                    row_found = -1
-                                End If
-                            End If
-                            If row_found = -1 Then
-                                Exit For
-                            End If
-                        End If
-                    Next
-
-                    If row_found = 0 Then
-                        row_found = 0
-                        ' An event id is added only once, even if several of its rows are invalid.
-                        For i2 As Integer = 0 To invalid_ActionList.Items.Count - 1
-                            If invalid_ActionList.Items.Item(i2) = o_event_list.Item(0, i).Value Then
-                                row_found = -1
-                                Exit For
-                            End If
-                        Next
-                        If row_found = 0 Then
-                            invalid_ActionList.Items.Add(o_event_list.Item(0, i).Value)
-                        End If
-                    End If
-                End If
-            Next
-
-            For i As Integer = 0 To invalid_ActionList.Items.Count - 1
-                row_found = -1
-                ' The search runs from the bottom so that RemoveAt does not shift the rows still
-                ' to be checked. Every row with this event id whose own action or trigger id
-                ' matches no node is removed, and the event's other rows remain.
-                For j As Integer = o_event_list.Rows.Count - 1 To 0 Step -1
-
-                    If o_event_list.Item(0, j).Value = invalid_ActionList.Items.Item(i) AndAlso is_invalid_row(j) Then
-                        o_event_list.Rows.RemoveAt(j)
-                        updated = -1
-                    End If
-                Next
-                ' -1 means no row with this id was found, since row indexes start at 0.
-                If row_found <> -1 Then
-                    o_event_list.Rows.RemoveAt(row_found)
+            ' The search runs from the bottom so that RemoveAt does not shift the rows still to be
+            ' checked. Every row whose own action or trigger id matches no node is removed, and the
+            ' event's other rows remain.
+            For j As Integer = o_event_list.Rows.Count - 1 To 0 Step -1
+                If is_invalid_row(j) Then
+                    o_event_list.Rows.RemoveAt(j)
                     updated = -1
                 End If
             Next
