@@ -291,7 +291,7 @@ Partial Public Class frm_main
                                                                                                                         If LOG_LEVEL.ToUpper = "DEBUG" Then log(SCAN_GROUP, "l_result_node: " & l_result_node)
                                                                                                                         If LOG_LEVEL.ToUpper = "DEBUG" Then log(SCAN_GROUP, "Node response: " & l_result_node)
 
-                                                                                                                        ' A similar map lookup is used by most cases. The first
+                                                                                                                        ' This map lookup is shared by most cases. The first
                                                                                                                         ' entry whose reply part equals the reply, ignoring
                                                                                                                         ' case, gives the display text. An entry without "|"
                                                                                                                         ' is skipped, so later entries are still tried.
@@ -359,7 +359,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -487,7 +487,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -526,7 +526,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -569,7 +569,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -687,7 +687,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -726,7 +726,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -771,7 +771,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
@@ -809,7 +809,7 @@ Partial Public Class frm_main
                                                                                                                         Try
                                                                                                                             For l_rel_level = 0 To l_rel_level_points.Length - 1
                                                                                                                                 l_result_control_report_array = l_rel_level_points(l_rel_level).Split("|")
-                                                                                                                                If l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
+                                                                                                                                If l_result_control_report_array.Length > 1 AndAlso l_result_control_report_array(1).ToUpper = l_result_node.ToUpper Then l_result_control_report = l_result_control_report_array(0) : Exit For
                                                                                                                             Next
                                                                                                                         Catch ex As Exception
 
