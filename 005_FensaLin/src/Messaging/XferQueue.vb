@@ -34,7 +34,7 @@ Namespace Global.Messaging
                     l_sqlconnection = New SqlClient.SqlConnection(MSGW_CONNECTIONSTRING)
                     Try
                     l_sqlconnection.Open()
-                    l_string_text_sql = StringTable.Lookup(4707) & p_master_xfer_id & StringTable.Lookup(4828)
+                    l_string_text_sql = StringTable.Lookup(4707) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(4828)
                     Dim l_sqlcommand As New SqlClient.SqlCommand(l_string_text_sql, l_sqlconnection)
                     l_sqldatareader = l_sqlcommand.ExecuteReader
                     l_sqldatareader.Read()
@@ -44,7 +44,7 @@ Namespace Global.Messaging
                         l_error_out = -1
                     End If
                     l_sqldatareader.Close()
-                    l_string_text_sql = StringTable.Lookup(4838) & p_master_xfer_id & StringTable.Lookup(4982)
+                    l_string_text_sql = StringTable.Lookup(4838) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(4982)
                     Dim l_sqlcommand444 As New SqlClient.SqlCommand(l_string_text_sql, l_sqlconnection)
                     l_sqldatareader = l_sqlcommand444.ExecuteReader
                     If l_sqldatareader.HasRows Then
@@ -81,7 +81,7 @@ Namespace Global.Messaging
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(6247)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(6393)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                        l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                        l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_user_name, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_password, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
                         l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_summary_status, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
@@ -127,7 +127,7 @@ Namespace Global.Messaging
                         l_sqlcommand333.ExecuteNonQuery()
                     End If
                     'workstation log
-                    l_string_text_sql = StringTable.Lookup(6672) & p_master_xfer_id & StringTable.Lookup(6816)
+                    l_string_text_sql = StringTable.Lookup(6672) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6816)
                     Dim l_sqlcommand222444 As New SqlClient.SqlCommand(l_string_text_sql, l_sqlconnection)
                     l_sqldatareader = l_sqlcommand222444.ExecuteReader
                     l_sqldatareader.Read()
@@ -139,7 +139,7 @@ Namespace Global.Messaging
                     l_sqldatareader.Close()
                     If l_workstation_error_out = 0 Then
                         Try
-                            l_string_text_sql = StringTable.Lookup(4838) & p_master_xfer_id & StringTable.Lookup(4982)
+                            l_string_text_sql = StringTable.Lookup(4838) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(4982)
                             Dim l_sqlcommand_max As New SqlClient.SqlCommand(l_string_text_sql, l_sqlconnection)
                             l_sqldatareader = l_sqlcommand_max.ExecuteReader
                             If l_sqldatareader.HasRows Then
@@ -158,7 +158,7 @@ Namespace Global.Messaging
                             soltazo_logger.log(LOG_TYPE, StringTable.Lookup(7043))
                             l_string_text_sql = StringTable.Lookup(7100)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_xfer_id_working & StringTable.Lookup(7432)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & System.Net.WebUtility.HtmlEncode(StringTable.Lookup(7441)) & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & System.Net.WebUtility.HtmlEncode(StringTable.Lookup(7476)) & StringTable.Lookup(6550)
@@ -172,7 +172,7 @@ Namespace Global.Messaging
                             soltazo_logger.log(LOG_TYPE, StringTable.Lookup(7659))
                             l_string_text_sql = StringTable.Lookup(7716)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_xfer_id_working & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_master_xfer_id, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_resource_type, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
@@ -195,7 +195,7 @@ Namespace Global.Messaging
                             l_workstation_xfer_id = create_xfer_id(l_xfer_id_working, StringTable.Lookup(6999), p_user_id, StringTable.Lookup(7032), StringTable.Lookup(8064))
                             l_string_text_sql = StringTable.Lookup(7100)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_xfer_id_working & StringTable.Lookup(7432)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & System.Net.WebUtility.HtmlEncode(StringTable.Lookup(8075)) & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & System.Net.WebUtility.HtmlEncode(StringTable.Lookup(8114)) & StringTable.Lookup(6550)
@@ -208,7 +208,7 @@ Namespace Global.Messaging
                             l_sqlcommand5555.ExecuteNonQuery()
                             l_string_text_sql = StringTable.Lookup(7716)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_xfer_id_working & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_master_xfer_id, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_resource_type, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
@@ -230,7 +230,7 @@ Namespace Global.Messaging
                             l_workstation_xfer_id = create_xfer_id(l_xfer_id_working, StringTable.Lookup(6999), p_user_id, StringTable.Lookup(7032), StringTable.Lookup(8304))
                             l_string_text_sql = StringTable.Lookup(8315)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_xfer_id_working & StringTable.Lookup(7432)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & System.Net.WebUtility.HtmlEncode(StringTable.Lookup(8677)) & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & System.Net.WebUtility.HtmlEncode(StringTable.Lookup(8716)) & StringTable.Lookup(6550)
@@ -244,7 +244,7 @@ Namespace Global.Messaging
                             l_sqlcommand7777.ExecuteNonQuery()
                             l_string_text_sql = StringTable.Lookup(7716)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(6535)
-                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & p_master_xfer_id & StringTable.Lookup(6550)
+                            l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & Replace(CStr(p_master_xfer_id), "'", "''") & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & l_xfer_id_working & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_master_xfer_id, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
                             l_string_text_sql = l_string_text_sql & StringTable.Lookup(4828) & RijndaelSimple.Encrypt(p_resource_type, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.Lookup(6550)
