@@ -164,7 +164,7 @@ Partial Public Class frm_main
                                                             log("", "trace|Config controller found " & NodeGrid.o_config_list(1, index1).Value)
                                                             log("", "trace|Config controller val " & NodeGrid.o_config_list(0, index1).Value)
                                                         End If
-                                                        myUpdate = StringTable.GetString(100866) & NodeGrid.o_config_list(1, index1).Value & StringTable.GetString(100945) & ACCOUNT_ID & StringTable.GetString(100990) & NodeGrid.o_config_list(0, index1).Value & StringTable.GetString(4828)
+                                                        myUpdate = StringTable.GetString(100866) & EscapeSqlValue(NodeGrid.o_config_list(1, index1).Value) & StringTable.GetString(100945) & ACCOUNT_ID & StringTable.GetString(100990) & EscapeSqlValue(NodeGrid.o_config_list(0, index1).Value) & StringTable.GetString(4828)
 
                                                         NodeGrid.o_config_list(2, index1).Value = ""
                                                         Dim myCmd As New SqlClient.SqlCommand(myUpdate, cn3)
@@ -187,9 +187,9 @@ Partial Public Class frm_main
                                                         myUpdate &= StringTable.GetString(6535)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & ACCOUNT_ID & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_log_list(0, index1).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_log_list(1, index1).Value & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_log_list(1, index1).Value) & StringTable.GetString(12476)
                                                         myUpdate &= StringTable.GetString(12545)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_log_list(3, index1).Value & StringTable.GetString(4828)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_log_list(3, index1).Value) & StringTable.GetString(4828)
                                                         Dim myCmd As New SqlClient.SqlCommand(myUpdate, cn3)
                                                         myCmd.ExecuteNonQuery()
                                                         NodeGrid.o_log_list(2, index1).Value = ""
@@ -229,7 +229,7 @@ Partial Public Class frm_main
                                         For i = NodeGrid.o_node_list.Rows.Count - 1 To 0 Step -1
                                             If Not NodeGrid.o_node_list(0, i).Value = "" Then
                                                 If NodeGrid.o_node_list(36, i).Value = StringTable.GetString(22910) Then
-                                                    masterHint = masterHint & StringTable.GetString(4828) & NodeGrid.o_node_list(4, i).Value & StringTable.GetString(12476)
+                                                    masterHint = masterHint & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(4, i).Value) & StringTable.GetString(12476)
                                                     NodeGrid.o_node_list.Rows.RemoveAt(i)
                                                 End If
                                             End If
@@ -314,7 +314,7 @@ Partial Public Class frm_main
                                                         'insert node
                                                         myUpdate = StringTable.GetString(101851)
                                                         myUpdate = myUpdate & StringTable.GetString(13181) & ACCOUNT_ID & StringTable.GetString(10366)
-                                                        myUpdate = myUpdate & StringTable.GetString(24291) & NodeGrid.o_node_list(11, node_location).Value & StringTable.GetString(10366)
+                                                        myUpdate = myUpdate & StringTable.GetString(24291) & EscapeSqlValue(NodeGrid.o_node_list(11, node_location).Value) & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(101983) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(4828)
                                                         Dim myCmd As New SqlClient.SqlCommand(myUpdate, cn3)
                                                         myReader = myCmd.ExecuteReader
@@ -329,35 +329,35 @@ Partial Public Class frm_main
                                                         myUpdate = StringTable.GetString(102044)
                                                         myUpdate &= StringTable.GetString(18606)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & ACCOUNT_ID & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(11, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(11, node_location).Value) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(1, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(3, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(5, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(5, node_location).Value) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(2, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(4, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(7, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(8, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(16, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(38, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(7, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(8, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(16, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(38, node_location).Value) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(12, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(18, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(18, node_location).Value) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(secondary_server, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(23, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(27, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(13, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(24, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(35, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(22, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(40, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(30, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(50, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(51, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(27, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(13, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(24, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(35, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(22, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(40, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(30, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(50, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(51, node_location).Value) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(47, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
                                                         myUpdate = myUpdate & StringTable.GetString(4828) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(48, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(10, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(10, node_location).Value) & StringTable.GetString(6550)
                                                         If NodeGrid.o_finger(1, 0).Value = "ibss" Then
                                                             myUpdate = myUpdate & StringTable.GetString(4828) & root_node_parent & StringTable.GetString(6550)
                                                             myUpdate = myUpdate & StringTable.GetString(4828) & root_node_index & StringTable.GetString(6550)
@@ -367,7 +367,7 @@ Partial Public Class frm_main
                                                             myUpdate = myUpdate & StringTable.GetString(4828) & StringTable.GetString(6550)
                                                             myUpdate = myUpdate & StringTable.GetString(4828) & StringTable.GetString(6550)
                                                         End If
-                                                        myUpdate = myUpdate & StringTable.GetString(4828) & NodeGrid.o_node_list(61, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(4828) & EscapeSqlValue(NodeGrid.o_node_list(61, node_location).Value) & StringTable.GetString(6550)
                                                         myTime = CDate(FormatDateTime(CDate(NodeGrid.o_node_list(14, node_location).Value), DateFormat.GeneralDate))
                                                         myTime = DateAdd(DateInterval.Hour, hours_adjust, myTime)
                                                         myUpdate = myUpdate & StringTable.GetString(103102) & CStr(myTime) & StringTable.GetString(103149)
@@ -388,29 +388,29 @@ Partial Public Class frm_main
                                                         End If
                                                         'map node
                                                         myUpdate = StringTable.GetString(103255)
-                                                        myUpdate = myUpdate & StringTable.GetString(103304) & NodeGrid.o_node_list(11, node_location).Value & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103304) & EscapeSqlValue(NodeGrid.o_node_list(11, node_location).Value) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103351) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103382) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(1, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103409) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(3, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103444) & NodeGrid.o_node_list(5, node_location).Value & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103444) & EscapeSqlValue(NodeGrid.o_node_list(5, node_location).Value) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103471) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(2, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103496) & NodeGrid.o_node_list(7, node_location).Value & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103515) & NodeGrid.o_node_list(8, node_location).Value & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103536) & NodeGrid.o_node_list(16, node_location).Value & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103496) & EscapeSqlValue(NodeGrid.o_node_list(7, node_location).Value) & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103515) & EscapeSqlValue(NodeGrid.o_node_list(8, node_location).Value) & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103536) & EscapeSqlValue(NodeGrid.o_node_list(16, node_location).Value) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103573) & RijndaelSimple.Encrypt(secondary_server, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103612) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(23, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103655) & NodeGrid.o_node_list(24, node_location).Value & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103704) & NodeGrid.o_node_list(38, node_location).Value & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103723) & NodeGrid.o_node_list(40, node_location).Value & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103760) & NodeGrid.o_node_list(30, node_location).Value & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103655) & EscapeSqlValue(NodeGrid.o_node_list(24, node_location).Value) & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103704) & EscapeSqlValue(NodeGrid.o_node_list(38, node_location).Value) & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103723) & EscapeSqlValue(NodeGrid.o_node_list(40, node_location).Value) & StringTable.GetString(12476)
+                                                        myUpdate = myUpdate & StringTable.GetString(103760) & EscapeSqlValue(NodeGrid.o_node_list(30, node_location).Value) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103817) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(47, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103848) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(48, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(12476)
                                                         myUpdate = myUpdate & StringTable.GetString(103881) & StringTable.GetString(12476)
-                                                        myUpdate = myUpdate & StringTable.GetString(103910) & NodeGrid.o_node_list(50, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(103951) & NodeGrid.o_node_list(10, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(103910) & EscapeSqlValue(NodeGrid.o_node_list(50, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(103951) & EscapeSqlValue(NodeGrid.o_node_list(10, node_location).Value) & StringTable.GetString(6550)
                                                         If NodeGrid.o_finger(1, 0).Value = "ibss" Then
-                                                            myUpdate = myUpdate & StringTable.GetString(103984) & ACCOUNT_ID & StringTable.GetString(104130) & NodeGrid.o_node_list(11, node_location).Value & StringTable.GetString(104189) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(104218) & StringTable.GetString(30850)
-                                                            myUpdate = myUpdate & StringTable.GetString(104223) & ACCOUNT_ID & StringTable.GetString(104130) & NodeGrid.o_node_list(11, node_location).Value & StringTable.GetString(104189) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(104218) & StringTable.GetString(30850)
+                                                            myUpdate = myUpdate & StringTable.GetString(103984) & ACCOUNT_ID & StringTable.GetString(104130) & EscapeSqlValue(NodeGrid.o_node_list(11, node_location).Value) & StringTable.GetString(104189) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(104218) & StringTable.GetString(30850)
+                                                            myUpdate = myUpdate & StringTable.GetString(104223) & ACCOUNT_ID & StringTable.GetString(104130) & EscapeSqlValue(NodeGrid.o_node_list(11, node_location).Value) & StringTable.GetString(104189) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(0, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(104218) & StringTable.GetString(30850)
                                                             Try
                                                                 If LOG_LEVEL.ToUpper = "TRACE" Then
                                                                     log("", StringTable.GetString(104373) & NodeGrid.o_node_list(3, node_location).Value & "~" & secondary_server & "~")
@@ -427,7 +427,7 @@ Partial Public Class frm_main
                                                                         If LOG_LEVEL.ToUpper = "TRACE" Then
                                                                             log("", StringTable.GetString(105268))
                                                                         End If
-                                                                        root_node = root_node & StringTable.GetString(105313) & NodeGrid.o_node_list(5, node_location).Value & StringTable.GetString(104218)
+                                                                        root_node = root_node & StringTable.GetString(105313) & EscapeSqlValue(NodeGrid.o_node_list(5, node_location).Value) & StringTable.GetString(104218)
                                                                         If LOG_LEVEL.ToUpper = "TRACE" Then
                                                                             log("", StringTable.GetString(105416) & RijndaelSimple.Encrypt(root_node, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
                                                                         End If
@@ -458,18 +458,18 @@ Partial Public Class frm_main
                                                                 End If
                                                             End Try
                                                         End If
-                                                        myUpdate = myUpdate & StringTable.GetString(105796) & NodeGrid.o_node_list(61, node_location).Value & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(105796) & EscapeSqlValue(NodeGrid.o_node_list(61, node_location).Value) & StringTable.GetString(6550)
                                                         myTime = CDate(FormatDateTime(CDate(NodeGrid.o_node_list(14, node_location).Value), DateFormat.GeneralDate))
                                                         myTime = DateAdd(DateInterval.Hour, hours_adjust, myTime)
                                                         myUpdate = myUpdate & StringTable.GetString(105835) & CStr(myTime) & StringTable.GetString(105908)
-                                                        myUpdate = myUpdate & StringTable.GetString(105953) & NodeGrid.o_node_list(51, node_location).Value & StringTable.GetString(10366)
+                                                        myUpdate = myUpdate & StringTable.GetString(105953) & EscapeSqlValue(NodeGrid.o_node_list(51, node_location).Value) & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(13181) & ACCOUNT_ID & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(105976) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(4, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(4828)
                                                         myCount = New SqlClient.SqlCommand(myUpdate, cn3).ExecuteNonQuery()
                                                         myUpdate = StringTable.GetString(103255)
                                                         myUpdate = myUpdate & StringTable.GetString(106017) & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(103910) & NodeGrid.o_node_list(50, node_location).Value & StringTable.GetString(6550)
-                                                        myUpdate = myUpdate & StringTable.GetString(105953) & NodeGrid.o_node_list(51, node_location).Value & StringTable.GetString(10366)
+                                                        myUpdate = myUpdate & StringTable.GetString(103910) & EscapeSqlValue(NodeGrid.o_node_list(50, node_location).Value) & StringTable.GetString(6550)
+                                                        myUpdate = myUpdate & StringTable.GetString(105953) & EscapeSqlValue(NodeGrid.o_node_list(51, node_location).Value) & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(13181) & ACCOUNT_ID & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(106048) & RijndaelSimple.Encrypt(NodeGrid.o_node_list(12, node_location).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(4828)
                                                         Call New SqlClient.SqlCommand(myUpdate, cn3).ExecuteNonQuery()
@@ -502,7 +502,7 @@ Partial Public Class frm_main
                                                         End While
 
                                                         myUpdate = StringTable.GetString(106096) & root_node & StringTable.GetString(10366)
-                                                        myUpdate = myUpdate & StringTable.GetString(106167) & node_array1(0) & StringTable.GetString(10366)
+                                                        myUpdate = myUpdate & StringTable.GetString(106167) & EscapeSqlValue(node_array1(0)) & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(106226) & RijndaelSimple.Encrypt(node_array1(1), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(10366)
                                                         myUpdate = myUpdate & StringTable.GetString(106265) & RijndaelSimple.Encrypt(node_array1(3), passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) & StringTable.GetString(10366)
                                                         Call New SqlClient.SqlCommand(myUpdate, cn3).ExecuteNonQuery()
@@ -521,8 +521,8 @@ Partial Public Class frm_main
                                             For node_location3 = 0 To NodeGrid.o_node_list.Rows.Count - 1
                                                 If RijndaelSimple.Encrypt(NodeGrid.o_node_list(4, node_location3).Value, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize) = myReader.Item(StringTable.GetString(66087)) Then
                                                     myUpdate = StringTable.GetString(106640)
-                                                    myUpdate = myUpdate & StringTable.GetString(103910) & NodeGrid.o_node_list(50, node_location3).Value & StringTable.GetString(6550)
-                                                    myUpdate = myUpdate & StringTable.GetString(106689) & NodeGrid.o_node_list(51, node_location3).Value & StringTable.GetString(10366)
+                                                    myUpdate = myUpdate & StringTable.GetString(103910) & EscapeSqlValue(NodeGrid.o_node_list(50, node_location3).Value) & StringTable.GetString(6550)
+                                                    myUpdate = myUpdate & StringTable.GetString(106689) & EscapeSqlValue(NodeGrid.o_node_list(51, node_location3).Value) & StringTable.GetString(10366)
                                                     myUpdate = myUpdate & StringTable.GetString(13181) & ACCOUNT_ID & StringTable.GetString(10366)
                                                     myUpdate = myUpdate & StringTable.GetString(106714) & myReader.Item(StringTable.GetString(106745))
                                                     myCount = New SqlClient.SqlCommand(myUpdate, cn4).ExecuteNonQuery()
