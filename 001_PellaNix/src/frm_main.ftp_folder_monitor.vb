@@ -63,8 +63,6 @@ Partial Public Class frm_main
                         If log_level.ToString.ToUpper = "DEBUG" Then log(, "server_name: " & server_name)
                         If server_name = "development" Then
                             'monitor gui only
-                            temp_filename = image_temp_folder & "\current_image.jpg"
-                            final_file = image_temp_folder & "\previous_image.jpg"
                             Application.DoEvents()
                             If log_level.ToString.ToUpper = "DEBUG" Then log(, "get files from database")
                             ' file_name is a progress marker, not a file. Each step overwrites it,
@@ -131,6 +129,8 @@ Partial Public Class frm_main
                                                 If log_level.ToString.ToUpper = "DEBUG" Then log(, "node update interval exceeded")
                                                 node_file = "snap_" & frm_nodes.o_node_list(12, i).Value & ".jpg"
                                                 node_file_root = "snap_" & frm_nodes.o_node_list(12, i).Value & "_root.jpg"
+                                                temp_filename = image_temp_folder & "\current_image_" & frm_nodes.o_node_list(12, i).Value & ".jpg"
+                                                final_file = image_temp_folder & "\previous_image_" & frm_nodes.o_node_list(12, i).Value & ".jpg"
                                                 Application.DoEvents()
 
                                                 current_run = 0
@@ -231,7 +231,7 @@ Partial Public Class frm_main
                                                                             Try
                                                                                 ' A failed copy is passed on to the node's catch
                                                                                 ' block, so the checks below do not run on whatever
-                                                                                ' current_image.jpg already holds.
+                                                                                ' the node's current image already holds.
                                                                                 FileCopy(source_image, temp_filename)
                                                                             Catch ex As Exception
                                                                                 If log_level.ToString.ToUpper = "DEBUG" Then log(, "image copy failed")
@@ -515,7 +515,7 @@ Partial Public Class frm_main
                                                                     file_name = "check config copy"
                                                                     ' GetLastWriteTime on a missing file returns the
                                                                     ' fixed 1601 default instead of throwing. So when
-                                                                    ' current_image.jpg is absent the comparison below
+                                                                    ' the node's current image is absent the comparison below
                                                                     ' always differs, and the config file is copied in
                                                                     ' as the placeholder.
                                                                     If Dir(temp_filename, FileAttribute.Normal) = "" Then
