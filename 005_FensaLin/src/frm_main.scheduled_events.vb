@@ -241,9 +241,9 @@ Partial Public Class frm_main
                         Select Case o_event_list(2, processing_record).Value.ToString.ToUpper
                             Case "PROCESS_EVENT"
                                 If process_event = -1 Then
-                                    ' Writes "STOPPED" into column 7, the column the schedule type
-                                    ' is read from.
-                                    o_event_list.Item(7, processing_record).Value = "STOPPED"
+                                    ' Marks the event's status column 10 STOPPED; column 7 keeps
+                                    ' the schedule type.
+                                    o_event_list.Item(10, processing_record).Value = "STOPPED"
                                     i = 0
                                 Else
                                     i = -1

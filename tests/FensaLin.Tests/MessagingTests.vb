@@ -198,9 +198,10 @@ Public Class MessagingTests
 
     ' Update_alerts runs ProcessScheduledEvents on the events as action.xml loads them: an
     ' event row, then its action rows with the same type (column 2) and the node (column 16). A
-    ' PROCESS_EVENT inside its time window (columns 5 and 6) stops its IDLE node, outside it a
-    ' STOPPED node goes back to IDLE; the reset loops read PROCESS_EVENT rows only, so a
-    ' PROCESS_COMMAND event changes no node.
+    ' PROCESS_EVENT inside its time window (columns 5 and 6) stops its IDLE node and marks its
+    ' status (column 10) STOPPED, keeping its schedule type (column 7); outside it a STOPPED node
+    ' goes back to IDLE; the reset loops read PROCESS_EVENT rows only, so a PROCESS_COMMAND event
+    ' changes no node.
     <Fact>
     Public Sub UpdateAlertsSetsStoppedAndIdleByWindow()
         Dim events As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_event_list
@@ -215,6 +216,7 @@ Public Class MessagingTests
             add_row(events, 0, e(0), 2, e(1), 5, e(2), 6, e(3))
             add_row(events, 0, e(0), 2, e(1), 16, e(4))
         Next
+        events(7, 0).Value = "NONE"
         File.WriteAllText(folder & "action.xml", "<c13a46ac1d2b8c5/>")
         soltazo_action.save_action_xml()
         soltazo_action.read_action_xml()
@@ -222,7 +224,8 @@ Public Class MessagingTests
         FensaLin.My.MyProject.Forms.frm_main.update_alerts()
 
         Assert.Equal("STOPPED", nodes(30, n1).Value)
-        Assert.Equal("STOPPED", events(7, 0).Value)
+        Assert.Equal("NONE", events(7, 0).Value)
+        Assert.Equal("STOPPED", events(10, 0).Value)
         Assert.Equal("IDLE", nodes(30, n2).Value)
         Assert.Equal("STOPPED", nodes(38, n2).Value)
         Assert.Equal("IDLE", nodes(30, n3).Value)
