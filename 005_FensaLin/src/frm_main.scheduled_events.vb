@@ -62,9 +62,9 @@ Partial Public Class frm_main
                         process_event = -1
                         If o_event_list.Item(5, processing_record).Value <> "" And o_event_list.Item(6, processing_record).Value <> "" Then
                             ' Columns 5 and 6 are times of day. They are joined to today's date as
-                            ' M/d/yyyy and converted with the current culture.
-                            new_start_time = Now.Month & "/" & Now.Day & "/" & Now.Year & " " & o_event_list.Item(5, processing_record).Value
-                            new_end_time = Now.Month & "/" & Now.Day & "/" & Now.Year & " " & o_event_list.Item(6, processing_record).Value
+                            ' M/d/yyyy and converted with the invariant culture.
+                            new_start_time = Date.Parse(Now.Month & "/" & Now.Day & "/" & Now.Year & " " & o_event_list.Item(5, processing_record).Value, Globalization.CultureInfo.InvariantCulture)
+                            new_end_time = Date.Parse(Now.Month & "/" & Now.Day & "/" & Now.Year & " " & o_event_list.Item(6, processing_record).Value, Globalization.CultureInfo.InvariantCulture)
                             'this process is to see if the command is between start and end time
                             l_step = "003"
                             'start time is greater than end time, end time is after midnight, process
@@ -202,7 +202,7 @@ Partial Public Class frm_main
                                         ' Column 8 gives the minute past the hour. With "15" and a
                                         ' last run at 14:05, this builds 14:15 and then adds one
                                         ' hour to give 15:15.
-                                        next_run_time = FormatDateTime(CStr(event_datetime.Hour) & ":" & temp_commandline_array(0) & ":00 " & event_datetime.Month & "/" & event_datetime.Day & "/" & event_datetime.Year, DateFormat.GeneralDate)
+                                        next_run_time = FormatDateTime(Date.Parse(CStr(event_datetime.Hour) & ":" & temp_commandline_array(0) & ":00 " & event_datetime.Month & "/" & event_datetime.Day & "/" & event_datetime.Year, Globalization.CultureInfo.InvariantCulture), DateFormat.GeneralDate)
                                         next_run_time = DateAdd(DateInterval.Hour, 1, next_run_time)
 
                                         If DateDiff(DateInterval.Second, Now(), next_run_time) < 0 And Now().Minute >= next_run_time.Minute Then
@@ -216,7 +216,7 @@ Partial Public Class frm_main
                                         ' into "9", "30" and "PM" and placed on today's date. Text
                                         ' without both a colon and a space raises an error that is
                                         ' caught and reported with step 033.
-                                        next_run_time = FormatDateTime(CDate(tstring2 & ":" & temp_commandline_array(0) & " " & temp_commandline_array(1) & " " & Now.Month & "/" & Now.Day & "/" & Now.Year), DateFormat.GeneralDate)
+                                        next_run_time = FormatDateTime(Date.Parse(tstring2 & ":" & temp_commandline_array(0) & " " & temp_commandline_array(1) & " " & Now.Month & "/" & Now.Day & "/" & Now.Year, Globalization.CultureInfo.InvariantCulture), DateFormat.GeneralDate)
 
                                         If DateDiff(DateInterval.Second, Now(), next_run_time) < 0 Then
                                             ' Only the day of the month is compared, so a last run

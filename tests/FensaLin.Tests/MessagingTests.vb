@@ -201,9 +201,12 @@ Public Class MessagingTests
     ' PROCESS_EVENT inside its time window (columns 5 and 6) stops its IDLE node and marks its
     ' status (column 10) STOPPED, keeping its schedule type (column 7); outside it a STOPPED node
     ' goes back to IDLE; the reset loops read PROCESS_EVENT rows only, so a PROCESS_COMMAND event
-    ' changes no node.
-    <Fact>
-    Public Sub UpdateAlertsSetsStoppedAndIdleByWindow()
+    ' changes no node. The hour and clock-time schedules of events E4 and E5 are read too; all of
+    ' it holds under a day-first culture on any day of the month.
+    <Theory>
+    <InlineData("")>
+    <InlineData("en-GB")>
+    Public Sub UpdateAlertsSetsStoppedAndIdleByWindow(ByVal culture As String)
         Dim events As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_event_list
         Dim nodes As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_node_list
         Dim h As Integer = Now.Hour
@@ -212,16 +215,30 @@ Public Class MessagingTests
         Dim n1 As Integer = add_row(nodes, 0, "node 1", 1, "x", 4, "N1", 30, "IDLE")
         Dim n2 As Integer = add_row(nodes, 0, "node 2", 1, "x", 4, "N2", 30, "STOPPED")
         Dim n3 As Integer = add_row(nodes, 0, "node 3", 1, "x", 4, "N3", 30, "IDLE")
-        For Each e As String() In {New String() {"E1", "PROCESS_EVENT", inside_start, inside_end, "N1"}, New String() {"E2", "PROCESS_EVENT", outside_start, outside_end, "N2"}, New String() {"E3", "PROCESS_COMMAND", inside_start, inside_end, "N3"}}
+        Dim n4 As Integer = add_row(nodes, 0, "node 4", 1, "x", 4, "N4", 30, "IDLE")
+        Dim n5 As Integer = add_row(nodes, 0, "node 5", 1, "x", 4, "N5", 30, "IDLE")
+        For Each e As String() In {New String() {"E1", "PROCESS_EVENT", inside_start, inside_end, "N1"}, New String() {"E2", "PROCESS_EVENT", outside_start, outside_end, "N2"}, New String() {"E3", "PROCESS_COMMAND", inside_start, inside_end, "N3"},
+                                   New String() {"E4", "PROCESS_EVENT", inside_start, inside_end, "N4"}, New String() {"E5", "PROCESS_EVENT", inside_start, inside_end, "N5"}}
             add_row(events, 0, e(0), 2, e(1), 5, e(2), 6, e(3))
             add_row(events, 0, e(0), 2, e(1), 16, e(4))
         Next
         events(7, 0).Value = "NONE"
+        For Each r As Integer In {6, 8}
+            events(7, r).Value = If(r = 6, "HOUR", "WEEKLY")
+            events(8, r).Value = If(r = 6, "15", "9:30 PM")
+            events(9, r).Value = "SU,MO,TU,WE,TH,FR,SA"
+        Next
         File.WriteAllText(folder & "action.xml", "<c13a46ac1d2b8c5/>")
         soltazo_action.save_action_xml()
         soltazo_action.read_action_xml()
 
-        FensaLin.My.MyProject.Forms.frm_main.update_alerts()
+        Dim saved As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        If culture <> "" Then Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo(culture)
+        Try
+            FensaLin.My.MyProject.Forms.frm_main.update_alerts()
+        Finally
+            Thread.CurrentThread.CurrentCulture = saved
+        End Try
 
         Assert.Equal("STOPPED", nodes(30, n1).Value)
         Assert.Equal("NONE", events(7, 0).Value)
@@ -229,6 +246,8 @@ Public Class MessagingTests
         Assert.Equal("IDLE", nodes(30, n2).Value)
         Assert.Equal("STOPPED", nodes(38, n2).Value)
         Assert.Equal("IDLE", nodes(30, n3).Value)
+        Assert.Equal("STOPPED", nodes(30, n4).Value)
+        Assert.Equal("STOPPED", nodes(30, n5).Value)
     End Sub
 
     ' Create_xfer_id as SendXfer calls it keeps a new 8-digit id in XFERS with the
