@@ -134,13 +134,17 @@ Public Class soltazo_trycatch
                                 If result = -1 Then set_config6()
 
                             Else
-                                ' Reached once error_count is 3 or more inside the window. This
-                                ' notice goes to reply_to rather than "general".
-                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MSGWHEEL_ACCOUNT_ID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MSGWHEEL_USERID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(reply_to, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
-                                XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, reply_to, "The application has reported several errors within a short time. The details have been written to the log file.", "Repeated application errors", uploaded_files, result)
-                                If result = -1 Then set_config6()
+                                ' Reached once error_count is 3 or more inside the window. Each
+                                ' such error's details go to the log, encrypted; only the first
+                                ' sends this notice, to reply_to rather than "general".
+                                Call log("", "try_catch_error: " + RijndaelSimple.Encrypt(err, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                If error_count = 3 Then
+                                    Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MSGWHEEL_ACCOUNT_ID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                    Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(MSGWHEEL_USERID, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                    Call log("", "try_catch_error: error limit reached, notifying " + RijndaelSimple.Encrypt(reply_to, passPhrase, saltValue, hashAlgorithm, passwordIterations, initVector, keySize))
+                                    XferQueue.SubmitXfer(MSGWHEEL_ACCOUNT_ID, MSGWHEEL_USERID, MSGWHEEL_PASSWORD, reply_to, "The application has reported several errors within a short time. The details have been written to the log file.", "Repeated application errors", uploaded_files, result)
+                                    If result = -1 Then set_config6()
+                                End If
                             End If
                         End If
 

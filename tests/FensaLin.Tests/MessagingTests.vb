@@ -146,21 +146,25 @@ Public Class MessagingTests
     End Sub
 
     ' Five errors inside 60 s, each in a pass after which the monitor loop resets the
-    ' critical count, give three error reports and then the limit notice; each goes to SubmitXfer
-    ' (refused here). Once the window is over a report goes out again; without the reset, none.
+    ' critical count, give three error reports and then the limit notice once; each goes to
+    ' SubmitXfer (refused here). The errors past the limit are logged, encrypted. Once the window
+    ' is over a report goes out again; without the reset, none.
     <Fact>
     Public Sub TryCatchErrorReportsAtMostThreeInSixtySeconds()
         File.WriteAllText(folder & "app.xml", "<app/>")
         Dim critical As Integer = 0, errors As Integer = 0, error_time As Date
         For i As Integer = 1 To 5
-            soltazo_trycatch.try_catch_error("1001", "reply@example.com", True, critical, errors, error_time, "custom", 5, "desc", "src", "err")
+            soltazo_trycatch.try_catch_error("1001", "reply@example.com", True, critical, errors, error_time, "custom", 5, "desc", "src", "err" & i)
             critical = 0
         Next
         Dim text As String = log_text()
         Assert.Equal(3 * 3, count(text, "try_catch_error: sending as"))
-        Assert.Equal(2 * 3, count(text, "error limit reached"))
-        Assert.Equal(5, count(text, "s12829"))
+        Assert.Equal(1 * 3, count(text, "error limit reached"))
+        Assert.Equal(4, count(text, "s12829"))
         Assert.Equal(4, errors)
+        For i As Integer = 4 To 5
+            Assert.Contains("try_catch_error: " & RijndaelSimple.Encrypt("err" & i, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize), text)
+        Next
 
         error_time = Now.AddSeconds(-61)
         soltazo_trycatch.try_catch_error("1001", "reply@example.com", True, critical, errors, error_time, "custom", 5, "desc", "src", "err")
