@@ -9,13 +9,13 @@ Public Class soltazo_routine
         Dim xml_node_list As XmlNodeList
         Dim xml_node As XmlNode
         Dim _ROUTINE_XML_FILE_NAME = ROUTINE_XML_FILE_NAME
-        ' The grid is cleared before loading, so a missing or unreadable file leaves it empty, and
-        ' a failure part way through leaves only the routines read so far. Errors are caught below
-        ' and not reported.
-        frm_Data.o_routine_data.Rows.Clear()
+        ' The grid is cleared once the file has loaded, so a missing, unreadable or malformed file
+        ' leaves the grid's routines as they were; a failure part way through leaves only the
+        ' routines read so far. Errors are caught below and logged.
         Try
             Dim xml_doc As XmlDocument = New XmlDocument
             xml_doc.Load(soltazo_public_variables.APPLICATION_XML_FILE_PATH & "\" & _ROUTINE_XML_FILE_NAME)
+            frm_Data.o_routine_data.Rows.Clear()
             ' Returns every element with this name at any depth, in document order. The root
             ' element's name is not checked.
             xml_node_list = xml_doc.GetElementsByTagName(_ROUTINE_XML_SESSION_NODE)
@@ -96,6 +96,7 @@ Public Class soltazo_routine
                 End If
             Next
         Catch ex As Exception
+            log("", "error while reading routine.xml: " & ex.Message)
         End Try
 
     End Sub

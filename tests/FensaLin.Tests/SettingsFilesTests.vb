@@ -271,7 +271,8 @@ Public Class SettingsFilesTests
     End Sub
 
     ' The routine file fills o_routine_data for routines whose device exists (names from the
-    ' device row) and is saved back; the saved file reads back into the same rows.
+    ' device row) and is saved back; the saved file reads back into the same rows. A routine file
+    ' that does not parse is logged and leaves the rows as they were, so a save keeps the routines.
     <Fact>
     Public Sub RoutinesReadSaveAndReadBack()
         Dim routines As DataGridView = FensaLin.My.MyProject.Forms.frm_Data.o_routine_data
@@ -291,6 +292,15 @@ Public Class SettingsFilesTests
         soltazo_routine.read_routine_xml()
         Assert.Equal(loaded, grid_text(routines))
         Assert.DoesNotContain("GONE", File.ReadAllText(folder & soltazo_routine.ROUTINE_XML_FILE_NAME))
+
+        Directory.CreateDirectory(folder & "SOLTAZO")
+        File.WriteAllText(folder & soltazo_routine.ROUTINE_XML_FILE_NAME, "<ROUTINETRANSFER><ROUTINE><ROUTINE_SESSION>DEV9</ROUTINE_SESSION>")
+        soltazo_routine.read_routine_xml()
+        Assert.Equal(loaded, grid_text(routines))
+        Assert.Contains("routine.xml", File.ReadAllText(Directory.GetFiles(folder & "SOLTAZO", "*.log").Single()))
+        soltazo_routine.save_routine_xml()
+        soltazo_routine.read_routine_xml()
+        Assert.Equal(loaded, grid_text(routines))
     End Sub
 
     ' Fault paths: an unreachable bridge list keeps the stored Hue address and leaves
