@@ -502,8 +502,8 @@ Public Class soltazo_philips
 
                 'check current status and see if mactches the desired value
                 mydongorastationid = ""
-                ' mydongorastationid starts as this call's result, "OK" or "ERROR", and is
-                ' compared against value below.
+                ' mydongorastationid starts as this call's result, "OK" or "ERROR". The loop below
+                ' sets it to the light's status and compares that against value.
                 mydongorastationid = get_philips_hue_bulb_status(system_subcategory, access_token, controller_ip, device_id, current_status, brightness_level, hue_online_status, hue_device_mfg, hue_device_model)
 
                 'only perform actions on lights that are online
@@ -513,6 +513,7 @@ Public Class soltazo_philips
                     Select Case commandclass_id.ToString.ToUpper
                         Case "256", "4608"
                             'DIMMABLE LIGHT & TEMP SENSOR
+                            mydongorastationid = current_status
 
                             Do While mydongorastationid <> value
 
@@ -526,6 +527,9 @@ Public Class soltazo_philips
 
                                 Select Case value
                                     Case "ON"
+                                        ' ON and OFF are sent, then the light's status is read back.
+                                        set_philips_hue_bulb_command(value, controller_ip, instance_id, access_token)
+                                        get_philips_hue_bulb_status(system_subcategory, access_token, controller_ip, device_id, mydongorastationid, brightness_level, hue_online_status, hue_device_mfg, hue_device_model)
                                         If mydongorastationid = "UNKNOWN" Then
                                             value = "UNKNOWN"
 
@@ -535,6 +539,8 @@ Public Class soltazo_philips
                                         End If
 
                                     Case "OFF"
+                                        set_philips_hue_bulb_command(value, controller_ip, instance_id, access_token)
+                                        get_philips_hue_bulb_status(system_subcategory, access_token, controller_ip, device_id, mydongorastationid, brightness_level, hue_online_status, hue_device_mfg, hue_device_model)
                                         If mydongorastationid.ToUpper = "OFF" Then
                                             value = mydongorastationid
                                         End If

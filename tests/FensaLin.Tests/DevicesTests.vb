@@ -78,13 +78,15 @@ Public Class DevicesTests
     Public Sub HueBridgeReadsLightsAndSensorsSendsStateAndAddsTheController()
         Dim port As Integer = free_port()
         Dim bridge As String = "127.0.0.1:" & port
+        Dim light_on As String = "true"
         serve(port, Function(method, target, body)
-                        If target.EndsWith("/lights") Then Return "{""1"":{""name"":""Porch"",""uniqueid"":""00:17:88:01:aa-0b"",""type"":""Dimmable light"",""manufacturername"":""Maker"",""modelid"":""LWB010"",""state"":{""on"":true,""reachable"":true,""bri"":200}}}"
+                        If target.EndsWith("/lights") Then Return "{""1"":{""name"":""Porch"",""uniqueid"":""00:17:88:01:aa-0b"",""type"":""Dimmable light"",""manufacturername"":""Maker"",""modelid"":""LWB010"",""state"":{""on"":" & light_on & ",""reachable"":true,""bri"":200}}}"
                         If target.EndsWith("/sensors") Then Return "{""5"":{""name"":""Hall"",""uniqueid"":""00:17:88:01:bb-02-0406"",""type"":""ZLLPresence"",""state"":{""presence"":true},""config"":{""reachable"":true,""battery"":90},""swupdate"":{""lastinstall"":""2020-01-01T10:00:00""}}," &
                                                                     """6"":{""name"":""Hall temp"",""uniqueid"":""00:17:88:01:bb-02-0402"",""type"":""ZLLTemperature"",""state"":{""temperature"":2150},""config"":{""reachable"":true,""battery"":90},""swupdate"":{""lastinstall"":""2020-01-01T10:00:00""}}}"
                         If target.EndsWith("/state") Then
                             Dim results As New List(Of String)
                             For Each p In Newtonsoft.Json.Linq.JObject.Parse(body).Properties()
+                                If p.Name = "on" Then light_on = p.Value.ToString(Newtonsoft.Json.Formatting.None)
                                 results.Add("{""success"":{""" & target.Replace("/api/tok", "") & "/" & p.Name & """:" & p.Value.ToString(Newtonsoft.Json.Formatting.None) & "}}")
                             Next
                             Return "[" & String.Join(",", results) & "]"
@@ -104,6 +106,14 @@ Public Class DevicesTests
         Assert.Equal("OK", soltazo_philips.get_philips_hue_info("MOTION_SENSOR", "tok", bridge, "hall", dtype, dstatus, donline, dmfg, dmodel, dclass, motion, level, temperature, battery))
         Assert.Equal({"true", "70", "90", "ONLINE"}, {motion, temperature, battery, donline})
         Assert.Equal("NO MATCH", soltazo_philips.get_philips_hue_info("LIGHT", "tok", bridge, "Attic", dtype, dstatus, donline, dmfg, dmodel, dclass, motion, level, temperature, battery))
+
+        ' OFF then ON to the online light (class 256): each is sent and the status read back.
+        Dim command As Object = "OFF"
+        Assert.Equal("OFF", soltazo_philips.bridge_sendit(bridge, "00:17:88:01:AA-0B", "1", 256, command, "hue.1", "tok", "LIGHT", "LIGHT", "", "", ""))
+        Assert.Contains(requests, Function(r) r.StartsWith("PUT /api/tok/lights/1/state {""on"":false}"))
+        command = "ON"
+        Assert.Equal("ON", soltazo_philips.bridge_sendit(bridge, "00:17:88:01:AA-0B", "1", 256, command, "hue.1", "tok", "LIGHT", "LIGHT", "", "", ""))
+        Assert.Equal("true", light_on)
 
         Assert.Equal("120", soltazo_philips.set_philips_hue_bulb_command("120", bridge, "1", "tok"))
         Assert.Contains(requests, Function(r) r.StartsWith("PUT /api/tok/lights/1/state {""on"":false,""bri"":120}"))
