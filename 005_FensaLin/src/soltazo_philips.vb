@@ -599,8 +599,8 @@ Public Class soltazo_philips
             Case "ON"
                 postdata = "{""on"":true}"
             Case Else
-                ' This body sends "on" false together with bri.
-                postdata = "{""on"":false,""bri"":" & cmd & "}"
+                ' This body sends "on" true together with bri, so dimming leaves the light on.
+                postdata = "{""on"":true,""bri"":" & cmd & "}"
         End Select
 
         ' instance_id is the bridge's light key in the URL, not the uniqueid used for lookups.

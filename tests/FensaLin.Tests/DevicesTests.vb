@@ -116,7 +116,7 @@ Public Class DevicesTests
         Assert.Equal("true", light_on)
 
         Assert.Equal("120", soltazo_philips.set_philips_hue_bulb_command("120", bridge, "1", "tok"))
-        Assert.Contains(requests, Function(r) r.StartsWith("PUT /api/tok/lights/1/state {""on"":false,""bri"":120}"))
+        Assert.Contains(requests, Function(r) r.StartsWith("PUT /api/tok/lights/1/state {""on"":true,""bri"":120}"))
 
         Assert.Equal("u1", soltazo_philips.get_access_token())
         soltazo_philips.get_philips_hue_controller_data("ACC1", "Philips", "u1")
