@@ -165,8 +165,8 @@ Partial Public Class frm_main
                 Application.DoEvents()
                 If zscan_files(file_index) <> "" Then
                     If Dir(zscan_files(file_index), FileAttribute.Normal) <> "" Then
-                        ' This repeats until the file has been read and deleted. A failed open or
-                        ' delete retries the same file.
+                        ' This ends once the file has been read and deleted. A failed open or
+                        ' delete leaves the file and goes on to the next one.
                         Do
                             Application.DoEvents()
                             Try
@@ -195,7 +195,7 @@ Partial Public Class frm_main
                                 Kill(zscan_files(file_index))
                                 Exit Do
                             Catch ex As Exception
-
+                                Exit Do
                             End Try
                         Loop
                     End If
