@@ -39,8 +39,9 @@ Partial Public Class frm_main
         Dim u As Integer                                'Universal Counter
 
 
-        ' The inner handler only logs, so copy_into_reference_value is skipped for that call. The
-        ' outer handler reports through try_catch_error and the error counters.
+        ' The inner handler logs, sets value to "ERR" and writes that back with
+        ' copy_into_reference_value. The outer handler reports through try_catch_error and the
+        ' error counters.
         Try
             Try
                 'Read in the current switch status, do they match?
@@ -199,6 +200,8 @@ Partial Public Class frm_main
 
             Catch ex As Exception
                 log("", "Problem retrieving lock status  - " & reference_id & "")
+                value = "ERR"
+                Call copy_into_reference_value(reference_id, value, expected_value)
             End Try
         Catch ex As Exception
             ' Err.Number and Err.Description still hold this exception here because no other error

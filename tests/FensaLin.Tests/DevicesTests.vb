@@ -223,6 +223,13 @@ Public Class DevicesTests
         Dim args() As Object = {New String() {"134", "1", "2", "3", "4"}, "Lamp"}
         run("get_zwave_name", args)
         Assert.Equal("Front door", args(1))
+
+        ' A thermostat mode whose reference has no fifth part fails: "ERR" comes back and is written to its row.
+        Dim thermostat As Integer = add_row(NodeGrid.o_node_list, 0, "Thermostat", 4, "zw1.7.0.67")
+        value = "mode,1"
+        form.razberry_sendit("zw1", "7", "0", 67, value, "zw1.7.0.67")
+        Assert.Equal("ERR", value)
+        Assert.Equal("ERR", NodeGrid.o_node_list(7, thermostat).Value)
     End Sub
 
     ' Without a licence update_cloud neither pings the cloud nor opens the database, and the
