@@ -429,18 +429,17 @@ Partial Public Class frm_main
                         End If
                     End If
 
-                    ' ivend_scanner is handled last and waits 15000 ms (15 seconds) before
-                    ' launching. Thread.Sleep blocks the calling thread for that time, and on the
-                    ' form's thread the window does not respond meanwhile. Placing it last keeps
-                    ' the delay from holding back the other modules.
+                    ' ivend_scanner is handled last and waits 15 seconds before launching. wait
+                    ' keeps handling the form's messages meanwhile, so the window still responds.
+                    ' Placing it last keeps the delay from holding back the other modules.
                     If usb_update_exists = True And update_run_time = 0 Then
                         update_file_response = "starting update"
                         current_exec_path = "ivend_scanner"
                         If soltazo_public_variables.LOG_LEVEL.ToUpper = "DEBUG" Then
                             soltazo_logger.log("", "checking : " & current_exec_path)
                         End If
-                        update_file_response = "System.Threading.Thread.Sleep(15000)"
-                        System.Threading.Thread.Sleep(15000)
+                        update_file_response = "wait(15)"
+                        wait(15)
                         update_file_response = "current_exec_path"
                         startInfo.Arguments = RijndaelSimple.Encrypt(soltazo_public_variables.UPDATE_PATH, encryption_variables.passPhrase, encryption_variables.saltValue, encryption_variables.hashAlgorithm, encryption_variables.passwordIterations, encryption_variables.initVector, encryption_variables.keySize) & "~" & current_exec_path
                         update_file_response = "startInfo"

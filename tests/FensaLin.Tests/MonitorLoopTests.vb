@@ -293,6 +293,19 @@ Public Class MonitorLoopTests
         Dim second As List(Of Process) = placeholders("soltazo_device_status_monitor")
         Assert.Equal(2, second.Count)
         Assert.Empty(second.Select(Function(p) p.Id).Intersect(first.Select(Function(p) p.Id)))
+
+        ' ivend_scanner starts after its 15-second wait, during which the form's messages (here a
+        ' timer's ticks) are still handled.
+        add_row(data.o_node_list, 0, "Vending", 27, "ivend_scanner")
+        Dim ticks As Integer = 0
+        Using timer As New System.Windows.Forms.Timer With {.Interval = 500}
+            AddHandler timer.Tick, Sub() ticks += 1
+            timer.Start()
+            form.start_device_scanners()
+        End Using
+        Assert.InRange(ticks, 10, 40)
+        Thread.Sleep(500)
+        Assert.Contains(placeholders("soltazo_device_status_monitor"), Function(p) command_line(p).EndsWith("~ivend_scanner"))
     End Sub
 
     ' With cameras enabled, a camera without a running monitor gets its ip_cctv copy
