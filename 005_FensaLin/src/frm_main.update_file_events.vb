@@ -16,8 +16,8 @@ Partial Public Class frm_main
     ''' <summary>
     ''' Runs only while the marker file exists. Each reader row is matched to node rows, then to
     ''' their event rows, and the new value goes to both the grid and the database. Action settings
-    ''' are saved and the marker is deleted after every pass, even one where reading failed, so that
-    ''' pass is not retried.
+    ''' are saved after every pass. The marker is deleted only after the rows were read to the end,
+    ''' so a pass where reading failed is run again.
     ''' </summary>
     Private Sub ProcessUpdateFile()
 
@@ -28,6 +28,8 @@ Partial Public Class frm_main
         Dim insert_comm As SqlClient.SqlCommand
 
         Dim sel_string As String
+
+        Dim read_failed As Boolean = False
 
         If System.IO.File.Exists(UPDATE_PATH + StringTable.GetString(121544)) Then
 
@@ -182,7 +184,7 @@ Partial Public Class frm_main
                 rdrs.Close()
 
             Catch ex As Exception
-
+                read_failed = True
             End Try
 
             ' The Catch above swallows errors, so both connections are closed once the loop ends
@@ -193,9 +195,9 @@ Partial Public Class frm_main
             save_action_xml()
 
             Try
-                ' A failed delete is ignored. The marker stays, and the next call processes it
+                ' A failed read or delete keeps the marker, and the next call processes it
                 ' again.
-                kill_file(UPDATE_PATH + StringTable.GetString(121544))
+                If Not read_failed Then kill_file(UPDATE_PATH + StringTable.GetString(121544))
             Catch ex As Exception
 
             End Try

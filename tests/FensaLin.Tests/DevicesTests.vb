@@ -234,7 +234,7 @@ Public Class DevicesTests
 
     ' Without a licence update_cloud neither pings the cloud nor opens the database, and the
     ' pending log row stays; ProcessUpdateFile with its marker runs on the SQL stand-in (the hidden
-    ' query is refused), saves action.xml and removes the marker.
+    ' query is refused), saves action.xml and keeps the marker, so the next pass reads the rows again.
     <Fact>
     Public Sub CloudSyncRefusedWithoutLicenceAndUpdateMarkerProcessed()
         Dim port As Integer = free_port()
@@ -256,7 +256,7 @@ Public Class DevicesTests
         File.WriteAllText(folder & "action.xml", "<old/>")
         add_row(NodeGrid.o_event_list, 0, "E1", 16, "zw1.7.0.38")
         run("ProcessUpdateFile")
-        Assert.False(File.Exists(marker))
+        Assert.True(File.Exists(marker))
         Assert.True(File.Exists(folder & "admin.db"))
         Assert.Contains("<event>", File.ReadAllText(folder & "action.xml"))
     End Sub
