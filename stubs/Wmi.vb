@@ -2,7 +2,7 @@
 ' queries the code makes, answered from /proc and /sys. Linked into a part, its GetObject is found
 ' before Microsoft.VisualBasic's; other paths are handed on to that one.
 ' Query answered: SELECT * FROM Win32_PerfRawData_Tcpip_NetworkInterface (Name, BytesReceivedPerSec,
-' BytesSentPerSec, PacketsReceivedPerSec, PacketsSentPerSec, Type: 1 other, 2 Ethernet, 6 loopback).
+' BytesSentPerSec, PacketsReceivedPerSec, PacketsSentPerSec); like the Windows class, it has no Type.
 Imports System.IO
 
 Public Module wmi_stand_in
@@ -29,12 +29,6 @@ Public Class SWbemServices
             card.PacketsReceivedPerSec = CDbl(f(1))
             card.BytesSentPerSec = CDbl(f(8))
             card.PacketsSentPerSec = CDbl(f(9))
-            Dim arp_type As String = ""
-            Try
-                arp_type = File.ReadAllText("/sys/class/net/" & card.Name & "/type").Trim()
-            Catch ex As Exception
-            End Try
-            card.Type = If(arp_type = "1", 2, If(arp_type = "772", 6, 1))
             result.Add(card)
         Next
         Return result
@@ -47,5 +41,4 @@ Public Class Win32_PerfRawData_Tcpip_NetworkInterface
     Public BytesSentPerSec As Double
     Public PacketsReceivedPerSec As Double
     Public PacketsSentPerSec As Double
-    Public Type As Integer
 End Class

@@ -86,22 +86,28 @@ Partial Public Class frm_main
                                             End Try
 
                                             ' Set mac type correctly
-                                            Select Case .Type
-                                                Case 0
-                                                    s_type = MSG_UNKNOWN
-                                                Case 1
-                                                    s_type = MSG_OTHER
-                                                Case 2
-                                                    s_type = MSG_ETHERNET
-                                                Case 3
-                                                    s_type = MSG_TOKEN_RING
-                                                Case 4
-                                                    s_type = MSG_FDDI
-                                                Case 5
-                                                    s_type = MSG_RAW
-                                                Case 6
-                                                    s_type = MSG_LOOPBACK
-                                            End Select
+                                            ' The performance class has no Type, so this read throws;
+                                            ' it is caught here so the rows below are still written.
+                                            Try
+                                                Select Case .Type
+                                                    Case 0
+                                                        s_type = MSG_UNKNOWN
+                                                    Case 1
+                                                        s_type = MSG_OTHER
+                                                    Case 2
+                                                        s_type = MSG_ETHERNET
+                                                    Case 3
+                                                        s_type = MSG_TOKEN_RING
+                                                    Case 4
+                                                        s_type = MSG_FDDI
+                                                    Case 5
+                                                        s_type = MSG_RAW
+                                                    Case 6
+                                                        s_type = MSG_LOOPBACK
+                                                End Select
+                                            Catch ex As Exception
+
+                                            End Try
 
                                             ' Only token ring and FDDI assign this, and every
                                             ' other type keeps the previous value.
