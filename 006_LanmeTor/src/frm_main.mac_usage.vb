@@ -71,9 +71,9 @@ Partial Public Class frm_main
                                                 s_bytes_in = Format((d_bytes_in / 1000000000), "0.00 GB")
                                                 s_bytes_out = Format((.BytesSentPerSec / 1000000000), "0.00 GB")
 
-                                                ' Sent counter over received counter, e.g. 500 over
-                                                ' 1000 formats as "0.50 GBP".
-                                                s_packets_in = Format((.BytesSentPerSec / d_bytes_in), "0.00 GBP")
+                                                ' Packets received, also in billions, e.g. 500,000,000
+                                                ' formats as "0.50 GBP".
+                                                s_packets_in = Format((.PacketsReceivedPerSec / 1000000000), "0.00 GBP")
 
                                             Catch ex As Exception
 

@@ -77,7 +77,7 @@ Public Class StatusAndCardUsageTests
         Dim form As New frm_main()
         form.o_first_scan.Checked = True
         run(form, "get_mac_usage_data")
-        Assert.Equal({"1.00 GBP", "1.00 GBP", "1.00 GBP"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(16, 0).Value}) ' loopback: as much sent as received
+        Assert.Equal({"0.00 GBP", "0.00 GBP", "0.00 GBP"}, {data.o_node_list(7, 0).Value, data.o_node_list(8, 0).Value, data.o_node_list(16, 0).Value}) ' loopback: packets received, in billions
         Assert.Equal({"0.00 GB", ""}, {data.o_node_list(7, 1).Value, data.o_node_list(36, 1).Value})
         Assert.IsType(Of Date)(data.o_node_list(15, 1).Value)
         Assert.Equal("", data.o_node_list(7, 2).Value)
