@@ -20,6 +20,7 @@ Partial Public Class frm_main
         Dim s_bytes_in As String
         Dim s_bytes_out As String
         Dim s_packets_in As String
+        Dim s_packets_out As String
         ' Replaced by the Split result at each matching row. A column 4 value with fewer than four
         ' fields throws on data(2) or data(3), and that row is skipped.
         Dim data() As String = New String(99) {}
@@ -74,14 +75,16 @@ Partial Public Class frm_main
                                                 ' Packets received, also in billions, e.g. 500,000,000
                                                 ' formats as "0.50 GBP".
                                                 s_packets_in = Format((.PacketsReceivedPerSec / 1000000000), "0.00 GBP")
+                                                s_packets_out = Format((.PacketsSentPerSec / 1000000000), "0.00 GBP")
 
                                             Catch ex As Exception
 
-                                                ' All three are reset together so a failed adapter
+                                                ' All four are reset together so a failed adapter
                                                 ' never shows the previous adapter's values.
                                                 s_bytes_in = MSG_NOT_AVAILABLE
                                                 s_bytes_out = MSG_NOT_AVAILABLE
                                                 s_packets_in = MSG_NOT_AVAILABLE
+                                                s_packets_out = MSG_NOT_AVAILABLE
 
                                             End Try
 
@@ -138,8 +141,7 @@ Partial Public Class frm_main
                                                             If data(2) = .Name Then
 
                                                                 If data(3) = MSG_BYTES_IN Then
-                                                                    ' Columns 7 and 8 get the same text, except for
-                                                                    ' MSG_PACKETS_OUT, where column 7 is upper-cased.
+                                                                    ' Columns 7 and 8 get the same text.
                                                                     frm_Data.o_node_list.Item(7, j).Value = s_bytes_in
                                                                     frm_Data.o_node_list.Item(8, j).Value = s_bytes_in
                                                                     frm_Data.o_node_list.Item(15, j).Value = Now()
@@ -158,8 +160,8 @@ Partial Public Class frm_main
                                                                 End If
 
                                                                 If data(3) = MSG_PACKETS_OUT Then
-                                                                    frm_Data.o_node_list.Item(7, j).Value = s_real_mac_address.ToUpper
-                                                                    frm_Data.o_node_list.Item(8, j).Value = s_real_mac_address
+                                                                    frm_Data.o_node_list.Item(7, j).Value = s_packets_out
+                                                                    frm_Data.o_node_list.Item(8, j).Value = s_packets_out
                                                                     frm_Data.o_node_list.Item(15, j).Value = Now()
                                                                 End If
 

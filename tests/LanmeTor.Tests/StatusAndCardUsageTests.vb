@@ -74,6 +74,7 @@ Public Class StatusAndCardUsageTests
         data.o_node_list.Rows.Add(node("LO", watched.Concat({4, "a,b,lo," & frm_main.MSG_PACKETS_IN}).ToArray()))
         data.o_node_list.Rows.Add(node("IFB", watched.Concat({4, "a,b,ifb0," & frm_main.MSG_BYTES_IN}).ToArray()))
         data.o_node_list.Rows.Add(node("NONE", watched.Concat({4, "a,b,none," & frm_main.MSG_BYTES_IN}).ToArray()))
+        data.o_node_list.Rows.Add(node("OUT", watched.Concat({4, "a,b,ifb0," & frm_main.MSG_PACKETS_OUT}).ToArray()))
         Dim form As New frm_main()
         form.o_first_scan.Checked = True
         run(form, "get_mac_usage_data")
@@ -81,6 +82,7 @@ Public Class StatusAndCardUsageTests
         Assert.Equal({"0.00 GB", ""}, {data.o_node_list(7, 1).Value, data.o_node_list(36, 1).Value})
         Assert.IsType(Of Date)(data.o_node_list(15, 1).Value)
         Assert.Equal("", data.o_node_list(7, 2).Value)
+        Assert.Equal({"0.00 GBP", "0.00 GBP"}, {data.o_node_list(7, 3).Value, data.o_node_list(8, 3).Value}) ' packets sent
 
         form.o_first_scan.Checked = False
         data.o_node_list(16, 1).Value = "9.99 GB"
