@@ -116,6 +116,7 @@ Partial Public Class frm_main
                         log(SCAN_GROUP, "about to read last non successful date related with data_value")
                     End If
 
+                    drMisc = Nothing
                     Try
                         cmMisc = New SqlCommand(SQL, connMisc)
                         cmMisc.Parameters.AddWithValue("@data_value", data_value)
@@ -140,8 +141,7 @@ Partial Public Class frm_main
                         log(SCAN_GROUP, "finished loop")
                     End If
 
-                    drMisc.Read()
-                    If drMisc("data_value") = 0 Then
+                    If drMisc Is Nothing OrElse Not drMisc.Read() OrElse drMisc("data_value") = 0 Then
                         j = 0
                     Else
                         j = -1
@@ -151,7 +151,7 @@ Partial Public Class frm_main
                         sql_timestamp(x_pos, 3) = o_node_list(1, node_index).Value
                         sql_timestamp(x_pos, 4) = data_value
                     End If
-                    drMisc.Close()
+                    If drMisc IsNot Nothing Then drMisc.Close()
                 End If
             End If
 
