@@ -84,6 +84,7 @@ Partial Public Class frm_main
                 j = 0
                 For x = 0 To 999 'search for TS value the one stored for the whole group of devices
                     If sql_timestamp(x, 0) = "" Then
+                        If sql_timestamp(x_pos, 0) <> "" Then x_pos = x 'first free position, used unless the device's own is found
                         Continue For
                     End If
                     If sql_timestamp(x, 0) = ACCOUNT_ID Then
