@@ -226,14 +226,14 @@ Partial Public Class frm_main
                                 new_reg = 0
                             End Try
 
-                            SQL = "insert into ied_data (account_id, plant_id, node_id, parent_node_id, time_stamp, data_value, report, p_setting, historian, note, create_date) "
+                            SQL = "insert into ied_data (account_id, plant_id, node_id, data_value, parent_node_id, note) "
                             SQL = SQL & "values ("
                             SQL = SQL & "'" & ACCOUNT_ID & "', "
                             SQL = SQL & "'" & o_node_list(11, node_index).Value & "', "
                             SQL = SQL & "'" & o_node_list(5, node_index).Value & "', "
                             SQL = SQL & "@data_value, "
                             SQL = SQL & "'" & o_node_list(1, node_index).Value & "', "
-                            SQL = SQL & "'" & o_node_list(7, node_index).Value & "'"
+                            SQL = SQL & "'" & o_node_list(7, node_index).Value & "')"
                             cmMisc = New SqlCommand(SQL, connMisc)
                             cmMisc.Parameters.AddWithValue("@data_value", data_value)
                             n_rows_afected = cmMisc.ExecuteNonQuery()
