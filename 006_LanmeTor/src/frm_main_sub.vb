@@ -142,16 +142,20 @@ Partial Public Class frm_main
                         log(SCAN_GROUP, "finished loop")
                     End If
 
-                    If drMisc Is Nothing OrElse Not drMisc.Read() OrElse drMisc("data_value") = 0 Then
+                    Try
+                        If drMisc Is Nothing OrElse Not drMisc.Read() OrElse drMisc("data_value") = 0 Then
+                            j = 0
+                        Else
+                            j = -1
+                            sql_timestamp(x_pos, 0) = ACCOUNT_ID
+                            sql_timestamp(x_pos, 1) = o_node_list(11, node_index).Value
+                            sql_timestamp(x_pos, 2) = o_node_list(5, node_index).Value
+                            sql_timestamp(x_pos, 3) = o_node_list(1, node_index).Value
+                            sql_timestamp(x_pos, 4) = data_value
+                        End If
+                    Catch ex As Exception
                         j = 0
-                    Else
-                        j = -1
-                        sql_timestamp(x_pos, 0) = ACCOUNT_ID
-                        sql_timestamp(x_pos, 1) = o_node_list(11, node_index).Value
-                        sql_timestamp(x_pos, 2) = o_node_list(5, node_index).Value
-                        sql_timestamp(x_pos, 3) = o_node_list(1, node_index).Value
-                        sql_timestamp(x_pos, 4) = data_value
-                    End If
+                    End Try
                     If drMisc IsNot Nothing Then drMisc.Close()
                 End If
             End If
