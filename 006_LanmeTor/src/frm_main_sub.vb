@@ -142,8 +142,10 @@ Partial Public Class frm_main
                         log(SCAN_GROUP, "finished loop")
                     End If
 
+                    ' No reader, no row or a value that can't be compared with 0: the value counts as new.
                     Try
-                        If drMisc Is Nothing OrElse Not drMisc.Read() OrElse drMisc("data_value") = 0 Then
+                        drMisc.Read()
+                        If drMisc("data_value") = 0 Then
                             j = 0
                         Else
                             j = -1
